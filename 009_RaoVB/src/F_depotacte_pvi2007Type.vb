@@ -1,0 +1,16 @@
+Imports System.Xml.Serialization
+
+''' <summary>
+''' Serialized root element is named after the class, with no namespace; fields become child
+''' elements in declaration order.
+''' </summary>
+<System.Xml.Serialization.XmlRootAttribute([Namespace]:="", IsNullable:=False)> _
+Public Class F_depotacte_pvi2007Type
+
+    ''' <summary>
+    ''' A Nothing field is left out of the serialized XML.
+    ''' </summary>
+    Public f_produit As String
+
+    Public f_pvi As String
+End Class

@@ -1,0 +1,125 @@
+Imports System.Text
+Imports Common.Logging
+
+Module ModWindows
+    Private log As ILog = LogManager.GetLogger(GetType(ModWindows))
+
+    '****************************************************************
+    'Tips to use OLE to communicate with other Microsoft Office programs
+    '****************************************************************
+    Public Function NewGetObject(ByVal DocName As String) As Object
+        'This function checks the list of windows to find if the document given by the string DocName above is active
+        'Returns a document object if it is, or returns nothing if the document is not being cited on the Windows bar.
+        Dim ListOfWindows As ArrayList
+        getWindowList(ListOfWindows)
+
+        For Each i As String In ListOfWindows
+            ' Any title that begins with the file name matches, e.g. "Acte.doc" matches the title
+            ' "Acte.doc - Word" but also "Acte 2.doc".
+            If (i.StartsWith(System.IO.Path.GetFileNameWithoutExtension(DocName))) Then
+                NewGetObject = GetObject(DocName)
+                Exit Function
+            End If
+        Next
+
+        NewGetObject = Nothing
+    End Function
+    Public Function getWindowList(ByRef wList As ArrayList, Optional ByVal errorMessage As String = "") As Boolean
+        ' windowList is shared across calls and wList receives that same instance, so each later
+        ' call clears and refills the list a caller already holds.
+        windowList.Clear()
+
+        Try
+            Dim callback As New MyDelegateCallBack(AddressOf EnumWindowProc)
+            EnumWindows(callback, 0)
+
+            getWindowList = True
+        Catch ex As Exception
+            getWindowList = False
+
+            errorMessage = errMessage
+            Exit Function
+        End Try
+        wList = windowList
+    End Function
+    Private errMessage As String
+    Private windowList As New ArrayList
+
+    Private Function EnumWindowProc(ByVal hwnd As IntPtr, ByVal lParam As Integer) As Boolean
+        Dim Title As New StringBuilder(255)
+        Dim ClassName As New StringBuilder(255)
+
+        'If a valid window title is found, add it to the collection
+        Try
+            GetClassName(hwnd, ClassName, 255)
+            ' The count includes the terminating null, so titles longer than 254 characters are
+            ' cut off.
+            GetWindowText(hwnd, Title, 255)
+
+            If (Title.ToString <> "") Then
+                'Insert the title into the collection as a string
+                windowList.Add(Title.ToString)
+            End If
+        Catch ex As Exception
+            errMessage = ex.Message
+            ' Returning False stops EnumWindows, so windows after the failing one are left out of
+            ' the list.
+            EnumWindowProc = False
+            Exit Function
+        End Try
+
+        EnumWindowProc = True
+    End Function
+
+    'L'utilisation de cette fonction devrait être remplacée par empêchement de l'affichage
+    '  des lientils associés à la RD 2019, dans les système de RD plus ancien
+    Public Function IsWindows10() As Boolean
+        ' True for version 6.2 and above within major version 6. Windows 10 reports 6.2 to
+        ' processes without a compatibility manifest, and reports major version 10 (giving False)
+        ' to those that have one.
+        If (Environment.OSVersion.Version.Major = 6 And Environment.OSVersion.Version.Minor >= 2) Then
+            IsWindows10 = True
+        Else
+            IsWindows10 = False
+        End If
+
+    End Function
+
+    Public Sub InitScalingFactor()
+        Dim graphics As Drawing.Graphics = Drawing.Graphics.FromHwnd(System.IntPtr.Zero)
+        Dim valeur As Double = 0
+        Dim valeurX, valeurY As Double
+        valeurX = graphics.DpiX
+        valeurY = graphics.DpiY
+        ' The larger axis wins if horizontal and vertical dpi differ.
+        valeur = Math.Max(valeurX, valeurY)
+
+        ' 96 dpi is the 100% baseline: 120/96 gives 125%, 144/96 gives 150%. Any other value, such
+        ' as 192, falls back to 100.
+        If (valeur = 96) Then
+            gEchelleDpi = 100
+        ElseIf (valeur = 120) Then
+            gEchelleDpi = 125
+        ElseIf (valeur = 144) Then
+            gEchelleDpi = 150
+        Else
+            gEchelleDpi = 100
+        End If
+    End Sub
+
+    Declare Function EnumWindows Lib "user32" (ByVal x As MyDelegateCallBack, ByVal y As Integer) As Integer
+    Public gEchelleDpi As Integer
+    'EnumWindows is a Windows API function that walks through
+    'the window list. It takes the addresses of
+    '  1/ a call back function and
+    '  2/ an application defined value (not used in our case)
+    'as arguments.
+
+    Delegate Function MyDelegateCallBack(ByVal hwnd As IntPtr, ByVal lParam As Integer) As Boolean
+
+    Declare Auto Function GetClassName Lib "user32" Alias "GetClassName" (ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Int32) As Int32
+
+    Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Int32) As Int32
+
+    Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Long
+End Module
