@@ -243,7 +243,7 @@ namespace Authentic.Logging
             {
                 // The pattern matches the current file and every rotated file sharing its base
                 // name.
-                files = System.IO.Directory.GetFiles(RepertoireTrace, NomFichierTrace.Replace(".txt", "") + "*");
+                files = System.IO.Directory.GetFiles(RepertoireTrace, NomFichierTrace.Replace(".txt", "") + "*").Select(f => RepertoireTrace + Path.GetFileName(f)).ToArray();
                 // Sorted oldest first, with the current file last.
                 ordonner(files);
             }

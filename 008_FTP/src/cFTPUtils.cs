@@ -39,7 +39,7 @@ namespace FTP
 
             //--- Gestion du répertoire ----
             string sCreateDir = Path.GetDirectoryName(sRemoteFile);
-            string[] tsCreateDir = sCreateDir.Split('\\');
+            string[] tsCreateDir = sCreateDir.Split(new[] { '\\', '/' }, StringSplitOptions.RemoveEmptyEntries);
             sCreateDir = tsCreateDir[0] + "//";
             for (int i = 1; (i < tsCreateDir.GetLength(0)) && (Error == ""); i++)
                 sCreateDir = sCreateDir + tsCreateDir[i] + "/";
@@ -48,7 +48,7 @@ namespace FTP
             SetStatus("Connexion à " + sCreateDir);
             ftpRequest = (FtpWebRequest)WebRequest.Create(sCreateDir);
             ftpRequest.Proxy = null;
-            ftpRequest.Method = WebRequestMethods.Ftp.PrintWorkingDirectory;
+            ftpRequest.Method = WebRequestMethods.Ftp.ListDirectory;
             ftpRequest.Credentials = new NetworkCredential(sUserName, sPassword);
             ftpRequest.UsePassive = true;
             ftpRequest.UseBinary = true;
@@ -74,7 +74,7 @@ namespace FTP
                     SetStatus("Vérification du chemin " + sCreateDir);
                     ftpRequest = (FtpWebRequest)WebRequest.Create(sCreateDir);
                     ftpRequest.Proxy = null;
-                    ftpRequest.Method = WebRequestMethods.Ftp.PrintWorkingDirectory;
+                    ftpRequest.Method = WebRequestMethods.Ftp.ListDirectory;
                     ftpRequest.Credentials = new NetworkCredential(sUserName, sPassword);
                     ftpRequest.UsePassive = true;
                     ftpRequest.UseBinary = true;
@@ -396,7 +396,7 @@ namespace FTP
                         if ((tmpList[i] != null) && (tmpList[i] != ""))
                         {
                             if (!tmpList[i].ToUpper().StartsWith("D"))
-                                sContent.Add(tmpList[i].Substring(49).Replace("\r",""));
+                                sContent.Add(tmpList[i].Split(new[] { ' ' }, 9, StringSplitOptions.RemoveEmptyEntries)[8].Replace("\r",""));
                         }
 
                     readStream.Close();
