@@ -1,0 +1,13 @@
+Option Strict Off
+Option Explicit On
+
+'''<remarks/>
+<System.Xml.Serialization.XmlTypeAttribute([Namespace]:="types.schema.notaire.edi.icdc.fr")>  _
+Public Enum tETAT
+    
+    '''<remarks/>
+    OUVERT
+    
+    '''<remarks/>
+    CLOTURE
+End Enum
