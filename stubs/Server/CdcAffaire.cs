@@ -13,10 +13,7 @@ namespace Server
             string compte = Value(cloture, "REFCLOT/NUMCPT");
             if (string.IsNullOrEmpty(compte)) throw new CdcFault("CLOTURE sans NUMCPT");
             if (Cloture(compte) != null) throw new CdcFault("Affaire déjà clôturée : " + compte);
-            Set(cloture, "REFCLOT/ETAT", "CLOTURE");
-            string refedi = Record(cloture, "REFCLOT/CODE");
-            Set(entete, "IdOpGeode", refedi);
-            return Body("AVOPERE", cloture, new XElement(T + "MSG", Msg("0", "Affaire clôturée", "REFEDI", refedi)));
+            return Record(entete, cloture, "REFCLOT", "CLOTURE", "Affaire clôturée");
         }
 
         /// <summary>EtatClotAffaire: the closing recorded for the affair NUMCPT, or the affair still open.</summary>

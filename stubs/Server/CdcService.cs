@@ -125,15 +125,18 @@ namespace Server
 
         string Operations => Path.Combine(Folder, "operations");
 
-        /// <summary>Records an operation under a new bank reference (REFEDI), which it returns.</summary>
-        string Record(XElement operation, string codePath)
+        /// <summary>Records an operation in the state given, under a new bank reference (REFEDI, also the header's
+        /// IdOpGeode); returns its notice.</summary>
+        XElement Record(XElement entete, XElement operation, string refPath, string etat, string text)
         {
             Directory.CreateDirectory(Operations);
             string refedi = "OP" + (Directory.GetFiles(Operations, "*.xml").Length + 1).ToString("D6");
-            Set(operation, codePath + "/REFEDI", refedi);
-            Set(operation, codePath + "/DTEDI", XmlConvert.ToString(DateTime.Now, XmlDateTimeSerializationMode.Local));
+            Set(operation, refPath + "/ETAT", etat);
+            Set(operation, refPath + "/CODE/REFEDI", refedi);
+            Set(operation, refPath + "/CODE/DTEDI", XmlConvert.ToString(DateTime.Now, XmlDateTimeSerializationMode.Local));
             operation.Save(Path.Combine(Operations, refedi + ".xml"));
-            return refedi;
+            Set(entete, "IdOpGeode", refedi);
+            return Body("AVOPERE", operation, new XElement(T + "MSG", Msg("0", text, "REFEDI", refedi)));
         }
 
         /// <summary>Every operation recorded (VIREMENT or CLOTURE elements, in the types namespace), oldest first.</summary>

@@ -21,10 +21,7 @@ namespace Server
             string compte = Value(virement, "ORIGINE/CPTO/CPT");
             if (string.IsNullOrEmpty(compte)) throw new CdcFault("Compte d'origine absent");
             if (Cloture(compte) != null) throw new CdcFault("Affaire clôturée : " + compte);
-            Set(virement, "REFVIRT/ETAT", "VALIDE");
-            string refedi = Record(virement, "REFVIRT/CODE");
-            Set(entete, "IdOpGeode", refedi);
-            return Body("AVOPERE", virement, new XElement(T + "MSG", Msg("0", "Virement validé", "REFEDI", refedi)));
+            return Record(entete, virement, "REFVIRT", "VALIDE", "Virement validé");
         }
 
         /// <summary>AvisOpere: the notice of the operation named by the DEM's key REFEDI (bank reference) or REFCLT (client reference).</summary>
