@@ -310,7 +310,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 				string prenom = "";
 				string prenom1 = "";
 				string noms = "";
-				AR.InfosCarte.E_PROFILE pro = AR.InfosCarte.E_PROFILE.Collaborateur;
+				AR.InfosCarte.E_PROFILE pro = AR.InfosCarte.E_PROFILE.COLLABORATEUR;
 				string[] splitted = result.info.name.Split(' ');
 				foreach (string s in splitted)
 				{
@@ -340,8 +340,8 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 
 				// Any profile other than "NOTAIRE", compared case-insensitively, stays
 				// Collaborateur.
-				if (result.info.profile.ToUpper() == "COLLABORATEUR") pro = AR.InfosCarte.E_PROFILE.Collaborateur;
-				if (result.info.profile.ToUpper() == "NOTAIRE") pro = AR.InfosCarte.E_PROFILE.Notaire;
+				if (result.info.profile.ToUpper() == "COLLABORATEUR") pro = AR.InfosCarte.E_PROFILE.COLLABORATEUR;
+				if (result.info.profile.ToUpper() == "NOTAIRE") pro = AR.InfosCarte.E_PROFILE.NOTAIRE;
 
 				var infos = new AR.InfosCarte(nom,
 							prenom,
