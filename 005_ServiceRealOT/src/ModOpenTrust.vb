@@ -324,7 +324,7 @@ Public Module ModOpenTrust
     ''' _NOTAIRE variants, and only for policies 0 and 1. Policy 2 always gives the notaire profile.
     ''' A policy outside 0-4 leaves the Select and returns 0.
     ''' </summary>
-    Public Function GetProfileId(ByVal bynotaire As Integer, ByVal Policie As Integer) As Integer
+    Public Function GetProfileId(ByVal bynotaire As Integer, ByVal Policie As Integer) As IntPtr
         ' ProfileName d'après la policie
         ' Policie 0 : Signature REAL sur PC local côté Etude et Client ; 1 : Signature REAL sur Serveur Web côté client ; 3 : scellement
         Select Case Policie
@@ -723,7 +723,7 @@ Public Module ModOpenTrust
 
         '5 mars passage string to UTF8
         strDn = Marshal.PtrToStringUni(lpBufSubjectDn)
-        lpBufDn = Marshal.StringToCoTaskMemUni(strDn)
+        lpBufDn = Marshal.StringToCoTaskMemAnsi(strDn)
     End Function
 
     ''' <summary>
