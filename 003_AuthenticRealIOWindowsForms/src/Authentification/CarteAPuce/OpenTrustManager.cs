@@ -68,7 +68,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce
             LieuSignaturePays = aPays;
             LieuSignatureVille = aVille;
             LieuSignatureCP = aCP;
-            _UserDn = Marshal.PtrToStringAnsi(lpBufDn);
+            _UserDn = Marshal.PtrToStringAnsi(lpBufDn) ?? "";
             // The DN bytes are UTF-8 but are read as ANSI. Turning them back into ANSI bytes and
             // decoding them as UTF-8 restores the accents. For example, "é" is C3 A9, which reads
             // as "Ã©" in Windows-1252 and round-trips back to "é".
