@@ -35,6 +35,7 @@ Module ModReceptionMail
     ''' Progress window shared by the reading and filing routines. Each routine ends it with Fin.
     ''' </summary>
     Public gRaoTermo2 As FormTermo2 = New FormTermo2
+    Public gRaoTermo As FormTermo = New FormTermo
     Private integrationFichierLibelle As String = ""
 
 #End Region

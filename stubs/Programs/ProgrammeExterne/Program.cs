@@ -1,0 +1,16 @@
+// Stand-in for the outside programs the suite launches (SynchroMail.exe, MICENWait.exe, ...): the
+// same program copied under each name. It appends "name<TAB>arguments" to $RUN_FOLDER/programmes.log
+// (beside itself when RUN_FOLDER is not set) and exits 0.
+using System;
+using System.IO;
+
+static class Program
+{
+    static int Main(string[] args)
+    {
+        string nom = Path.GetFileNameWithoutExtension(Environment.GetCommandLineArgs()[0]);
+        string dossier = Environment.GetEnvironmentVariable("RUN_FOLDER") ?? AppDomain.CurrentDomain.BaseDirectory;
+        File.AppendAllText(Path.Combine(dossier, "programmes.log"), nom + "\t" + string.Join(" ", args) + "\n");
+        return 0;
+    }
+}
