@@ -121,7 +121,7 @@ namespace Microsoft.Office.Interop.Outlook
             texte.Append("Subject: " + Subject + "\n").Append("From: " + SenderName + "\n").Append("To: " + To + "\n")
                  .Append("Received: " + ReceivedTime.ToString("dd/MM/yyyy HH:mm:ss", CultureInfo.InvariantCulture) + "\n")
                  .Append("FlagIcon: " + (int)FlagIcon + "\n").Append("FlagStatus: " + (int)FlagStatus + "\n\n").Append(Body);
-            File.WriteAllText(Path.Combine(dossier, "mail.txt"), texte.ToString(), Encoding.UTF8);
+            File.WriteAllText(Path.Combine(dossier, "mail.txt"), texte.ToString(), new UTF8Encoding(false));
             foreach (string source in ajouts)
             {
                 Directory.CreateDirectory(DossierPj);

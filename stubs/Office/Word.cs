@@ -32,7 +32,7 @@ namespace Microsoft.Office.Interop.Word
             if (!File.Exists(chemin)) throw new COMException("Sorry, we couldn't find your file. (" + chemin + ")");
             string texte = File.ReadAllText(chemin, Encoding.GetEncoding(28591));
             if (texte.StartsWith("{\\rtf"))
-                texte = Regex.Replace(texte.Replace("\\par", "\n"), @"\{\\\*[^{}]*\}|\\'[0-9a-f]{2}|\\[a-z]+-?\d* ?|[{}]|\r", "");
+                texte = Regex.Replace(Regex.Replace(texte, @"\\par ?", "\n"), @"\{\\\*[^{}]*\}|\\'[0-9a-f]{2}|\\[a-z]+-?\d* ?|[{}]|\r", "");
             var document = new Document(this, texte.Trim('\n', ' '));
             Liste.Add(document);
             return document;

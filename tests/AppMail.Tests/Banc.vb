@@ -1,0 +1,219 @@
+Imports System.Collections.Concurrent
+Imports System.Reflection
+Imports System.Threading
+Imports Outlook = Microsoft.Office.Interop.Outlook
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Le banc des tests : l'arborescence d'exécution (RUN_FOLDER), la boîte aux lettres du
+''' remplaçant d'Outlook, les données du remplaçant du serveur, et AppMail lancé par son Main.
+''' </summary>
+Friend Module Banc
+
+    Public ReadOnly Run As String = Environment.GetEnvironmentVariable("RUN_FOLDER")
+    Public ReadOnly BoiteOutlook As String = Path.Combine(Run, "outlook")
+    Public ReadOnly Fichiers As String = Path.Combine(Run, "server", "fichiers")
+    Public ReadOnly Servlets As String = Path.Combine(Run, "server", "servlet")
+    Public ReadOnly Journal As String = Path.Combine(Run, "programmes.log")
+    Public Const Local As String = "C:\Pelvimex\Authentic\"
+
+    ''' <summary>Repart d'une boîte vide, d'un serveur sans fichiers ni enregistrements, avec son annuaire.</summary>
+    Public Sub Vider()
+        For Each lDossier In {BoiteOutlook, Fichiers, Servlets}
+            If Directory.Exists(lDossier) Then Directory.Delete(lDossier, True)
+            Directory.CreateDirectory(lDossier)
+        Next
+        File.Delete(Journal)
+        File.Delete(Local & "Fichiers\PreferenceMail.xml")
+        File.WriteAllText(Path.Combine(Servlets, "clients.txt"), "11|persPhysique|DUPONT|Jean" & vbLf & "12|persPhysique|DUPUIS|Anne" & vbLf & "40|persMorale|SCI DES DUNES|")
+        File.WriteAllText(Path.Combine(Servlets, "dossiers.txt"), "501|2024-001|Vente Dupont|11" & vbLf & "502|2024-002|Succession Dupont|11,12" & vbLf & "503|2023-117|Bail SCI|40")
+        File.WriteAllText(Path.Combine(Servlets, "actes.txt"), "7001|502|ACT1|Notoriété" & vbLf & "7002|502|ACT2|Partage" & vbLf & "7003|501|ACT3|Compromis")
+    End Sub
+
+    ''' <summary>Un mail dans la boîte de réception, ses pièces jointes (nom, contenu) dans son dossier.</summary>
+    Public Sub Mail(ByVal pId As String, ByVal pObjet As String, ByVal pRecu As String, ByVal ParamArray pPj() As String)
+        Dim lDossier As String = Path.Combine(BoiteOutlook, "Inbox", pId)
+        Directory.CreateDirectory(Path.Combine(lDossier, "pj"))
+        File.WriteAllText(Path.Combine(lDossier, "mail.txt"), "Subject: " & pObjet & vbLf & "From: Étude Martin <martin@notaires.fr>" & vbLf & "To: office@etude.fr" & vbLf & "Received: " & pRecu & vbLf & vbLf & "Bonjour")
+        For i As Integer = 0 To pPj.Length - 1 Step 2
+            File.WriteAllText(Path.Combine(lDossier, "pj", pPj(i)), pPj(i + 1))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Ce que fait le complément d'Outlook avant d'appeler AppMail : la sélection, chaque mail
+    ''' enregistré en tmp\mailTmp_&lt;rang&gt;.msg et la liste dans outlookTransfertFichier.xml.
+    ''' </summary>
+    Public Sub Selectionner(ByVal ParamArray pIds() As String)
+        File.WriteAllLines(Path.Combine(BoiteOutlook, "selection.txt"), pIds)
+        Dim lTransfert As New AppMail.infoTransfert
+        For i As Integer = 0 To pIds.Length - 1
+            Dim lMail As Outlook.MailItem = Lire(pIds(i))
+            Dim lEmail As New AppMail.Email With {.Objet = lMail.Subject, .time = lMail.ReceivedTime.ToString("dd/MM/yyyy HH:mm:ss"),
+                .sender = lMail.SenderName, .EntryId = pIds(i), .vers = lMail.To, .nbPiece = lMail.Attachments.Count}
+            For Each lPj As Outlook.Attachment In lMail.Attachments
+                lEmail.PiecesJointes.Add(New AppMail.PieceJointe With {.Id = lEmail.PiecesJointes.Count + 1, .Contenu = lPj.FileName})
+            Next
+            lTransfert.Emails.Add(lEmail)
+            File.WriteAllText(Local & "tmp\mailTmp_" & (i + 1) & ".msg", "message " & pIds(i))
+        Next
+        AppMail.ModUtile.Serialiser(Local & "Fichiers\outlookTransfertFichier.xml", GetType(AppMail.infoTransfert), lTransfert)
+    End Sub
+
+    Public Function Lire(ByVal pId As String) As Outlook.MailItem
+        Return New Outlook.Application().Session.GetItemFromID(pId)
+    End Function
+
+    Public Function Supprime(ByVal pId As String) As Boolean
+        Return Directory.Exists(Path.Combine(BoiteOutlook, "Deleted", pId))
+    End Function
+
+    ''' <summary>Les mails envoyés : pour chacun, les destinataires et les pièces jointes (nom, contenu).</summary>
+    Public Function Envoyes() As List(Of KeyValuePair(Of String, Dictionary(Of String, String)))
+        Dim lListe As New List(Of KeyValuePair(Of String, Dictionary(Of String, String)))
+        Dim lBoite As String = Path.Combine(BoiteOutlook, "Sent")
+        If Directory.Exists(lBoite) Then
+            For Each lDossier As String In Directory.GetDirectories(lBoite)
+                Dim lPj As New Dictionary(Of String, String)
+                If Directory.Exists(Path.Combine(lDossier, "pj")) Then
+                    For Each f As String In Directory.GetFiles(Path.Combine(lDossier, "pj"))
+                        lPj(Path.GetFileName(f)) = File.ReadAllText(f, Text.Encoding.GetEncoding(28591))
+                    Next
+                End If
+                lListe.Add(New KeyValuePair(Of String, Dictionary(Of String, String))(Lire(Path.GetFileName(lDossier)).To, lPj))
+            Next
+        End If
+        Return lListe
+    End Function
+
+    ''' <summary>Les enregistrements d'un registre du serveur (mails.txt, piecesjointes.txt).</summary>
+    Public Function Enregistrements(ByVal pRegistre As String) As List(Of Dictionary(Of String, String))
+        Dim lFichier As String = Path.Combine(Servlets, pRegistre)
+        If Not File.Exists(lFichier) Then Return New List(Of Dictionary(Of String, String))
+        Return File.ReadAllLines(lFichier).Select(Function(l) l.Split(ControlChars.Tab).ToDictionary(
+            Function(c) c.Substring(0, c.IndexOf("=")), Function(c) c.Substring(c.IndexOf("=") + 1))).ToList()
+    End Function
+
+    ''' <summary>Les lignes du journal des programmes lancés, attendues jusqu'à en avoir pNombre.</summary>
+    Public Function Lances(ByVal pNombre As Integer) As String()
+        For i As Integer = 1 To 100
+            If File.Exists(Journal) AndAlso File.ReadAllLines(Journal).Length >= pNombre Then Exit For
+            Thread.Sleep(100)
+        Next
+        Return If(File.Exists(Journal), File.ReadAllLines(Journal), New String() {})
+    End Function
+
+    Public Sub Cliquer(ByVal pControle As Control)
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pControle, {EventArgs.Empty})
+    End Sub
+
+    ' Toutes les fenêtres s'ouvrent sur un seul fil, celui-ci, d'un test à l'autre.
+    Private ReadOnly mTravaux As New BlockingCollection(Of Action)
+    Private ReadOnly mFilUI As Thread = DemarrerFil()
+
+    Private Function DemarrerFil() As Thread
+        Dim lFil As New Thread(Sub()
+                                   For Each lTravail As Action In mTravaux.GetConsumingEnumerable()
+                                       lTravail()
+                                   Next
+                               End Sub) With {.IsBackground = True}
+        lFil.SetApartmentState(ApartmentState.STA)
+        lFil.Start()
+        Return lFil
+    End Function
+
+    Public Sub SurLeFilUI(ByVal pTravail As Action)
+        Dim lErreur As Exception = Nothing
+        Using lFini As New ManualResetEventSlim
+            mTravaux.Add(Sub()
+                             Try
+                                 pTravail()
+                             Catch ex As Exception
+                                 lErreur = ex
+                             Finally
+                                 lFini.Set()
+                             End Try
+                         End Sub)
+            If Not lFini.Wait(TimeSpan.FromMinutes(3)) Then Throw New TimeoutException("AppMail ne rend pas la main")
+        End Using
+        If lErreur IsNot Nothing Then Throw New Exception(lErreur.Message, lErreur)
+    End Sub
+
+End Module
+
+''' <summary>
+''' Joue l'utilisateur : chaque étape attend sa fenêtre (un formulaire, une boîte de message), puis
+''' agit dessus. Au-delà d'une minute et demie, tout est fermé et le test échoue.
+''' </summary>
+Friend Class Pilote
+
+    Private ReadOnly mEtapes As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
+    Private ReadOnly mVues As New HashSet(Of Form)
+    Private WithEvents mMinuterie As System.Windows.Forms.Timer
+    Private mLimite As Date
+    Private mEchec As String
+    ''' <summary>Le texte de chaque boîte de message, dans l'ordre.</summary>
+    Public ReadOnly Messages As New List(Of String)
+
+    Public Function Quand(Of T As Form)(ByVal pAction As Action(Of T)) As Pilote
+        mEtapes.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(f) TypeOf f Is T, Sub(f) pAction(DirectCast(f, T))))
+        Return Me
+    End Function
+
+    ''' <summary>Attend une boîte de message, garde son texte et y répond.</summary>
+    Public Function Message(Optional ByVal pReponse As DialogResult = DialogResult.OK) As Pilote
+        mEtapes.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(
+            Function(f) f.GetType().Name = "MessageBoxForm", Sub(f)
+                                                                 Messages.Add(Texte(f))
+                                                                 f.DialogResult = pReponse
+                                                             End Sub))
+        Return Me
+    End Function
+
+    Private Shared Function Texte(ByVal pBoite As Form) As String
+        Return CStr(pBoite.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(pBoite))
+    End Function
+
+    ''' <summary>Lance AppMail avec la ligne d'arguments.</summary>
+    Public Sub Lancer(ByVal pLigne As String)
+        Executer(Sub() AppMail.ModMain.Main({pLigne}))
+    End Sub
+
+    ''' <summary>Fait le travail sur le fil des fenêtres, le pilote en marche ; vérifie que chaque étape a eu lieu.</summary>
+    Public Sub Executer(ByVal pTravail As Action)
+        SurLeFilUI(Sub()
+                       mLimite = Date.Now.AddSeconds(90)
+                       mMinuterie = New System.Windows.Forms.Timer With {.Interval = 100}
+                       mMinuterie.Start()
+                       Try
+                           pTravail()
+                       Finally
+                           mMinuterie.Stop()
+                           mMinuterie.Dispose()
+                       End Try
+                   End Sub)
+        Assert.True(mEchec Is Nothing, mEchec)
+        Assert.True(mEtapes.Count = 0, mEtapes.Count & " étape(s) non atteinte(s) ; messages : " & String.Join(" / ", Messages))
+    End Sub
+
+    Private Sub mMinuterie_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mMinuterie.Tick
+        Dim lOuvertes As List(Of Form) = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not mVues.Contains(f)).ToList()
+        If Date.Now > mLimite Then
+            mMinuterie.Stop()
+            mEchec = "Délai dépassé ; fenêtres : " & String.Join(", ", lOuvertes.Select(Function(f) If(f.GetType().Name = "MessageBoxForm", Texte(f), f.Name)))
+            For Each f As Form In lOuvertes
+                f.DialogResult = DialogResult.Cancel
+                f.Close()
+            Next
+            Return
+        End If
+        If mEtapes.Count = 0 Then Return
+        Dim lForme As Form = lOuvertes.LastOrDefault(mEtapes.Peek().Key)
+        If lForme Is Nothing Then Return
+        Dim lAction As Action(Of Form) = mEtapes.Dequeue().Value
+        mVues.Add(lForme)
+        lForme.BeginInvoke(Sub() lAction(lForme))
+    End Sub
+
+End Class
