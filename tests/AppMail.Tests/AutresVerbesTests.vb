@@ -37,7 +37,7 @@ Public Class AutresVerbesTests
         Call New Pilote().Lancer("IMPORT|")
 
         Dim lImport As String = Path.Combine(Fichiers, "ZONE_IMPORT", "Client", "Import")
-        Assert.Equal({"actes.xml", "export clients é.csv"}, Directory.GetFiles(lImport).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
+        Assert.Equal({"actes.xml", "export clients é.csv"}, Directory.GetFiles(lImport).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n, StringComparer.Ordinal))
         Assert.Equal("nom;prenom", File.ReadAllText(Path.Combine(lImport, "export clients é.csv")))
     End Sub
 
@@ -50,12 +50,12 @@ Public Class AutresVerbesTests
         File.WriteAllText(lDrapeau, "1")
         Try
             Call New Pilote().Lancer("RECEPTION|JDUPONT")
-            Call New Pilote().Lancer("ENVOI|a@notaires.fr|" & Local & "Fichiers\absent.pdf")
+            Call New Pilote().Lancer("ENVOI|a@notaires.fr|/tmp/absent.pdf")
         Finally
             File.Delete(lDrapeau)
         End Try
 
-        Assert.Equal({"SynchroMail" & vbTab & "SAUVEGARDEENVOI|M1|502", "SynchroMail" & vbTab & "RECEPTION|JDUPONT", "SynchroMail" & vbTab & "ENVOI|a@notaires.fr|" & Local & "Fichiers\absent.pdf"}, Lances(3))
+        Assert.Equal({"SynchroMail" & vbTab & "SAUVEGARDEENVOI|M1|502", "SynchroMail" & vbTab & "RECEPTION|JDUPONT", "SynchroMail" & vbTab & "ENVOI|a@notaires.fr|/tmp/absent.pdf"}, Lances(3))
         Assert.Empty(Envoyes())
     End Sub
 

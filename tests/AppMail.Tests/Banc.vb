@@ -17,6 +17,7 @@ Friend Module Banc
     Public ReadOnly Servlets As String = Path.Combine(Run, "server", "servlet")
     Public ReadOnly Journal As String = Path.Combine(Run, "programmes.log")
     Public Const Local As String = "C:\Pelvimex\Authentic\"
+    Public ReadOnly Latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
 
     ''' <summary>Repart d'une boîte vide, d'un serveur sans fichiers ni enregistrements, avec son annuaire.</summary>
     Public Sub Vider()
@@ -78,7 +79,7 @@ Friend Module Banc
                 Dim lPj As New Dictionary(Of String, String)
                 If Directory.Exists(Path.Combine(lDossier, "pj")) Then
                     For Each f As String In Directory.GetFiles(Path.Combine(lDossier, "pj"))
-                        lPj(Path.GetFileName(f)) = File.ReadAllText(f, Text.Encoding.GetEncoding(28591))
+                        lPj(Path.GetFileName(f)) = File.ReadAllText(f, Latin1)
                     Next
                 End If
                 lListe.Add(New KeyValuePair(Of String, Dictionary(Of String, String))(Lire(Path.GetFileName(lDossier)).To, lPj))
@@ -200,12 +201,7 @@ Friend Class Pilote
     Private Sub mMinuterie_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles mMinuterie.Tick
         Dim lOuvertes As List(Of Form) = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not mVues.Contains(f)).ToList()
         If Date.Now > mLimite Then
-            mMinuterie.Stop()
-            mEchec = "Délai dépassé ; fenêtres : " & String.Join(", ", lOuvertes.Select(Function(f) If(f.GetType().Name = "MessageBoxForm", Texte(f), f.Name)))
-            For Each f As Form In lOuvertes
-                f.DialogResult = DialogResult.Cancel
-                f.Close()
-            Next
+            Abandonner("Délai dépassé ; fenêtres : " & String.Join(", ", lOuvertes.Select(Function(f) If(f.GetType().Name = "MessageBoxForm", Texte(f), f.Name))))
             Return
         End If
         If mEtapes.Count = 0 Then Return
@@ -213,7 +209,23 @@ Friend Class Pilote
         If lForme Is Nothing Then Return
         Dim lAction As Action(Of Form) = mEtapes.Dequeue().Value
         mVues.Add(lForme)
-        lForme.BeginInvoke(Sub() lAction(lForme))
+        lForme.BeginInvoke(Sub()
+                               Try
+                                   lAction(lForme)
+                               Catch ex As Exception
+                                   Abandonner(ex.ToString())
+                               End Try
+                           End Sub)
+    End Sub
+
+    ''' <summary>Garde la cause et ferme toutes les fenêtres, pour que AppMail rende la main.</summary>
+    Private Sub Abandonner(ByVal pCause As String)
+        mMinuterie.Stop()
+        If mEchec Is Nothing Then mEchec = pCause
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Visible).Reverse().ToList()
+            f.DialogResult = DialogResult.Cancel
+            f.Close()
+        Next
     End Sub
 
 End Class

@@ -5,7 +5,7 @@ Public Class EnvoiTests
 
     Public Sub New()
         Vider()
-        File.WriteAllText(Local & "Fichiers\devis.txt", "Devis n°12")
+        File.WriteAllText(Local & "Fichiers\devis.txt", "Devis n°12", Latin1)
         File.WriteAllText(Local & "Fichiers\plan.txt", "Plan cadastral")
     End Sub
 
@@ -24,8 +24,8 @@ Public Class EnvoiTests
 
     <Fact>
     Public Sub PdfEnvoiJointChaqueDocumentConvertiEnPdf()
-        File.WriteAllText(Local & "Fichiers\lettre.rtf", "{\rtf1\ansi Maître Martin\par Objet : vente}")
-        File.WriteAllText(Local & "Fichiers\releve.txt", "Relevé de compte")
+        File.WriteAllText(Local & "Fichiers\lettre.rtf", "{\rtf1\ansi Maître Martin\par Objet : vente}", Latin1)
+        File.WriteAllText(Local & "Fichiers\releve.txt", "Relevé de compte", Latin1)
 
         Call New Pilote().Lancer("PDFENVOI|compta@etude.fr|" & Local & "Fichiers\lettre.rtf|" & Local & "Fichiers\releve.txt")
 

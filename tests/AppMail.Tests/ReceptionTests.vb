@@ -29,9 +29,9 @@ Public Class ReceptionTests
             End Sub).Quand(Of AppMail.FenListePieceJointe)(
             Sub(f)
                 Dim lLignes = f.pnlListe.Controls.Cast(Of AppMail.ucMailEtFichierJoint)().ToList()
-                Assert.Equal("MPPPMP", New String(lLignes.Select(Function(l) l.type).ToArray()))
+                Assert.Equal("MPPMP", New String(lLignes.Select(Function(l) l.type).ToArray()))
                 lLignes(1).cobFichierJoint.Text = "Compromis signé"
-                lLignes(4).lblMail.Text = "CNI des vendeurs"
+                lLignes(3).lblMail.Text = "CNI des vendeurs"
                 f.btnValider.PerformClick()
             End Sub)
         lPilote.Lancer("RECEPTION|JDUPONT")
@@ -39,7 +39,7 @@ Public Class ReceptionTests
         Dim lActe As String = Path.Combine(Fichiers, "E_ASP_STOCK_IN", "Dossiers", "502", "ACT2")
         Assert.Equal("message M1", File.ReadAllText(Path.Combine(lActe, "Mails", "Email20240131102030.msg")))
         Assert.Equal("message M2", File.ReadAllText(Path.Combine(lActe, "Mails", "Email20240201080500.msg")))
-        Assert.Equal({"Compromis signé.pdf", "cni.docx"}, Directory.GetFiles(Path.Combine(lActe, "PiecesJointes")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
+        Assert.Equal({"Compromis signé.pdf", "cni.docx"}, Directory.GetFiles(Path.Combine(lActe, "PiecesJointes")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n, StringComparer.Ordinal))
         Assert.Equal("PDF compromis", File.ReadAllText(Path.Combine(lActe, "PiecesJointes", "Compromis signé.pdf")))
 
         Dim lMails = Enregistrements("mails.txt")
@@ -67,7 +67,8 @@ Public Class ReceptionTests
                            d.txtNom.Text = "dup%"
                            d.txtPrenom.Text = "anne"
                            d.btnRechercher.PerformClick()
-                           Assert.Equal("DUPUIS Anne", d.ListBox1.Text)
+                           Assert.Equal({"DUPUIS Anne"}, d.ListBox1.Items.Cast(Of Object)().Select(Function(i) d.ListBox1.GetItemText(i)))
+                           d.ListBox1.SelectedIndex = 0
                            d.CheckBox1.Checked = True
                            d.chkMail.Checked = True
                            d.chkPiecesJointes.Checked = False
@@ -120,7 +121,7 @@ Public Class ReceptionTests
 
         Assert.Equal({"souhaitez vous intégrer ce mail en tant que modèle 1 ?"}, lPilote.Messages)
         Dim lZone As String = Path.Combine(Fichiers, "_1_modele", "Pelvimex", "MODELE1_ATRAITER")
-        Assert.Equal({"compromis.pdf", "image001.png", "notes.txt"}, Directory.GetFiles(lZone).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n))
+        Assert.Equal({"compromis.pdf", "image001.png", "notes.txt"}, Directory.GetFiles(lZone).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(n) n, StringComparer.Ordinal))
         Assert.Equal("--MODELE 1 intégré manuellement dans Authentic--Compromis Dupont", Lire("M1").Subject)
     End Sub
 

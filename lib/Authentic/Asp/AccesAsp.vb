@@ -70,9 +70,15 @@ Namespace Asp
             End Try
         End Function
 
-        ''' <summary>Requête vers une adresse du serveur, relative à sa racine ("/servlet/...").</summary>
+        ''' <summary>
+        ''' Requête vers une adresse du serveur, relative à sa racine ("/servlet/..."). Chaque
+        ''' requête a son propre groupe de connexions : une réponse que l'appelant lit sans la
+        ''' fermer (Mono ne rend la connexion qu'à la fermeture) ne bloque pas les suivantes.
+        ''' </summary>
         Public Function CreateWebRequest(ByVal pRelatif As String) As HttpWebRequest
-            Return DirectCast(WebRequest.Create(BaseServerUrl & pRelatif), HttpWebRequest)
+            Dim lRequete As HttpWebRequest = DirectCast(WebRequest.Create(BaseServerUrl & pRelatif), HttpWebRequest)
+            lRequete.ConnectionGroupName = Guid.NewGuid().ToString()
+            Return lRequete
         End Function
 
         Private Sub Trace(ByVal pTexte As String)
