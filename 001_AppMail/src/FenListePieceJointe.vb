@@ -10,7 +10,6 @@ Public Class FenListePieceJointe
     Public gSortieSSRienFaire As Boolean = True
 
     Private mFich() As infoFichierJoint
-    Private mChoix As Integer
     Private mLignes As New List(Of ucMailEtFichierJoint)
 
     Friend WithEvents pnlListe As New System.Windows.Forms.FlowLayoutPanel With {
@@ -20,8 +19,8 @@ Public Class FenListePieceJointe
     Friend WithEvents btnAnnuler As New System.Windows.Forms.Button With {.Text = "Annuler", .Location = New Point(503, 318), .Size = New Size(95, 26)}
 
     Public Sub New(ByVal fich() As infoFichierJoint, ByVal iChoix As Integer)
+        ' fich ne tient que ce que le choix iChoix intègre : la liste le montre tel quel.
         mFich = fich
-        mChoix = iChoix
         Me.Text = "Éléments à intégrer dans AUTHENTIC"
         Me.ClientSize = New Size(606, 352)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
