@@ -68,6 +68,8 @@ namespace Server
                 ThreadPool.QueueUserWorkItem(_ =>
                 {
                     string path = context.Request.Url.AbsolutePath;
+                    // One request per connection: a client never reuses a connection the server is closing.
+                    context.Response.KeepAlive = false;
                     Service service = services.FirstOrDefault(s => path.StartsWith(s.Prefix, StringComparison.OrdinalIgnoreCase));
                     try
                     {

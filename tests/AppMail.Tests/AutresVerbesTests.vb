@@ -46,10 +46,12 @@ Public Class AutresVerbesTests
     Public Sub SynchroMailRecoitLaLigneDArguments()
         Mail("M1", "Compromis", "31/01/2024 10:20:30")
         Call New Pilote().Lancer("SAUVEGARDEENVOI|M1|502")
+        Lances(1)
         Dim lDrapeau As String = Path.Combine(Run, "server", "rest_mail", "nouvelleInterface.txt")
         File.WriteAllText(lDrapeau, "1")
         Try
             Call New Pilote().Lancer("RECEPTION|JDUPONT")
+            Lances(2)
             Call New Pilote().Lancer("ENVOI|a@notaires.fr|/tmp/absent.pdf")
         Finally
             File.Delete(lDrapeau)

@@ -48,7 +48,9 @@ namespace AuthenticRealIOWindowsForms.Tests
                 var manager = new OpenTrustManager();
                 IntPtr dn = IntPtr.Zero;
                 int notaire = -1;
-                Assert.Equal(0, manager.InitSignature(1, ref dn, 0, ref notaire));
+                int code = -1;
+                Assert.Empty(Lecteur.Dialogues(() => code = manager.InitSignature(1, ref dn, 0, ref notaire)));
+                Assert.Equal(0, code);
                 Assert.Equal(Lecteur.Dn, manager.UserDn);
                 Assert.Equal(E_EtatSessionSignature.InitialiseNotaire, manager.Etat);
                 Assert.Equal(1, notaire);
@@ -73,7 +75,9 @@ namespace AuthenticRealIOWindowsForms.Tests
         {
             using (new Lecteur())
             {
-                OpenTrustManager manager = Session(out int code);
+                OpenTrustManager manager = null;
+                int code = -1;
+                Assert.Empty(Lecteur.Dialogues(() => manager = Session(out code)));
                 Assert.Equal(0, code);
 
                 string flux = Fichier("flux.xml", "<?xml version=\"1.0\" encoding=\"UTF-8\"?>\r\n<Depot><Flux Id=\"sigFlux-Ori\"><Acte>Vente</Acte></Flux></Depot>");
@@ -159,7 +163,7 @@ namespace AuthenticRealIOWindowsForms.Tests
                 outil.Controls["tbFichier"].Text = depot;
                 outil.Controls["tbNoeud"].Text = "sigActe";
                 outil.Show();
-                ((Button)outil.Controls["btnSigner"]).PerformClick();
+                Assert.Empty(Lecteur.Dialogues(() => ((Button)outil.Controls["btnSigner"]).PerformClick()));
                 outil.Close();
                 XElement signature = Signature(XDocument.Load(Path.Combine(Dossier, "DEPOT_Signe.xml")), "sigActe-Ori", "sigActe");
                 Assert.Equal(Lecteur.Dn, Signataire(signature));
