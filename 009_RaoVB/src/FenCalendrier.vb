@@ -2,6 +2,19 @@ Partial Public Class FenCalendrier
 
     Private Shared log As Common.Logging.ILog = Common.Logging.LogManager.GetLogger(GetType(FenCalendrier))
 
+    ''' <summary>
+    ''' The date picked by a click or Enter, which also closes the window with DialogResult OK;
+    ''' DateSignValue is "" while none was picked.
+    ''' </summary>
+    Public gDateSignSelect As Date
+
+    Public ReadOnly Property DateSignValue() As String
+        Get
+            If gDateSignSelect = Date.MinValue Then Return ""
+            Return gDateSignSelect.ToString("dd/MM/yyyy")
+        End Get
+    End Property
+
     Public Sub New()
         InitializeComponent()
     End Sub
@@ -29,7 +42,8 @@ Partial Public Class FenCalendrier
 
     Private Sub MonthCalendar1_DateChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DateRangeEventArgs) Handles MonthCalendar1.DateSelected
         System.Threading.Thread.Sleep(200)
-        Me.Close()
+        gDateSignSelect = e.Start
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     ''' <summary>
@@ -37,7 +51,8 @@ Partial Public Class FenCalendrier
     ''' </summary>
     Private Sub MonthCalendar1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MonthCalendar1.KeyPress, tbDate.KeyPress
         If e.KeyChar = vbCr Or e.KeyChar = vbLf Then
-            Me.Close()
+            gDateSignSelect = MonthCalendar1.SelectionStart
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 

@@ -399,4 +399,47 @@ Public Class FenDateSign
         ffct.ShowDialog()
         tbDate5.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
     End Sub
+
+    ''' <summary>
+    ''' Checks each box and that the dates follow each other, then writes the DtRep file back and
+    ''' closes. Any refusal keeps the dialog open.
+    ''' </summary>
+    Private Sub BtOk_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim lDates As New List(Of Date)
+        For Each lTb As TextBox In New TextBox() {tbDate1, tbDate2, tbDate3, tbDate4, tbDate5}
+            If Not ControlerDateSaisie(lTb) Then
+                lTb.Focus()
+                lTb.SelectAll()
+                Exit Sub
+            End If
+            If lTb.Text <> "" Then lDates.Add(Date.ParseExact(lTb.Text, "dd/MM/yyyy", Nothing))
+        Next
+        For i As Integer = 1 To lDates.Count - 1
+            If lDates(i) < lDates(i - 1) Then
+                MsgRao.ShowOk("Chaque date de signature doit suivre la précédente.")
+                Exit Sub
+            End If
+        Next
+        EcrireDtRep(gDtRepName, gTabDtRep, gNbDtRep, gVicd, lDates)
+        Me.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Rewrites the DtRep file as Load reads it: its other lines (1 to pNbLignes), the VICD line,
+    ''' then one "&lt;DTESIGn.1&gt;dd/MM/yyyy&lt;/DTESIGn.1&gt;" line per date, n counting from 1. Without a
+    ''' DtRep variable in the document there is no file and nothing is written.
+    ''' </summary>
+    Public Shared Sub EcrireDtRep(ByVal pNomFichier As String, ByVal pLignes() As String, ByVal pNbLignes As Integer, ByVal pVicd As String, ByVal pDates As List(Of Date))
+        If String.IsNullOrEmpty(pNomFichier) Then Exit Sub
+        Dim lFile As Integer = FreeFile()
+        FileOpen(lFile, pNomFichier, OpenMode.Output, OpenAccess.Write, OpenShare.LockWrite)
+        For i As Integer = 1 To pNbLignes
+            PrintLine(lFile, pLignes(i))
+        Next
+        If pVicd <> "" Then PrintLine(lFile, pVicd)
+        For i As Integer = 0 To pDates.Count - 1
+            PrintLine(lFile, "<DTESIG" & (i + 1) & ".1>" & pDates(i).ToString("dd/MM/yyyy") & "</DTESIG" & (i + 1) & ".1>")
+        Next
+        FileClose(lFile)
+    End Sub
 End Class

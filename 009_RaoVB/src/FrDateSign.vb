@@ -205,7 +205,7 @@ Public Class FrDateSign
     Private Sub BtAjoute_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtAjoute.Click
 
         Dim MyStr As String
-        Dim MyCal As New FrCalendar
+        Dim MyCal As New FenCalendrier
         Dim MyTabStr() As String
         Dim MyTabInt() As Integer
         Dim MyIndex As Integer
@@ -247,7 +247,7 @@ Public Class FrDateSign
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim MyStr As String
-        Dim MyCal As New FrCalendar
+        Dim MyCal As New FenCalendrier
         Dim MyTabStr() As String
         Dim MyTabInt() As Integer
         Dim MyIndex As Integer
@@ -296,7 +296,7 @@ Public Class FrDateSign
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim MyStr As String
-        Dim MyCal As New FrCalendar
+        Dim MyCal As New FenCalendrier
 
         If gNbDtRepDate < 5 Then
 
@@ -321,7 +321,7 @@ Public Class FrDateSign
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim MyStr As String
-        Dim MyCal As New FrCalendar
+        Dim MyCal As New FenCalendrier
 
         If gNbDtRepDate < 5 Then
 
@@ -347,7 +347,7 @@ Public Class FrDateSign
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
         Dim MyStr As String
-        Dim MyCal As New FrCalendar
+        Dim MyCal As New FenCalendrier
 
         If gNbDtRepDate < 5 Then
 
@@ -504,6 +504,34 @@ Public Class FrDateSign
         Catch ex As Exception
 
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes each row whose day is filled as a date, in row order, checks it and that the dates follow
+    ''' each other, then writes the DtRep file back and closes.
+    ''' </summary>
+    Private Sub BtOk_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim lDates As New List(Of Date)
+        Dim lJours() As TextBox = {TbJour1, TbJour2, TbJour3, TbJour4, TbJour5}
+        Dim lMois() As TextBox = {TbMois1, TbMois2, TbMois3, TbMois4, TbMois5}
+        Dim lAnnees() As TextBox = {TbAnnee1, TbAnnee2, TbAnnee3, TbAnnee4, TbAnnee5}
+        Dim lDate As Date
+        For i As Integer = 0 To 4
+            If lJours(i).Text <> "" Then
+                If Not Date.TryParseExact(lJours(i).Text & "/" & lMois(i).Text & "/" & lAnnees(i).Text, "dd/MM/yyyy", Nothing, Globalization.DateTimeStyles.None, lDate) Then
+                    lJours(i).Focus()
+                    lJours(i).SelectAll()
+                    Exit Sub
+                End If
+                If lDates.Count > 0 AndAlso lDate < lDates(lDates.Count - 1) Then
+                    MsgRao.ShowOk("Chaque date de signature doit suivre la précédente.")
+                    Exit Sub
+                End If
+                lDates.Add(lDate)
+            End If
+        Next
+        FenDateSign.EcrireDtRep(gDtRepName, gTabDtRep, gNbDtRep, gVicd, lDates)
+        Me.Close()
     End Sub
 
 End Class

@@ -19,8 +19,8 @@ Partial Module ModActe
         ' Run fails if no GetHwnd macro is available in Word.
         lHWND = gMonWord.Run("GetHwnd")
 
-        SetForegroundWindow(lHWND)
-        BringWindowToTop(lHWND)
+        ClassWin32Api.SetForegroundWindow(lHWND)
+        ClassWin32Api.BringWindowToTop(lHWND)
 
         gMonWord.Visible = True
         gMonWord.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateNormal
@@ -73,8 +73,8 @@ Partial Module ModActe
 
         Dim lHWND As Int64
         lHWND = gMonWord.Run("GetHwnd")
-        SetForegroundWindow(lHWND)
-        BringWindowToTop(lHWND)
+        ClassWin32Api.SetForegroundWindow(lHWND)
+        ClassWin32Api.BringWindowToTop(lHWND)
 
         gMonWord.Visible = True
         gMonWord.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateNormal

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Xml.Serialization
 Imports Microsoft.Office.Interop.Word
-Imports RaoVB.fv
+Imports fv = RaoVB
 Imports RaoVB.fv.F_teleenvoi
 
 Imports RaoVB.Mention_Publication_Type

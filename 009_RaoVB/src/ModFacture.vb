@@ -159,7 +159,7 @@ Module ModFacture
             Dim lPublication_Logique As Facture_Dematerialisee_2009Type
             ' Removes the v201 prefixes and makes their namespace the default one. Any(0) must
             ' exist, or the catch returns "".
-            lPublication_Logique = ModXml.DeSerializeStrUtf8(vFlux2009.Any(0).OuterXml.Replace("v201:", "").Replace("xmlns:v201=", "xmlns="), GetType(Mention_Publication_2009Type))
+            lPublication_Logique = ModXml.DeSerializeStrUtf8(vFlux2009.Any(0).OuterXml.Replace("v201:", "").Replace("xmlns:v201=", "xmlns="), GetType(Facture_Dematerialisee_2009Type))
             '
 
             lStrFa = ""

@@ -110,6 +110,7 @@ Module ModHiddenWin
 
     End Sub
 
+    Private Const SRCCOPY As Integer = &HCC0020
     Private Declare Function StretchBlt Lib "GDI32" (ByVal hDestDC As IntPtr, ByVal X As Integer, ByVal Y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As IntPtr, ByVal SrcX As Integer, ByVal SrcY As Integer, ByVal SrcWidth As Integer, ByVal SrcHeight As Integer, ByVal Rop As Integer) As Integer
 
     Private Declare Function GetDesktopWindow Lib "user32" () As IntPtr
