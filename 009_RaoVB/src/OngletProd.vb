@@ -242,6 +242,14 @@ Public Class OngletProd
         gwNewRao.AfficherProdMenuRi()
     End Sub
 
+    ''' <summary>
+    ''' Adds the document being generated to the list, marked as in generation until FinGenererProduit.
+    ''' </summary>
+    Public Sub DebutGenererProduit(pDoc As Microsoft.Office.Interop.Word.Document, pNomDoc As String, pDesignation As String)
+        cProduitEnCoursGeneration = laraoprod.AjouterProduit(pDoc, pNomDoc, pDesignation)
+        cProduitEnCoursGeneration.Generation = True
+    End Sub
+
     Public Sub FinGenererProduit()
         ' When no generation is running, this does nothing.
         If cProduitEnCoursGeneration IsNot Nothing Then
