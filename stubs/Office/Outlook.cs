@@ -5,7 +5,12 @@
 //                              dd/MM/yyyy HH:mm:ss, FlagIcon, FlagStatus), a blank line, the body
 //   <Box>/<EntryID>/pj/*       its attachments
 //   selection.txt              the EntryIDs selected in the explorer, one a line
-// Boxes: Inbox (received), Sent (what Send writes), Deleted (where Delete moves a mail).
+//   displayed.txt              what Display showed, one a line: the folder or the item's folder
+//   <Box>/<EntryID>/appointment.txt, task.txt   an appointment, a task: "Key: value" lines (a user
+//                              property as "User.Name: value"), a blank line, the body
+//   <Mailbox>/<Box>/...        the default folders of another mailbox shared with this one
+// Boxes: Inbox (received), Outbox, Calendar, Tasks, Sent (what Send writes), Deleted (where Delete
+// moves a mail), Drafts (what Save writes). Display writes the item shown into its folder.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -20,6 +25,7 @@ namespace Microsoft.Office.Interop.Outlook
     public enum OlItemType { olMailItem = 0 }
     public enum OlFlagIcon { olNoFlagIcon = 0, olPurpleFlagIcon = 1, olOrangeFlagIcon = 2, olGreenFlagIcon = 3, olYellowFlagIcon = 4, olBlueFlagIcon = 5, olRedFlagIcon = 6 }
     public enum OlFlagStatus { olNoFlag = 0, olFlagComplete = 1, olFlagMarked = 2 }
+    public enum OlDefaultFolders { olFolderOutbox = 4, olFolderInbox = 6, olFolderCalendar = 9, olFolderTasks = 13 }
 
     [ProgId("Outlook.Application")]
     public class Application
@@ -33,6 +39,13 @@ namespace Microsoft.Office.Interop.Outlook
         public NameSpace GetNamespace(string Type) { return Session; }
         public Explorer ActiveExplorer() { return new Explorer(); }
         public object CreateItem(OlItemType ItemType) { return new MailItem(); }
+
+        /// <summary>Notes in displayed.txt the folder or item that Outlook shows.</summary>
+        internal static void Afficher(string dossier)
+        {
+            Directory.CreateDirectory(Racine);
+            File.AppendAllText(Path.Combine(Racine, "displayed.txt"), Path.GetFullPath(dossier).Substring(Path.GetFullPath(Racine).Length + 1) + "\n");
+        }
     }
 
     public class NameSpace
@@ -45,6 +58,149 @@ namespace Microsoft.Office.Interop.Outlook
                         return new MailItem(Path.Combine(boite, EntryIDItem));
             throw new COMException("The operation failed. An object could not be found.", unchecked((int)0x8004010F));
         }
+
+        public Recipient CreateRecipient(string RecipientName) { return new Recipient(RecipientName); }
+        public MAPIFolder GetDefaultFolder(OlDefaultFolders FolderType) { return new MAPIFolder(Application.Racine, FolderType); }
+
+        /// <summary>A default folder of the recipient's mailbox, the folder outlook/&lt;recipient name&gt;.</summary>
+        public MAPIFolder GetSharedDefaultFolder(Recipient Recipient, OlDefaultFolders FolderType)
+        {
+            string boite = Path.Combine(Application.Racine, Recipient.Name.Trim());
+            if (Recipient.Name.Trim() == "" || !Directory.Exists(boite))
+                throw new COMException("The operation failed. An object could not be found.", unchecked((int)0x8004010F));
+            return new MAPIFolder(boite, FolderType);
+        }
+    }
+
+    public class Recipient
+    {
+        internal Recipient(string name) { Name = name ?? ""; }
+        public string Name { get; }
+    }
+
+    public class MAPIFolder
+    {
+        readonly string dossier;
+        readonly OlDefaultFolders type;
+        internal MAPIFolder(string boite, OlDefaultFolders type)
+        {
+            dossier = Path.Combine(boite, type.ToString().Substring("olFolder".Length));
+            this.type = type;
+        }
+
+        public string Name { get { return Path.GetFileName(dossier); } }
+        public Items Items { get { return new Items(dossier, type); } }
+        public void Display() { Application.Afficher(dossier); }
+    }
+
+    /// <summary>The items of a folder, in the order of their EntryIDs.</summary>
+    public class Items : IEnumerable
+    {
+        readonly string dossier;
+        readonly OlDefaultFolders type;
+        internal Items(string dossier, OlDefaultFolders type) { this.dossier = dossier; this.type = type; }
+
+        List<object> Liste()
+        {
+            var liste = new List<object>();
+            if (Directory.Exists(dossier))
+                foreach (string d in Directory.GetDirectories(dossier).OrderBy(d => d, StringComparer.Ordinal))
+                    if (File.Exists(Path.Combine(d, "mail.txt"))) liste.Add(new MailItem(d));
+                    else if (File.Exists(Path.Combine(d, AppointmentItem.Fichier))) liste.Add(new AppointmentItem(dossier, d));
+                    else if (File.Exists(Path.Combine(d, TaskItem.Fichier))) liste.Add(new TaskItem(dossier, d));
+            return liste;
+        }
+
+        public int Count { get { return Liste().Count; } }
+        public object Item(object Index) { return Liste()[Convert.ToInt32(Index) - 1]; }
+        public IEnumerator GetEnumerator() { return Liste().GetEnumerator(); }
+
+        /// <summary>A new item of the folder's kind, written into the folder when it is displayed.</summary>
+        public object Add(object Type = null)
+        {
+            switch (type)
+            {
+                case OlDefaultFolders.olFolderCalendar: return new AppointmentItem(dossier, null);
+                case OlDefaultFolders.olFolderTasks: return new TaskItem(dossier, null);
+                default: return new MailItem { Boite = dossier };
+            }
+        }
+    }
+
+    /// <summary>An appointment or a task: its "Key: value" lines and its body, in its folder.</summary>
+    public abstract class Element
+    {
+        readonly string boite, fichier;
+        string dossier;
+        internal readonly List<string[]> Champs = new List<string[]>();
+        string corps = "";
+
+        internal Element(string boite, string dossier, string fichier)
+        {
+            this.boite = boite;
+            this.dossier = dossier;
+            this.fichier = fichier;
+            if (dossier == null) return;
+            string[] lignes = File.ReadAllLines(Path.Combine(dossier, fichier), Encoding.UTF8);
+            int i = 0;
+            for (; i < lignes.Length && lignes[i] != ""; i++)
+            {
+                int p = lignes[i].IndexOf(':');
+                if (p > 0) Champs.Add(new[] { lignes[i].Substring(0, p).Trim(), lignes[i].Substring(p + 1).Trim() });
+            }
+            corps = string.Join("\n", lignes.Skip(i + 1));
+        }
+
+        public string EntryID { get { return dossier == null ? "" : Path.GetFileName(dossier); } }
+        public UserProperties UserProperties { get { return new UserProperties(this); } }
+
+        /// <summary>Shows the item: it is written into its folder as it stands and noted in displayed.txt.</summary>
+        public void Display()
+        {
+            if (dossier == null) dossier = Path.Combine(boite, Guid.NewGuid().ToString("N").ToUpperInvariant());
+            Directory.CreateDirectory(dossier);
+            File.WriteAllText(Path.Combine(dossier, fichier), string.Concat(Champs.Select(c => c[0] + ": " + c[1] + "\n")) + "\n" + corps, new UTF8Encoding(false));
+            Application.Afficher(dossier);
+        }
+    }
+
+    public class AppointmentItem : Element
+    {
+        internal const string Fichier = "appointment.txt";
+        internal AppointmentItem(string boite, string dossier) : base(boite, dossier, Fichier) { }
+    }
+
+    public class TaskItem : Element
+    {
+        internal const string Fichier = "task.txt";
+        internal TaskItem(string boite, string dossier) : base(boite, dossier, Fichier) { }
+    }
+
+    /// <summary>The item's own fields, the "User.Name" lines of its file.</summary>
+    public class UserProperties
+    {
+        readonly Element element;
+        internal UserProperties(Element element) { this.element = element; }
+
+        public int Count { get { return element.Champs.Count(c => c[0].StartsWith("User.")); } }
+
+        /// <summary>The field of that name, or Nothing when the item has none.</summary>
+        public UserProperty this[object Index]
+        {
+            get
+            {
+                string[] champ = element.Champs.FirstOrDefault(c => c[0] == "User." + Index);
+                return champ == null ? null : new UserProperty(champ);
+            }
+        }
+    }
+
+    public class UserProperty
+    {
+        readonly string[] champ;
+        internal UserProperty(string[] champ) { this.champ = champ; }
+        public string Name { get { return champ[0].Substring("User.".Length); } }
+        public object Value { get { return champ[1]; } set { champ[1] = Convert.ToString(value); } }
     }
 
     public class Explorer
@@ -73,6 +229,8 @@ namespace Microsoft.Office.Interop.Outlook
     {
         string dossier;
         readonly List<string> ajouts = new List<string>();
+        /// <summary>The folder a new mail goes into when it is saved.</summary>
+        internal string Boite = Path.Combine(Application.Racine, "Drafts");
 
         internal MailItem() { }
         internal MailItem(string dossier)
@@ -115,7 +273,7 @@ namespace Microsoft.Office.Interop.Outlook
         void Ecrire(string boite)
         {
             if (dossier == null)
-                dossier = Path.Combine(Application.Racine, boite, Guid.NewGuid().ToString("N").ToUpperInvariant());
+                dossier = Path.Combine(boite, Guid.NewGuid().ToString("N").ToUpperInvariant());
             Directory.CreateDirectory(dossier);
             var texte = new StringBuilder();
             texte.Append("Subject: " + Subject + "\n").Append("From: " + SenderName + "\n").Append("To: " + To + "\n")
@@ -130,14 +288,21 @@ namespace Microsoft.Office.Interop.Outlook
             ajouts.Clear();
         }
 
-        public void Save() { Ecrire("Drafts"); }
+        public void Save() { Ecrire(Boite); }
+
+        /// <summary>Shows the mail: it is written into its folder as it stands and noted in displayed.txt.</summary>
+        public void Display()
+        {
+            Ecrire(Boite);
+            Application.Afficher(dossier);
+        }
 
         public void Send()
         {
             if (string.IsNullOrWhiteSpace(To)) throw new COMException("Outlook does not recognize one or more names.");
             if (dossier != null) throw new COMException("The item has been moved or deleted.");
             ReceivedTime = DateTime.Now;
-            Ecrire("Sent");
+            Ecrire(Path.Combine(Application.Racine, "Sent"));
         }
 
         public void Delete()
