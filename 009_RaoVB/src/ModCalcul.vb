@@ -2076,4 +2076,46 @@ Module ModCalcul
         Return 0
     End Function
 
+    ''' <summary>
+    ''' CONVGEOMETRE: the surveyor's parcels (Geometre.txt in the deed's sub-folder, one parcel a
+    ''' line "property;section;number;place;area", property being its occurrence among the deed's
+    ''' properties of class 1) become those properties' cadastre rows in the properties' file
+    ''' (Fparam.txt type 15), in place of the rows they had: 1B_41_r.n the section and number,
+    ''' 1B_42_r.n the place, 1B_44_r.n the area, r counting the property's parcels from 1. The file
+    ''' is sent back. 0 once done, 1 when the surveyor's file is missing or holds no parcel.
+    ''' </summary>
+    Public Function ConvGeometre() As Integer
+        Dim lImmeubles As String = ""
+        Const cGeometre As String = "C:\Pelvimex\Authentic\Fichiers\Geometre.txt"
+
+        LitParam(gpxGlo, 1)
+        ImmeubleRecupFtp()
+        VBGetNameLocal(lImmeubles, gpxGlo, A0PT_IMMEUBLE)
+        KillSecure(cGeometre)
+        SDosFileRecupFtp("Geometre.txt")
+
+        Dim lFiche As String = ModFile.GetFic(lImmeubles)
+        Dim lRangs As New Dictionary(Of String, Integer)
+        For Each lLigne As String In ModFile.GetFic(cGeometre).Replace(vbCr, "").Split(CChar(vbLf))
+            Dim lChamps() As String = lLigne.Split(";"c)
+            If lChamps.Length < 5 OrElse lChamps(0).Trim() = "" Then Continue For
+            Dim n As String = lChamps(0).Trim()
+            If Not lRangs.ContainsKey(n) Then
+                lRangs(n) = 0
+                lFiche = System.Text.RegularExpressions.Regex.Replace(lFiche, "<(1B_4[124]_\d+\." & n & ")>.*?</\1>(\r?\n)?", "", System.Text.RegularExpressions.RegexOptions.Singleline)
+            End If
+            lRangs(n) += 1
+            Dim lSuffixe As String = "_" & lRangs(n) & "." & n
+            lFiche &= "<1B_41" & lSuffixe & ">" & (lChamps(1).Trim() & " " & lChamps(2).Trim()).Trim() & "</1B_41" & lSuffixe & ">" & vbCrLf &
+                      "<1B_42" & lSuffixe & ">" & lChamps(3).Trim() & "</1B_42" & lSuffixe & ">" & vbCrLf &
+                      "<1B_44" & lSuffixe & ">" & lChamps(4).Trim() & "</1B_44" & lSuffixe & ">" & vbCrLf
+        Next
+        If lRangs.Count = 0 Then
+            MsgBoxTrace("Aucune parcelle du géomètre pour cet acte.")
+            Return 1
+        End If
+        ModFile.SetFic(lImmeubles, lFiche)
+        FileSendFtp("C:\Pelvimex\Authentic\Fichiers", A0PT_IMMEUBLE)
+        Return 0
+    End Function
 End Module

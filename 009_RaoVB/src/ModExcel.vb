@@ -133,4 +133,31 @@ Module ModExcel
 
     End Sub
 
+    ''' <summary>
+    ''' Stays with Excel until the workbook is closed: gMonExcel_WorkbookBeforeClose and
+    ''' gMonDocExcel_WorkbookBeforeClose hold the first close back and flag it (gWordEvt = 2). The
+    ''' workbook is then closed for good, Excel quits, and the file, when the user saved a change,
+    ''' goes back to pSiName in the DATA zone, unless it was opened read-only (gCmdArgs(1)).
+    ''' </summary>
+    Public Sub DoLoopExcel(ByVal pProcessId As IntPtr, ByVal pParentWnd As IntPtr, ByVal pSiName As String, ByVal pFoName As String)
+        Dim lEmpreinte As String = CrypterEnMD5(pFoName)
+
+        gWordEvt = 0
+        AddHandler gMonExcel.WorkbookBeforeClose, AddressOf gMonExcel_WorkbookBeforeClose
+        AddHandler gMonDocExcel.BeforeClose, AddressOf gMonDocExcel_WorkbookBeforeClose
+        Do
+            System.Windows.Forms.Application.DoEvents()
+            System.Threading.Thread.Sleep(200)
+        Loop Until gWordEvt = 2
+
+        gMonDocExcel.Close(False)
+        RemoveHandler gMonDocExcel.BeforeClose, AddressOf gMonDocExcel_WorkbookBeforeClose
+        RemoveHandler gMonExcel.WorkbookBeforeClose, AddressOf gMonExcel_WorkbookBeforeClose
+        gMonExcel.Quit()
+        gWordEvt = 0
+
+        If gCmdArgs(1) = "" AndAlso CrypterEnMD5(pFoName) <> lEmpreinte Then
+            ModAsp.gAsp.PutFile(pSiName, pFoName, Asp.ModAsp.E_ASP_ZONE.DATA, gIdAsp, False)
+        End If
+    End Sub
 End Module

@@ -883,4 +883,19 @@ Module ModPdf
         StrIndex = str
     End Function
 
+    ''' <summary>
+    ''' ENVOITELEPDF: the deed (Fparam.txt type 25) as a PDF through CreerPdf. Of its tagged text
+    ''' (ModXml.GetBlocActe) only the page marks stay, lines are cut at 80 characters, and AC_n.pdf
+    ''' is written beside the deed and sent to its sub-folder.
+    ''' </summary>
+    Public Sub ExportActePdf()
+        Dim lActe As String = GetFichierActe()
+        If lActe = "" Then Exit Sub
+
+        Dim lMarge As String = ""
+        Dim lTexte As String = System.Text.RegularExpressions.Regex.Replace(ModXml.GetBlocActe(lActe, lMarge, lMarge, lMarge, lMarge), "<\$(?!P\$>).*?\$>", "")
+        Dim lNom As String = Path.GetFileNameWithoutExtension(lActe) & ".pdf"
+        CreerPdf("C:\Pelvimex\Authentic\Fichiers\" & lNom, InsertCrAt70Car(lTexte))
+        SDosFileSendFtp(lNom)
+    End Sub
 End Module

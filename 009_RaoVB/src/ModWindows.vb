@@ -122,4 +122,24 @@ Module ModWindows
     Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Int32) As Int32
 
     Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Long
+    ''' <summary>
+    ''' FILTREDOC: when a window whose title holds pTitre is open (a RaoVB or its Word left
+    ''' blocked), asks what to do with the other RaoVB processes: Oui ends them at once, Non asks
+    ''' them to close their window (a forced close, not advised). 0 when no such window is open,
+    ''' 1 otherwise.
+    ''' </summary>
+    Public Function FiltreDoc(ByVal pTitre As String) As Integer
+        Dim lFenetres As ArrayList = Nothing
+        If pTitre = "" OrElse Not getWindowList(lFenetres) OrElse Not lFenetres.Cast(Of String)().Any(Function(t) t.Contains(pTitre)) Then Return 0
+
+        Dim lReponse As MsgBoxResult = MsgBox("Cliquer sur le bouton ""Oui"" pour tuer immédiatement le processus," & vbCrLf &
+                                              "ou sur le bouton ""Non"" pour tenter tout de même de forcer la fermeture (non conseillé).",
+                                              MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "RaoVB V1.0 est ouvert")
+        For Each lProcessus As Process In Process.GetProcessesByName("RaoVB")
+            If lProcessus.Id <> Process.GetCurrentProcess().Id Then
+                If lReponse = MsgBoxResult.Yes Then lProcessus.Kill() Else lProcessus.CloseMainWindow()
+            End If
+        Next
+        Return 1
+    End Function
 End Module

@@ -463,4 +463,35 @@ Partial Module ModXml
 
 #End Region
 
+    ''' <summary>
+    ''' Puts the paragraph in the renewal's section of that number: 1 nature, dates of effect and
+    ''' expiry, 2 initial inscription, 3 reminder, 4 changes, 5 person notified, 6 present owner,
+    ''' 7 property charged, 8 special provisions, 9 certifications.
+    ''' </summary>
+    Sub AffectPartieRenouvellement2009(ByVal pSection As Integer, ByRef pTexte As TexteRenouvellement2009, ByRef pPar As Paragraphe)
+        pPar.normalise = bool.oui
+        If pTexte.partienormalisee Is Nothing Then pTexte.partienormalisee = New PartieNormaliseeRenouvellement2009
+        With pTexte.partienormalisee
+            Select Case pSection
+                Case 1
+                    AffectSection(.naturedateeffetdateecheance, pPar)
+                Case 2
+                    AffectSection(.inscriptioninitiale, pPar)
+                Case 3
+                    AffectSection(.rappel, pPar)
+                Case 4
+                    AffectSection(.modifications, pPar)
+                Case 5
+                    AffectSection(.personnenotifiee, pPar)
+                Case 6
+                    AffectSection(.proprietairegreveactuel, pPar)
+                Case 7
+                    AffectSection(.immeublegreve, pPar)
+                Case 8
+                    AffectSection(.dispositionsparticulieresrenvois, pPar)
+                Case 9
+                    AffectSection(.certifications, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -427,4 +427,25 @@ Partial Module ModXml
 
 #End Region
 
+    ''' <summary>
+    ''' Puts the paragraph in the ATTR regularisation's section of that number: 1 rectifying
+    ''' attestation, 2 rejected formality, 3 rectifications, 4 certificate of conformity.
+    ''' </summary>
+    Sub AffectPartieRegularisationATTR2009(ByVal pSection As Integer, ByRef pTexte As Texte_Regularisation_ATTR_Type, ByRef pPar As Paragraphe)
+        pPar.normalise = bool.oui
+        If pTexte.partienormaliseeATTR Is Nothing Then pTexte.partienormaliseeATTR = New Partie_Normalisee_Regularisation_ATTR_Type
+        If pTexte.partienormaliseeATTR.partienormalisee Is Nothing Then pTexte.partienormaliseeATTR.partienormalisee = New Partie_Normalisee_Regularisation_ATTR_TypePartienormalisee
+        With pTexte.partienormaliseeATTR
+            Select Case pSection
+                Case 1
+                    AffectSection(.partienormalisee.attestationrectificative, pPar)
+                Case 2
+                    AffectSection(.partienormalisee.rejetformalite, pPar)
+                Case 3
+                    AffectSection(.partienormalisee.rectifications, pPar)
+                Case 4
+                    AffectSection(.certificatconformite, pPar)
+            End Select
+        End With
+    End Sub
 End Module

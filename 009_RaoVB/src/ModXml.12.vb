@@ -425,4 +425,28 @@ Partial Module ModXml
         Return TextePartieRegularisationBORR
     End Function
 
+    ''' <summary>
+    ''' Puts the paragraph in the BORR regularisation's section of that number: 1 rectifying
+    ''' schedule, 2 rejected formality, 3 rectifications, 4 certificate of conformity, 5 signature
+    ''' date.
+    ''' </summary>
+    Sub AffectPartieRegularisationBORR2009(ByVal pSection As Integer, ByRef pTexte As Texte_Regularisation_BORR_Type, ByRef pPar As Paragraphe)
+        pPar.normalise = bool.oui
+        If pTexte.partienormaliseeBORR Is Nothing Then pTexte.partienormaliseeBORR = New Partie_Normalisee_Regularisation_BORR_Type
+        If pTexte.partienormaliseeBORR.partienormalisee Is Nothing Then pTexte.partienormaliseeBORR.partienormalisee = New Partie_Normalisee_Regularisation_BORR_TypePartienormalisee
+        With pTexte.partienormaliseeBORR
+            Select Case pSection
+                Case 1
+                    AffectSection(.partienormalisee.bordereaurectificatif, pPar)
+                Case 2
+                    AffectSection(.partienormalisee.rejetformalite, pPar)
+                Case 3
+                    AffectSection(.partienormalisee.rectifications, pPar)
+                Case 4
+                    AffectSection(.certificatconformite, pPar)
+                Case 5
+                    AffectSection(.datesignature, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -617,4 +617,57 @@ Partial Module ModXml
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Puts the paragraph in the ACTR regularisation's section of that number. 1 to 3 are the
+    ''' regularising deed (1 the rectifying deed, where the text starts, 2 date and drafter,
+    ''' 3 rejected formality); 4 to 14 the normalised part of the deed regularised, in its order
+    ''' (date and drafter to closing mention); 15 its identity certificate, 16 its references at the
+    ''' end, 17 its certificate of conformity.
+    ''' </summary>
+    Sub AffectPartieRegularisationACTR2009(ByVal pSection As Integer, ByRef pTexte As Texte_Regularisation_ACTR_Type, ByRef pPar As Paragraphe)
+        pPar.normalise = bool.oui
+        If pTexte.texteacteregularisation Is Nothing Then pTexte.texteacteregularisation = New Texte_Regularisation_ACTR_TypeTexteacteregularisation
+        If pTexte.texteactearegulariser Is Nothing Then pTexte.texteactearegulariser = New Partie_Normalisee_Regularisation_ACTR_Type
+        With pTexte.texteactearegulariser
+            If .partienormalisee Is Nothing Then .partienormalisee = New Partie_Normalisee_Regularisation_ACTR_TypePartienormalisee
+            If .deuxiemepartie Is Nothing Then .deuxiemepartie = New Partie_Normalisee_Regularisation_ACTR_TypeDeuxiemepartie
+            Select Case pSection
+                Case 1
+                    AffectSection(pTexte.texteacteregularisation.acterectificatif, pPar)
+                Case 2
+                    AffectSection(pTexte.texteacteregularisation.dateredacteur, pPar)
+                Case 3
+                    AffectSection(pTexte.texteacteregularisation.rejetformalite, pPar)
+                Case 4
+                    AffectSection(.partienormalisee.dateredacteur, pPar)
+                Case 5
+                    AffectSection(.partienormalisee.etatcivilparties, pPar)
+                Case 6
+                    AffectSection(.partienormalisee.designationimmeuble, pPar)
+                Case 7
+                    AffectSection(.partienormalisee.effetrelatif, pPar)
+                Case 8
+                    AffectSection(.partienormalisee.autresoperationsapublier, pPar)
+                Case 9
+                    AffectSection(.partienormalisee.chargesconditions, pPar)
+                Case 10
+                    AffectSection(.partienormalisee.proprieteentreejouissance, pPar)
+                Case 11
+                    AffectSection(.partienormalisee.prixmodalitespaiement, pPar)
+                Case 12
+                    AffectSection(.partienormalisee.declfiscale, pPar)
+                Case 13
+                    AffectSection(.partienormalisee.projetliqdroits, pPar)
+                Case 14
+                    AffectSection(.partienormalisee.mentioncloture, pPar)
+                Case 15
+                    AffectSection(.deuxiemepartie.certificatidentiteparties, pPar)
+                Case 16
+                    AffectSection(.renvoisinfine, pPar)
+                Case 17
+                    AffectSection(.certificatconformite, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -1000,4 +1000,62 @@ Partial Module ModXml
 
 #End Region
 
+    ''' <summary>
+    ''' Puts the paragraph where the parameter file sends its clause. Part 1: the sections of the
+    ''' normalised part in their order, 1 date and drafter to 12 closing mention and 13 references
+    ''' at the end, section 6 being the paragraphs of the other operations to publish. Part 2, or
+    ''' section -1: the second part, section 2 the parties' identity certificate, 3 its closing
+    ''' paragraphs, any other its body. courpar counts the paragraphs placed.
+    ''' </summary>
+    Sub AffectPartie2009100pc(ByVal NumSection As clausesectionNumSectionTeleActe, ByVal NumPartie As clausesectionNumPartieTeleActe,
+                              ByRef TAActe As TexteActe2009, ByRef CurPara As Paragraphe, ByRef courpar As Integer, ByVal PartieCour As Integer)
+        courpar += 1
+        If NumPartie = clausesectionNumPartieTeleActe.Item2 OrElse NumSection = clausesectionNumSectionTeleActe.ItemMoins1 Then
+            CurPara.normalise = bool.non
+            If TAActe.deuxiemepartie Is Nothing Then TAActe.deuxiemepartie = New TexteActeDeuxiemepartie
+            With TAActe.deuxiemepartie
+                Select Case NumSection
+                    Case clausesectionNumSectionTeleActe.Item2
+                        AffectSection(.certificatidentiteparties, CurPara)
+                    Case clausesectionNumSectionTeleActe.Item3
+                        AffectSection(.par1, CurPara)
+                    Case Else
+                        AffectSection(.par, CurPara)
+                End Select
+            End With
+        Else
+            CurPara.normalise = bool.oui
+            With TAActe.partienormalisee
+                Select Case CInt(NumSection)
+                    Case 1
+                        AffectSection(.dateredacteur, CurPara)
+                    Case 2
+                        AffectSection(.qualificationjuridique, CurPara)
+                    Case 3
+                        AffectSection(.etatcivilparties, CurPara)
+                    Case 4
+                        AffectSection(.designationimmeuble, CurPara)
+                    Case 5
+                        AffectSection(.effetrelatif, CurPara)
+                    Case 6
+                        If .autresoperationsapublier Is Nothing Then .autresoperationsapublier = New Partie_normaliseeAutresoperationsapublier
+                        AffectSection(.autresoperationsapublier.par, CurPara)
+                    Case 7
+                        AffectSection(.chargesconditions, CurPara)
+                    Case 8
+                        AffectSection(.proprieteentreejouissance, CurPara)
+                    Case 9
+                        AffectSection(.prixmodalitespaiement, CurPara)
+                    Case 10
+                        AffectSection(.declfiscale, CurPara)
+                    Case 11
+                        AffectSection(.projetliqdroits, CurPara)
+                    Case 12
+                        AffectSection(.mentioncloture, CurPara)
+                    Case 13
+                        AffectSection(.renvoisinfine, CurPara)
+                End Select
+            End With
+        End If
+    End Sub
 End Module

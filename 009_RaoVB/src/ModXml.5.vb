@@ -521,4 +521,37 @@ Partial Module ModXml
 #End Region
 
 
+    ''' <summary>
+    ''' Puts the paragraph in the inscription's section of that number, in their order: 1 object,
+    ''' 2 elected domicile, 3 creditor's title, 4 creditor, 5 owner, 6 property charged, 7 effet
+    ''' relatif, 8 secured debt, 9 special provisions, 10 certifications.
+    ''' </summary>
+    Sub AffectPartieInscrip2009(ByVal pSection As Integer, ByRef pTexte As TexteInscription2009, ByRef pPar As Paragraphe, ByVal pPage As Integer)
+        pPar.normalise = bool.oui
+        If pTexte.partienormalisee Is Nothing Then pTexte.partienormalisee = New PartieNormaliseeInscription2009
+        With pTexte.partienormalisee
+            Select Case pSection
+                Case 1
+                    AffectSection(.objetinscription, pPar)
+                Case 2
+                    AffectSection(.domicileelu, pPar)
+                Case 3
+                    AffectSection(.titrecreancier, pPar)
+                Case 4
+                    AffectSection(.creancier, pPar)
+                Case 5
+                    AffectSection(.proprietairegreve, pPar)
+                Case 6
+                    AffectSection(.immeublegreve, pPar)
+                Case 7
+                    AffectSection(.effetrelatif, pPar)
+                Case 8
+                    AffectSection(.creancegarantie, pPar)
+                Case 9
+                    AffectSection(.dispositionsparticulieresrenvois, pPar)
+                Case 10
+                    AffectSection(.certifications, pPar)
+            End Select
+        End With
+    End Sub
 End Module

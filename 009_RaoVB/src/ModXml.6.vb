@@ -558,4 +558,24 @@ Partial Module ModXml
 
 #End Region
 
+    ''' <summary>
+    ''' Puts the paragraph in the radiation's section of that number: 1 date and drafter, 2 parties
+    ''' and powers, 3 preliminary indications, 4 release.
+    ''' </summary>
+    Sub AffectPartieRadia2009(ByVal pSection As Integer, ByRef pTexte As TexteRadiation2009, ByRef pPar As Paragraphe, ByVal pPage As Integer)
+        pPar.normalise = bool.oui
+        If pTexte.partienormalisee Is Nothing Then pTexte.partienormalisee = New PartieNormaliseeRadiation2009
+        With pTexte.partienormalisee
+            Select Case pSection
+                Case 1
+                    AffectSection(.dateredacteur, pPar)
+                Case 2
+                    AffectSection(.comparantchainepouvoirs, pPar)
+                Case 3
+                    AffectSection(.indicationsprealablesmainlevee, pPar)
+                Case 4
+                    AffectSection(.mainlevee, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -572,4 +572,25 @@ Partial Module ModXml
         End If
     End Function
 #End Region
+
+    ''' <summary>
+    ''' Puts the paragraph in the simplified radiation's section of that number: 1 date and
+    ''' drafter, 2 securities released, 3 certification, 4 publication.
+    ''' </summary>
+    Sub AffectPartieRadiaSimple2009(ByVal pSection As Integer, ByRef pTexte As TexteRadiationSimplifiee2009, ByRef pPar As Paragraphe, ByVal pPage As Integer)
+        pPar.normalise = bool.oui
+        If pTexte.partienormalisee Is Nothing Then pTexte.partienormalisee = New PartieNormaliseeRadiationSimplifiee2009
+        With pTexte.partienormalisee
+            Select Case pSection
+                Case 1
+                    AffectSection(.dateredacteur, pPar)
+                Case 2
+                    AffectSection(.suretesradiees, pPar)
+                Case 3
+                    AffectSection(.certification, pPar)
+                Case 4
+                    AffectSection(.publication, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -522,4 +522,34 @@ ByVal BlocRtf As String _
     End Function
 
 
+    ''' <summary>
+    ''' Puts the paragraph in the attestation's section of that number: 1 title, 2 date, place and
+    ''' legal qualification, 3 succession, 4 heirs' intervention, 5 properties, 6 land registry
+    ''' formalities, 7 identity certificate, 8 certifications, 9 tax declarations.
+    ''' </summary>
+    Sub AffectPartieAttestation2009(ByVal pSection As Integer, ByRef pTexte As Texte_Att_Deces_2009Type, ByRef pPar As Paragraphe, ByVal pPage As Integer)
+        pPar.normalise = bool.oui
+        With pTexte
+            Select Case pSection
+                Case 1
+                    AffectSection(.titre, pPar)
+                Case 2
+                    AffectSection(.datelieuredactionqualificationjuridique, pPar)
+                Case 3
+                    AffectSection(.succession, pPar)
+                Case 4
+                    AffectSection(.interventionayantsdroit, pPar)
+                Case 5
+                    AffectSection(.immeubles, pPar)
+                Case 6
+                    AffectSection(.formalitespublicitefonciere, pPar)
+                Case 7
+                    AffectSection(.certificationidentite, pPar)
+                Case 8
+                    AffectSection(.certifications, pPar)
+                Case 9
+                    AffectSection(.droitsdeclarationsfiscales, pPar)
+            End Select
+        End With
+    End Sub
 End Module

@@ -571,4 +571,28 @@ Partial Module ModXml
 
     End Function
 
+    ''' <summary>
+    ''' Puts the paragraph in the servitude's section of that number: 1 title, nature and parties,
+    ''' 2 servitude agreement, 3 tax declarations, 4 end of the deed, 5 identity certificate,
+    ''' 6 certificate of conformity.
+    ''' </summary>
+    Sub AffectPartieServitude2009(ByVal pSection As Integer, ByRef pTexte As Texte_Servitude_2009Type, ByRef pPar As Paragraphe)
+        pPar.normalise = bool.oui
+        With pTexte
+            Select Case pSection
+                Case 1
+                    AffectSection(.intitulenatureactecomparution, pPar)
+                Case 2
+                    AffectSection(.conventiondeservitude, pPar)
+                Case 3
+                    AffectSection(.droitsdeclarationsfiscales, pPar)
+                Case 4
+                    AffectSection(.finacte, pPar)
+                Case 5
+                    AffectSection(.certificatidentite, pPar)
+                Case 6
+                    AffectSection(.certificatconformite, pPar)
+            End Select
+        End With
+    End Sub
 End Module
