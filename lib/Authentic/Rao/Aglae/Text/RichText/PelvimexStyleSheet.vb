@@ -20,7 +20,7 @@ Namespace Authentic.Rao.Aglae.Text.RichText
         Public Shared ReadOnly Variable As Style = StyleSheet.AddStyle(NewCharacterStyle("Variable", Color.Blue))
 
         ''' <summary>Style de caractère d'une variable transmise au télé@cte.</summary>
-        Public Shared ReadOnly VariableTeleacte As Style = StyleSheet.AddStyle(NewCharacterStyle("Variable télé@cte", Color.Red))
+        Public Shared ReadOnly VariableTeleacte As Style = StyleSheet.AddStyle(NewCharacterStyle("Variable teleacte", Color.Red))
 
         Private Shared Function NewNormal() As Style
             Dim s As New Style("Normal", False)

@@ -139,10 +139,10 @@ Namespace Authentic.Rao.IO.Text.RichText
             _signetsEnAttente.Add(name)
         End Sub
 
-        ''' <summary>Le signet finit après le dernier paragraphe ajouté (il n'est pas écrit si rien n'a été ajouté depuis son début).</summary>
+        ''' <summary>Le signet finit avec le dernier paragraphe de texte ajouté (il n'est pas écrit si rien n'a été ajouté depuis son début).</summary>
         Public Sub EndBookmark(ByVal name As String)
             If _signetsEnAttente.Remove(name) Then Return
-            Dim p = TryCast(Section().Paragraphs.LastOrDefault(), TextParagraph)
+            Dim p = _rtf.Document.Sections.SelectMany(Function(s) s.Paragraphs).OfType(Of TextParagraph).LastOrDefault()
             If p Is Nothing Then p = NouveauParagraphe(New DocumentGroup.FormattingGroup(GroupeDe(Nothing)))
             p.Elements.Add(New DocumentGroup.BookmarkElement(name, False))
         End Sub

@@ -335,6 +335,7 @@ Namespace Authentic.Rao.IO.Text.RichText
             If _para.Elements.Count = 1 AndAlso DirectCast(_para.Elements(0), DocumentGroup.TextElement).Value = "" Then _para.Elements.Clear()
             _para.LeadingFormat.Style = StyleNumero(_etat.NumeroStyle)
             _para.LeadingFormat.ParagraphFormatting = _etat.Para.Copy()
+            _para.LeadingFormat.CharacterFormatting = _etat.Car.Copy()
             If _etat.DansTableau Then
                 _parasCellule.Add(_para)
             Else

@@ -73,7 +73,7 @@ Namespace Authentic.Rao.IO.Text.RichText
                 Dim props As String = ""
                 If _options.StyleSheetSaveOptions.SaveFormattingProperties Then
                     Dim f As New DocumentGroup.FormattingGroup(st)
-                    props = If(st.IsCharacterStyle, "", ParagraphProperties(f.ResolveParagraphFormatting())) & CharacterProperties(f.ResolveCharacterFormatting())
+                    props = If(st.IsCharacterStyle, "", ParagraphProperties(f.ResolveParagraphFormatting())) & CharacterProperties(f.ResolveCharacterFormatting(), Nothing)
                 End If
                 If st.BasedOn IsNot Nothing Then props &= "\sbasedon" & st.BasedOn.Number
                 If st.IsCharacterStyle Then
@@ -101,17 +101,19 @@ Namespace Authentic.Rao.IO.Text.RichText
             If inTable Then sb.Append("\intbl")
             If f.Style IsNot Nothing AndAlso Not f.Style.IsCharacterStyle Then sb.Append("\s" & StyleNumber(f.Style))
             sb.Append(ParagraphProperties(f.ResolveParagraphFormatting()))
-            sb.Append(CharacterProperties(f.ResolveCharacterFormatting()))
+            Dim marque = f.ResolveCharacterFormatting()
+            sb.Append(CharacterProperties(marque, Nothing))
             sb.Append(" ")
             For Each e In p.Elements
-                WriteElement(sb, e)
+                WriteElement(sb, e, marque)
             Next
         End Sub
 
-        Private Sub WriteElement(ByVal sb As StringBuilder, ByVal e As DocumentGroup.InlineElement)
+        ''' <summary>Un élément du paragraphe ; sa mise en forme est écrite par rapport à celle du paragraphe, <paramref name="marque"/>.</summary>
+        Private Sub WriteElement(ByVal sb As StringBuilder, ByVal e As DocumentGroup.InlineElement, ByVal marque As DocumentGroup.CharacterFormattingGroup)
             Dim t = TryCast(e, DocumentGroup.TextElement)
             If t IsNot Nothing Then
-                sb.Append("{\plain" & CharacterProperties(t.Format.ResolveCharacterFormatting()) & " " & Escape(t.Value) & "}")
+                sb.Append("{" & CharacterProperties(t.Format.ResolveCharacterFormatting(), marque) & " " & Escape(t.Value) & "}")
                 Return
             End If
             Dim b = TryCast(e, DocumentGroup.BookmarkElement)
@@ -121,7 +123,10 @@ Namespace Authentic.Rao.IO.Text.RichText
             End If
             Dim fe = DirectCast(e, DocumentGroup.FieldElement)
             If fe.IsStart Then
-                sb.Append("{\field{\*\fldinst {\plain" & CharacterProperties(fe.Format.ResolveCharacterFormatting()) & " " & Escape(fe.Instruction) & " }}{\fldrslt ")
+                ' L'instruction ne porte que son masquage : des lecteurs RTF ne reconnaissent pas un
+                ' HYPERLINK précédé d'autres mots de contrôle.
+                Dim masquee As Boolean = Not fe.Format.ResolveCharacterFormatting().Visible.GetValueOrDefault(True) AndAlso marque.Visible.GetValueOrDefault(True)
+                sb.Append("{\field{\*\fldinst {" & If(masquee, "\v ", "") & Escape(fe.Instruction) & " }}{\fldrslt ")
             Else
                 sb.Append("}}")
             End If
@@ -179,15 +184,28 @@ Namespace Authentic.Rao.IO.Text.RichText
             Return sb.ToString()
         End Function
 
-        Private Function CharacterProperties(ByVal c As DocumentGroup.CharacterFormattingGroup) As String
+        ''' <summary>
+        ''' Les mots de contrôle de la mise en forme <paramref name="c"/>. Avec <paramref name="base"/>,
+        ''' celle du paragraphe où le texte s'écrit, seuls les attributs qui en diffèrent sont écrits
+        ''' (\b0 pour ôter un gras du paragraphe...) : un groupe de texte n'a pas à commencer par \plain.
+        ''' </summary>
+        Private Function CharacterProperties(ByVal c As DocumentGroup.CharacterFormattingGroup, ByVal base As DocumentGroup.CharacterFormattingGroup) As String
             Dim sb As New StringBuilder()
             sb.Append("\f" & FontNumber(c.FontInfo))
             sb.Append("\fs" & CInt(Math.Round(If(c.Size, 12.0F) * 2)))
-            If c.Bold.GetValueOrDefault() Then sb.Append("\b")
-            If c.Italic.GetValueOrDefault() Then sb.Append("\i")
-            If c.Underline.GetValueOrDefault() Then sb.Append("\ul")
-            If c.Visible.HasValue AndAlso Not c.Visible.Value Then sb.Append("\v")
-            If c.Color.HasValue Then sb.Append("\cf" & ColorNumber(c.Color.Value))
+            Dim attribut = Sub(oui As Boolean, ouiBase As Boolean, mot As String, motNon As String)
+                               If oui AndAlso Not ouiBase Then sb.Append(mot)
+                               If Not oui AndAlso ouiBase Then sb.Append(motNon)
+                           End Sub
+            attribut(c.Bold.GetValueOrDefault(), If(base?.Bold, False), "\b", "\b0")
+            attribut(c.Italic.GetValueOrDefault(), If(base?.Italic, False), "\i", "\i0")
+            attribut(c.Underline.GetValueOrDefault(), If(base?.Underline, False), "\ul", "\ulnone")
+            attribut(Not c.Visible.GetValueOrDefault(True), Not If(base?.Visible, True), "\v", "\v0")
+            If c.Color.HasValue Then
+                sb.Append("\cf" & ColorNumber(c.Color.Value))
+            ElseIf base?.Color IsNot Nothing Then
+                sb.Append("\cf0")
+            End If
             Return sb.ToString()
         End Function
 
