@@ -8,9 +8,10 @@ Namespace Authentic.Rao.Data.Variables.Notariat
     ''' ":" + [numéro de l'entité] + type + "_" + numéro [+ "_" + lot] :
     ''' V acte (":V_6"), D dossier (":D_8"), S constante de l'étude (":S_12"), B immeuble
     ''' (":1B_41", ":1B_800"), H monsieur, F madame, M personne morale, HP partenaire de monsieur,
-    ''' FP partenaire de madame (":1H_6", ":2FP_6"), C intervenant (":1C_2"). Une variable de lot
-    ''' d'immeuble porte en plus le numéro du lot (":1B_608_3") ; sa forme indexée, la collection
-    ''' de tous les lots, porte "@" ou rien à la place (":1B_608_@", ":1B_608_").
+    ''' FP partenaire de madame (":1H_6", ":2FP_6"), C intervenant (":1C_2"). Les champs 600 à 699 d'un immeuble
+    ''' sont ceux de ses lots : la variable porte en plus le numéro du lot (":1B_608_3") ; sa forme
+    ''' indexée, la collection de tous les lots, porte "@" ou rien à la place (":1B_608_@",
+    ''' ":1B_608_"). Les autres champs suivis d'un numéro sont des lignes (parcelles ":1B_41_2").
     ''' Les autres variables n'ont pas de ":" : montants en chiffres "*C…" et en lettres "*L…"
     ''' ("*CV91" et "*LV91"), variables de calcul ("CALCUL…") et de fiscalité ("…FISC…").
     ''' </summary>
@@ -80,7 +81,8 @@ Namespace Authentic.Rao.Data.Variables.Notariat
 
         ''' <summary>True pour une variable de lot d'immeuble, sous sa forme d'un lot (":1B_608_3") ou indexée (":1B_608_@").</summary>
         Public Shared Function IsLotImmeuble(ByVal variable As Variable, Optional ByVal numero As Integer? = Nothing) As Boolean
-            Return IsImmeuble(variable, numero) AndAlso Analyse(variable).Groups("sep").Success
+            Dim m As Match = Analyse(variable)
+            Return IsImmeuble(variable, numero) AndAlso m.Groups("sep").Success AndAlso m.Groups("num").Value.Length = 3 AndAlso m.Groups("num").Value.StartsWith("6")
         End Function
 
         ''' <summary>True pour la forme indexée d'une variable de lot (":1B_608_@" ou ":1B_608_").</summary>
