@@ -29,6 +29,7 @@ Namespace Authentic.Rao.Bible
             Controls.Add(btEnregistrer)
             Controls.Add(lHaut)
             Size = New Size(760, 480)
+            Text = "Éditeur de clauses"
             AddHandler btRepertoire.Click, AddressOf ChoisirRepertoire
             AddHandler lbClauses.SelectedIndexChanged, Sub() AfficherClause()
             AddHandler btEnregistrer.Click, AddressOf Enregistrer
