@@ -110,6 +110,7 @@ I32 GetTabBien(XVBCTABVARIABLE *t, XVBCGlo *g, XVBC *r);                        
 I32 GetTabContact(XVBCTABVARIABLE *t, XVBCGlo *g, XVBC *r);                            /* _GetTabContact@12 */
 
 /* ---- shared inside the engine ---- */
+#pragma GCC visibility push(hidden)
 #define FICHIERS "C:\\Pelvimex\\Authentic\\Fichiers\\"
 enum { T_INDEXAUTRE = 6, T_CONTACT = 7, T_BIEN = 8, T_INTERV = 11 };
 
@@ -168,4 +169,5 @@ int blockByName(const char *nom);                     /* INDEXAnn or INDEXEn */
 int condHolds(const char *cond, int menu, int occ, int emptyValue);
 int answerOf(int menu, int occ);                      /* the answer number given, 0 if none (walk.c) */
 int answeredAnyOcc(int menu, int want);              /* answer want (0: any) given in some occurrence */
+#pragma GCC visibility pop
 #endif

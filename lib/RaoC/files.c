@@ -123,10 +123,10 @@ I32 VBCGetA0SecFiche(I32 lgMax, char *text, XVBCGlo *g, I32 num)
 static void arborName(int typeArbor, int numProd)
 {
     const char *nature = fparamTag("Nature"), *sous = fparamTag("SousNature");
-    if (typeArbor != 0) snprintf(gArborPath, sizeof gArborPath, FICHIERS "Produit\\PROD%d.txt", numProd);
+    if (typeArbor != 0) snprintf(gArborPath, sizeof gArborPath, FICHIERS "PROD%d.txt", numProd);
     else if (!nature || !*nature) *gArborPath = 0;
-    else if (sous && *sous) snprintf(gArborPath, sizeof gArborPath, FICHIERS "Arbor\\%s_%s.txt", nature, sous);
-    else snprintf(gArborPath, sizeof gArborPath, FICHIERS "Arbor\\%s.txt", nature);
+    else if (sous && *sous) snprintf(gArborPath, sizeof gArborPath, FICHIERS "%s_%s.txt", nature, sous);
+    else snprintf(gArborPath, sizeof gArborPath, FICHIERS "%s.txt", nature);
 }
 
 const char *arborPath(void)
