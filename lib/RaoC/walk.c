@@ -17,7 +17,7 @@ static int gSumNewSet;
 
 /* the pass: the step it stands on and the occurrence of its block, per block the next recorded
  * occurrence to replay and whether the drafter closed it, the menus asked or replayed in order */
-static int gPos = -1, gOcc, gWalkBlocks, gSkipBlock = -1, gIdxBlock = -1, gIdxOcc;
+static int gPos = -1, gOcc, gWalkBlocks, gIdxBlock = -1, gIdxOcc;
 static int *gReplay;
 static char *gClosed;
 typedef struct { int pos, occ, au; } Hist;
@@ -233,7 +233,6 @@ static void setPosition(XVBC *r, int p, int o)
     walkArrays();
     gPos = p;
     gOcc = o;
-    gSkipBlock = -1;
     for (int b = 0; b < gArbor.nblocks; b++) {
         Block *B = &gArbor.blocks[b];
         int n = occCount(B->code), k = occRank(B->code, o);
@@ -304,7 +303,6 @@ static int taskBlock(XVBC *r, int b)
 static I32 advance(XVBC *r)
 {
     walkArrays();
-    gSkipBlock = -1;
     int next = gPos + 1;
     if (gPos >= 0 && gPos < NST && ST[gPos].kind == K_IDXF) next = gArbor.blocks[ST[gPos].block].stepA;
     for (;;) {
@@ -326,7 +324,6 @@ static I32 advance(XVBC *r)
         }
         int t = taskBlock(r, s->block);
         if (t != SKIP) return r->VBCWhatToDo = t;
-        gSkipBlock = s->block;
         gOcc = 0;
         next = gArbor.blocks[s->block].stepF + 1;
     }
@@ -389,7 +386,7 @@ I32 ValidReponse(XVBC *r)
 {
     LOCKED;
     int m = curMenu(), k = r->VBCWhatToAff.VbLastRep;
-    if (m < 0) return -1;
+    if (m < 0 || !menuConcerned(m, gOcc)) return -1;
     Menu *M = &gArbor.menus[m];
     if (k < 0 || k >= M->nrep)
         for (int i = 0, row = r->VBCEvent.EvtRet; i < M->nrep; i++)
@@ -698,7 +695,7 @@ I32 ModifMenuCour(XVBC *r)
     return askAt(r, p, ST[p].block >= 0 ? r->VBCIndex.VbIdxNum : 0);
 }
 
-/* The pass goes on after the last answered menu. */
+/* The pass stands on the last answered menu (not an index); MenuSuivant goes on from there. */
 I32 SetMenuCourToLastMenu(XVBC *r)
 {
     LOCKED;
@@ -708,7 +705,7 @@ I32 SetMenuCourToLastMenu(XVBC *r)
     while (k >= 0 && rows[k].menu < 0) k--;
     setPosition(r, k >= 0 ? rows[k].pos : -1, k >= 0 ? rows[k].occ : 0);
     free(rows);
-    return advance(r);
+    return r->VBCWhatToDo = 0;
 }
 
 /* Drops the answers from (posMenu, numIdx) to the end: how many answers and occurrences went. */
@@ -928,7 +925,8 @@ I32 NewSupprDtIdx(XVBC *r)
     return 0;
 }
 
-/* The pass stands at the end of occurrence VbIdxNum of the block and goes on from there. */
+/* The pass stands at the end of occurrence VbIdxNum of the block; MenuSuivant goes on from there
+ * (the next occurrence, another one asked, or past the block). */
 I32 NewSetPosMenuINDEXFOfHistMenu(XVBC *r)
 {
     LOCKED;
@@ -936,23 +934,19 @@ I32 NewSetPosMenuINDEXFOfHistMenu(XVBC *r)
     int b = blockSel(r);
     if (b < 0) return -1;
     setPosition(r, gArbor.blocks[b].stepF, r->VBCIndex.VbIdxNum);
-    return advance(r);
+    return r->VBCWhatToDo = 0;
 }
 
-/* The block icode is open again; a pass that just went past it because it was closed comes back to it. */
+/* Retour ligne derniere index normal: block icode is open again, its occurrences are asked for once more. */
 I32 ResetFlgLastDtIndexaNumICode(XVBC *r, I32 icode)
 {
     LOCKED;
+    (void)r;
     walkArrays();
     int b = blockByCode(icode);
     Occ *last = occLast(icode);
     if (last) last->fl = 0;
-    if (b < 0) return 0;
-    gClosed[b] = 0;
-    if (gSkipBlock == b) {
-        setPosition(r, gArbor.blocks[b].stepF, last ? last->occ : 0);
-        advance(r);
-    }
+    if (b >= 0) gClosed[b] = 0;
     return 0;
 }
 
