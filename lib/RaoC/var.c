@@ -152,7 +152,7 @@ static int entityOf(const char *name, char *prefix, char *idx)
 {
     name = plain(name);
     const char *u = strchr(name, '_'), *d = strrchr(name, '.');
-    if (!u || !d || d < u || u - name > 8) return 0;
+    if (!u || !d || d < u || u == name || u - name > 8) return 0;
     snprintf(prefix, 9, "%.*s", (int)(u - name), name);
     snprintf(idx, 16, "%s", d + 1);
     return 1;

@@ -800,9 +800,11 @@ I32 GetRestRao(XVBCGlo *g, XVBC *r, I32 multiChoice)
                 for (int j = 0; j < gArbor.menus[m].nrep; j++) {
                     if (!repOk(m, j, occ)) continue;
                     char **cl;
-                    int ncl = clausesOf(m, j, occ, &cl);
-                    PUT(xstrdup(gArbor.menus[m].rep[j].lib));
-                    if (ncl) PUT(xprintf("CLAUSE-%s", cl[0]));
+                    Menu *M = &gArbor.menus[m];
+                    int ncl = clausesOf(m, j, occ, &cl), own = 0;   /* the answer's own first clause, else the menu's */
+                    for (int c = 0; c < M->ncl; c++) own += condHolds(M->cl[c].cond, m, occ, 1) && !condHolds(M->cl[c].incomp, m, occ, 0);
+                    PUT(xstrdup(M->rep[j].lib));
+                    if (ncl) PUT(xprintf("CLAUSE-%s", cl[ncl > own ? own : 0]));
                     for (int c = 0; c < ncl; c++) free(cl[c]);
                     free(cl);
                 }
