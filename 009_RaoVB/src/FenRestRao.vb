@@ -47,15 +47,15 @@ Public Class FenRestRao
             tabPos(3) = 0
             tabPos(4) = 0
             i = 0
-            ' Each table entry is a 4-byte pointer, so offsets run from 0 to Indice * 4, reading
+            ' Each table entry is a pointer, so offsets run from 0 to Indice * IntPtr.Size, reading
             ' VbClauseNb entries. A MENU- entry also consumes the next entry as its label.
-            Do Until i > Indice * 4
+            Do Until i > Indice * IntPtr.Size
                 lpszLib = Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, i)
                 [lib] = Marshal.PtrToStringAnsi(lpszLib)
                 ' Each string is freed right after it is copied, so an entry must never be read
                 ' twice.
                 Marshal.FreeCoTaskMem(lpszLib)
-                i += 4
+                i += IntPtr.Size
 
                 If [lib].StartsWith("PARTIE-") Then
                     ReDim Preserve NodeListRestRao(NodeListRestRao.Length)
@@ -75,7 +75,7 @@ Public Class FenRestRao
                     lpszLib = Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, i)
                     LibMenu = Marshal.PtrToStringAnsi(lpszLib)
                     Marshal.FreeCoTaskMem(lpszLib)
-                    i += 4
+                    i += IntPtr.Size
                     ' The menu number is the text after the last dash, so "MENU-12" gives 12. It
                     ' sets the indent in DrawNode and is passed to the clause lookups on hover.
                     NumMenu = [lib].Substring([lib].LastIndexOf("-") + 1)

@@ -154,9 +154,8 @@ Public Class ListeRao : Inherits UserControl
             Dim lIPointer As IntPtr
 
             For lCpt = 0 To lNbPartie
-                ' Element n is read at offset n * 4, so element 3 is at 12. This stride matches
-                ' IntPtr only in a 32-bit process.
-                lPos = lCpt * 4
+                ' Element n is read at offset n times the pointer size.
+                lPos = lCpt * IntPtr.Size
                 lIPointer = Marshal.ReadIntPtr(gpxRao.VBCPartie.VbPartieTab, lPos)
                 ' Each element is freed while the table holding its pointer still exists; the
                 ' table itself is freed only after the loop.

@@ -87,7 +87,7 @@ Module ModCrash
                 Dim lsValVarInfo(0 To 8) As String
                 Dim lsValVarFic(0 To 8) As String
 
-                Dim viLongMaxMsg As Integer = 16
+                Dim viLongMaxMsg As Integer = 4 * IntPtr.Size
 
 
                 lsValVarName(0) = ":V_21.1"

@@ -943,10 +943,8 @@ Module ModGlo
 
 
         lNbVar = Information.UBound(aVBATabNomVar) + 1 'Nombre d'objet contact a remplir
-        ' Each entry is four 4-byte pointers (name, state, value, id) at offsets 0, 4, 8 and 12,
-        ' so this layout only matches a 32-bit process. Entry 3, for example, starts at byte 48
-        ' and its value pointer sits at byte 56.
-        lSizeOfContact = 16 'Taille de la strucutre XVBCCONTACT alignée
+        ' Each entry is four pointers (name, state, value, id), one pointer size apart.
+        lSizeOfContact = 4 * IntPtr.Size 'Taille de la strucutre XVBCCONTACT alignée
         lpTabTraVar = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(lNbVar * lSizeOfContact)          'Reservation de la place necessaire en memoire
 
         For lInd = 0 To (lNbVar - 1)
@@ -998,9 +996,9 @@ Module ModGlo
             ' table is released after the loop. The native side must allocate them with the COM
             ' task allocator, and ownership passes to this method.
             lpNomVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact)  'Recupération du pointeur sur chaque chaine
-            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 4)  'Recupération du pointeur sur chaine
-            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 8)  'Recupération du pointeur sur chaine
-            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 12)  'Recupération du pointeur sur chaine
+            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 2 * IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 3 * IntPtr.Size)  'Recupération du pointeur sur chaine
 
             aVBATabNomVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpNomVar)          'Recupération de la chaine ds le tblx fctx
             aVBATabEtatVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpEtatVar)          'Recupération de la chaine ds le tblx fctx
@@ -1044,7 +1042,7 @@ Module ModGlo
 
 
         lNbVar = Information.UBound(aVBATabNomVar) + 1 'Nombre d'objet contact a remplir
-        lSizeOfContact = 16 'Taille de la strucutre XVBCCONTACT alignée
+        lSizeOfContact = 4 * IntPtr.Size 'Taille de la strucutre XVBCCONTACT alignée
         lpTabTraVar = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(lNbVar * lSizeOfContact)          'Reservation de la place necessaire en memoire
 
         VBTabVarChain.VbNbVar = lNbVar                      'Copie De la longueur en C
@@ -1069,9 +1067,9 @@ Module ModGlo
             Dim lpIdVar As IntPtr
 
             lpNomVar1 = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact)  'Recupération du pointeur sur chaque chaine
-            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 4)  'Recupération du pointeur sur chaine
-            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 8)  'Recupération du pointeur sur chaine
-            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 12)  'Recupération du pointeur sur chaine
+            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 2 * IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 3 * IntPtr.Size)  'Recupération du pointeur sur chaine
 
             aVBATabNomVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpNomVar1)          'Recupération de la chaine ds le tblx fctx
             aVBATabEtatVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpEtatVar)          'Recupération de la chaine ds le tblx fctx
@@ -1107,7 +1105,7 @@ Module ModGlo
 
 
         lNbVar = Information.UBound(aVBATabNomVar) + 1 'Nombre d'objet contact a remplir
-        lSizeOfContact = 16 'Taille de la strucutre XVBCCONTACT alignée
+        lSizeOfContact = 4 * IntPtr.Size 'Taille de la strucutre XVBCCONTACT alignée
         lpTabTraVar = System.Runtime.InteropServices.Marshal.AllocCoTaskMem(lNbVar * lSizeOfContact)          'Reservation de la place necessaire en memoire
 
         VBTabVarChain.VbNbVar = lNbVar                      'Copie De la longueur en C
@@ -1131,9 +1129,9 @@ Module ModGlo
             Dim lpIdVar As IntPtr
 
             lpNomVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact)  'Recupération du pointeur sur chaque chaine
-            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 4)  'Recupération du pointeur sur chaine
-            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 8)  'Recupération du pointeur sur chaine
-            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 12)  'Recupération du pointeur sur chaine
+            lpEtatVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpValVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 2 * IntPtr.Size)  'Recupération du pointeur sur chaine
+            lpIdVar = System.Runtime.InteropServices.Marshal.ReadIntPtr(lpTabTraVar, lInd * lSizeOfContact + 3 * IntPtr.Size)  'Recupération du pointeur sur chaine
 
             aVBATabNomVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpNomVar)          'Recupération de la chaine ds le tblx fctx
             aVBATabEtatVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpEtatVar)          'Recupération de la chaine ds le tblx fctx

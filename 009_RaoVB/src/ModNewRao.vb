@@ -1336,7 +1336,7 @@ Module ModNewRao
                                 lMenuNomClause = Marshal.PtrToStringAnsi(lMenuNomClauseVar)
                                 Marshal.FreeCoTaskMem(lMenuNomClauseVar)
                                 lMenuNomClauseIdx = lMenuName & "-" & i & "-" & lMenuNomClause
-                                lMenuNomClauseNo = lMenuNomClauseNo + 4
+                                lMenuNomClauseNo = lMenuNomClauseNo + IntPtr.Size
 
 
                                 Dim lTabLibVar(0) As String
@@ -1416,7 +1416,7 @@ Module ModNewRao
                                 lMenuNomClause = Marshal.PtrToStringAnsi(lMenuNomClauseVar)
                                 Marshal.FreeCoTaskMem(lMenuNomClauseVar)
                                 lMenuNomClauseIdx = lMenuName & "-" & i & "-" & lMenuNomClause
-                                lMenuNomClauseNo = lMenuNomClauseNo + 4
+                                lMenuNomClauseNo = lMenuNomClauseNo + IntPtr.Size
 
 
                                 Dim lTabLibVar(0) As String
@@ -2264,11 +2264,11 @@ Module ModNewRao
         pNumIndex = Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabNumIdx, pOffset)
         pPosMenu = Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabPosMenu, pOffset)
 
-        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset)
+        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset \ 4 * IntPtr.Size)
         pMenuNom = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
-        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, pOffset)
+        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, pOffset \ 4 * IntPtr.Size)
         pMenu = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
@@ -2280,7 +2280,7 @@ Module ModNewRao
         End If
 
 
-        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabRep, pOffset)
+        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabRep, pOffset \ 4 * IntPtr.Size)
         pReponse = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
@@ -2326,7 +2326,7 @@ Module ModNewRao
     '----------------------------------------------------------------
 
     Private Function GetVBCMenuNom(pOffset As Integer) As String
-        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset)
+        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset \ 4 * IntPtr.Size)
         GetVBCMenuNom = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
         Return GetVBCMenuNom
@@ -2373,7 +2373,7 @@ Module ModNewRao
         ReDim pTabPosRep(gpxRao.VBCWhatToAff.VbNbRep - 1)
         ReDim pTabRep(gpxRao.VBCWhatToAff.VbNbRep - 1)
         For I = 0 To gpxRao.VBCWhatToAff.VbNbRep - 1
-            lReponseVar = Marshal.ReadIntPtr(gpxRao.VBCWhatToAff.VbTabRep, I * 4)
+            lReponseVar = Marshal.ReadIntPtr(gpxRao.VBCWhatToAff.VbTabRep, I * IntPtr.Size)
             lReponseStr = Marshal.PtrToStringAnsi(lReponseVar)
             Marshal.FreeCoTaskMem(lReponseVar)
             pTabRep(I) = lReponseStr
@@ -2407,7 +2407,7 @@ Module ModNewRao
         Dim lTabChoix(lNbClauses - 1) As String
         Dim i As Integer
         For i = 0 To lNbClauses - 1
-            lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, i * 4)
+            lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, i * IntPtr.Size)
             lTabChoix(i) = Marshal.PtrToStringAnsi(lMenuVar)
             Marshal.FreeCoTaskMem(lMenuVar)
         Next
@@ -2479,7 +2479,7 @@ Module ModNewRao
                     lMenuNomClause = Marshal.PtrToStringAnsi(lMenuNomClauseVar)
                     Marshal.FreeCoTaskMem(lMenuNomClauseVar)
                     lMenuNomClauseIdx = lMenuOuNomClause & "-" & lNumIdx & "-" & lMenuNomClause
-                    lMenuNomClauseNo = lMenuNomClauseNo + 4
+                    lMenuNomClauseNo = lMenuNomClauseNo + IntPtr.Size
 
                     Dim lTabLibVar(0) As String
                     Dim lTabVar(0) As String

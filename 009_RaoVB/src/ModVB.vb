@@ -106,7 +106,7 @@ Module ModVB
 		gFullImport = VBCDtChoixCtrlPartie(gpxGlo, gpxRao)
 		ReDim gTabTagMenuIdxImport(gpxRao.VBCMenuRep.VbMenuRepNb - 1)
 		For i = 0 To gpxRao.VBCMenuRep.VbMenuRepNb - 1
-			piTag = System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, i * 4)
+			piTag = System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, i * IntPtr.Size)
 			gTabTagMenuIdxImport(i) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(piTag) & "-" & System.Runtime.InteropServices.Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabIdx, i * 4)
 			System.Runtime.InteropServices.Marshal.FreeCoTaskMem(piTag)
 		Next i
@@ -405,7 +405,7 @@ Module ModVB
 					NomClauseAnnexe = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(pTabClause)
 					System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pTabClause)
 					NomClause = NomMenu & "-" & iIndexe & "-" & NomClauseAnnexe
-					j += 4
+					j += IntPtr.Size
 
 
 					WriteTrace("  Insertion Clause : " & NomClause & " apres le menu : " & ModNewRao.gNewLastMenuRao & "-" & ModNewRao.gNewLastIndexRao & "-")
@@ -2987,7 +2987,7 @@ Module ModVB
 						NomClauseAnnexe = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(pTabClause)
 						System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pTabClause)
 						NomClause = NomMenu & "-" & iIndexe & "-" & NomClauseAnnexe
-						j += 4
+						j += IntPtr.Size
 
 						If gTabInsertNomClause(i) <> NomClause Then
 							bMenuClause = 0

@@ -275,7 +275,7 @@ Public Class OngletRaoModif
         ' The index arrays persist between calls. They are reloaded from the native side only once
         ' they have been cleared, and otherwise the saved question text is shown again.
         If gTabNumIdx Is Nothing Then
-            lTaillePtr = 16
+            lTaillePtr = 4 * IntPtr.Size
 
             lXVBCTABVARIABLE.VbNbVar = 0
             lXVBCTABVARIABLE.VbTabVar = lTabPtr
@@ -672,7 +672,7 @@ Public Class OngletRaoModif
 
                 lTexteText = Marshal.PtrToStringAnsi(lTmpPtr)
                 Marshal.FreeCoTaskMem(lTmpPtr)
-                lOffset = lOffset + 4
+                lOffset = lOffset + IntPtr.Size
 
                 lTextClause = ModVB.GetRtfClause(lTexteText, lPosRep, 0, "", 0, "", True, True)
 
