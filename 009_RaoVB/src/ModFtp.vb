@@ -58,6 +58,17 @@ Module ModFtp
     '= FIN
     '# VBGetNameLocal ----------------------------------------
 
+    ''' <summary>
+    ''' The office's description number aiNum of Fparam.txt (SecFiche: 0 name, 1 street, 2 town).
+    ''' </summary>
+    Public Function VBGetA0SecFiche(ByRef asText As String, ByRef apxVbCGlo As XVBCGlo, ByVal aiNum As Integer) As Integer
+        Dim psText As IntPtr = Marshal.StringToCoTaskMemAnsi(StrDup(256, vbNullChar))
+        Dim lcr As Integer = ModC.VBCGetA0SecFiche(255, psText, apxVbCGlo, aiNum)
+        asText = Marshal.PtrToStringAnsi(psText)
+        Marshal.FreeCoTaskMem(psText)
+        Return lcr
+    End Function
+
     '##############################################################################
     '#  VBGetParamsFtp ----------------------------------------------------------
     '# Renvoie le Fichier par defaut

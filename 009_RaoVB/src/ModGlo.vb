@@ -53,6 +53,8 @@ Module ModGlo
     Public Const A0FICHE_LOG As Integer = 1
     Public Const A0FICHE_PASW As Integer = 2
 
+    ''' <summary>The installed Authentic folder, which holds exe\ and Fichiers\.</summary>
+    Public Const cStrPathAFTP As String = "C:\Pelvimex\Authentic"
     Public gInterHdl As Integer
     Public gProtocole As Integer
 

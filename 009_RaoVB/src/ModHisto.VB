@@ -89,4 +89,13 @@ Module ModHisto
     End Sub
 
 
+    ''' <summary>
+    ''' Records in the deed the Bible version it is now drafted in (FrHisto, after an update).
+    ''' </summary>
+    Sub HistoSetVersionDoc()
+        WriteTrace("HistoSetVersionDoc " & gVersionBibleHisto)
+        gActe0Doc.Activate()
+        AddVarVersionBibleHistoInDoc(1)
+    End Sub
+
 End Module

@@ -374,4 +374,235 @@ Module ModRao
             gWordEvt = 0
         End If  ' If gCurrentDoc.Name = gActe0Doc.Name Then
     End Sub
+
+    ''' <summary>
+    ''' Watches the deed's DtRep, which Word's variable macros rewrite, for OnDtRepChanged.
+    ''' </summary>
+    Private mDtRepWatcher As FileSystemWatcher
+
+    ''' <summary>
+    ''' RAO, MOD, DIV, DP, DV: drafts the deed of Fparam.txt (aiRao is the tab LitParam and InitGlo
+    ''' read). Reads the deed (its parameters, the office's, dossier's and deed's files, the tree and
+    ''' the answers recorded), opens it in Word, read-only when it is signed or locked (argument 1),
+    ''' shows the drafting window once the engine holds it, and answers Word's requests until the
+    ''' deed is closed (GereFermetureActe).
+    ''' </summary>
+    Public Sub Rao(ByVal aiRao As Integer)
+        WriteTrace("Rao")
+        gNewInterfaceType = "RAO"
+        gRaoTermo.ShowMe("Ouverture de l'acte...")
+
+        LitParam(gpxGlo, aiRao)
+        InitGlo(aiRao)
+        InitRaoDataProvider()
+        HistoGetNumVersionActe(gAjourBibleHisto, gVersionBibleHisto)
+        VBInitRtf()
+        DocRecupFtp()
+        ' After DocRecupFtp: a deed another user holds may have been switched to "BLOCAGE".
+        VBGetActeSigne()
+        gActeIsReadOnly = gIsActeSigne
+        ArborRecupFtp()
+        GetArboFileName()
+        CAllocInit(gpxRao, gpxGlo, giTypeProd, If(giTypeProd = 0, 0, CInt(gCmdArgs(4))), gNewSumRao)
+        RaoRecupFtp()
+        InitTabClausePerso()
+        Try
+            CalculFiscRecupFtp()
+            ChargeFicCalcul()
+        Catch ex As Exception
+            WriteTrace("Rao : fichiers de calcul absents " & ex.Message)
+        End Try
+        gRaoTermo.ProgressBar1.Increment(30)
+
+        OuvrirActeRao()
+        gRaoTermo.ProgressBar1.Increment(30)
+
+        If gIsActeSigne = 0 Then
+            NewVBCtrlEntreeActe(gNewSumRao)
+            StartMonteFic(gDocName, gSProdList, 1)
+            Try
+                ChargerVarCleDP()
+                ChargerVarCleDiv()
+            Catch ex As Exception
+                WriteTrace("Rao : variables clés " & ex.Message)
+            End Try
+        End If
+
+        gRaoTermo.HideMe()
+        gwNewRao.Show()
+        If gNewUserWindowActive Then NewActiveHiddenWindow()
+        VBCtrlRao()
+
+        DoLoopRao()
+
+        StopMonteFic()
+        If mDtRepWatcher IsNot Nothing Then
+            mDtRepWatcher.EnableRaisingEvents = False
+            mDtRepWatcher.Dispose()
+            mDtRepWatcher = Nothing
+        End If
+        ActeWatcher.EnableRaisingEvents = False
+        ' The locks of the donation and divorce programs this run took are given back.
+        If gBloqueDPCreate = 1 Then KillSecure(cStrPathAFTP & "\exe\Evt\BloqueDP.txt")
+        If gBloqueDVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDV.txt")
+        If gBloqueDIVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDIV.txt")
+        CDeAlloc(gpxRao)
+        DeInitGlo()
+        Try
+            If gMonWord.Documents.Count = 0 Then CType(gMonWord, Microsoft.Office.Interop.Word._Application).Quit(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
+        Catch ex As Exception
+            WriteTrace("Rao : fermeture de Word " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Opens the deed in a new Word, names its DtRep and Bible version in it (unless read-only),
+    ''' tells the add-in RaoVB handles its saving, and builds the AGLAE provider on it.
+    ''' </summary>
+    Private Sub OuvrirActeRao()
+        Dim lFichier As String = ""
+        VBGetNameLocal(lFichier, gpxGlo, A0PT_DTACTE)
+        CreateApplicationWord()
+        gActe0Doc = OpenDocSecure(gMonWord, lFichier, gActeIsReadOnly = 1)
+        gActe0DocManager = gMonWordManager.GetOrAddDocument(gActe0Doc)
+        gActe0Win = gActe0Doc.ActiveWindow
+        gDocName = gActe0Doc.Name
+        gDocNameOri = gDocName
+        gCurrentDoc = gActe0Doc
+        gActe0Doc.Activate()
+        DisableRevisionsSecure(gActe0Doc)
+        If gActeIsReadOnly = 0 Then
+            AddVarDtRepInDoc()
+            AddVarVersionBibleHistoInDoc(0)
+        End If
+        gMonWord.Run("FiltreGenapi")
+        gIsAuthenticDoc = gMonWord.Run("InitDocumentAuthentic")
+        If gIsAuthenticDoc = 1 Then gMonWord.Run("DocumentAuthentic", 0)
+        gMonWord.Run("WordStartCancelSave", gDocName, Process.GetCurrentProcess.Id)
+
+        gModDalvanex = New Authentic.Rao.Word.ModDalvanex.ModDalvanex(gActe0DocManager)
+        gRaoAglaeProvider = New RaoAglaeProvider(gVersionBibleHistoEx, gMonWordManager, gActe0DocManager, gModDalvanex)
+        VBGetActeRebalise()
+        LireDateSignature()
+
+        Try
+            ' Word's owner file of the deed ("~$" and its name from the third character).
+            ActeWatcher.Path = gActe0Doc.Path
+            ActeWatcher.Filter = "~$" & gActe0Doc.Name.Substring(2)
+            AddHandler ActeWatcher.Deleted, AddressOf OnChangedActe
+            ActeWatcher.EnableRaisingEvents = True
+
+            Dim lDtRep As String = ""
+            VBGetNameLocal(lDtRep, gpxGlo, A0PT_DTREP)
+            mDtRepWatcher = New FileSystemWatcher(Path.GetDirectoryName(lDtRep), Path.GetFileName(lDtRep))
+            mDtRepWatcher.NotifyFilter = NotifyFilters.LastWrite
+            AddHandler mDtRepWatcher.Changed, AddressOf OnDtRepChanged
+            mDtRepWatcher.EnableRaisingEvents = True
+        Catch ex As Exception
+            WriteTrace("Rao : surveillance des fichiers " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Word's requests for the deed, from exe\Evt\WordToRao.txt (GereEvt handles most), and its
+    ''' close, until GereFermetureActe has saved (6) or given up (7) the deed.
+    ''' </summary>
+    Private Sub DoLoopRao()
+        Dim lFileStr As String = ""
+        Dim lNameStr As String = ""
+        Dim lArgs() As String = Nothing
+        Dim lWordFS As New FileSystemWatcher("C:\Pelvimex\Authentic\exe\Evt\", "WordToRao.txt")
+        lWordFS.NotifyFilter = NotifyFilters.LastWrite
+        AddHandler lWordFS.Changed, AddressOf OnChanged
+        lWordFS.EnableRaisingEvents = True
+        gWordEvt = 0
+        Try
+            Do
+                System.Windows.Forms.Application.DoEvents()
+                System.Threading.Thread.Sleep(KConst.KTIMETOSLEEP)
+
+                If gMonteFicEvt = 2 Then gMonteFicEvt = 0
+                If gMonteFicEvt = 1 Then
+                    gMonteFicEvt = 0
+                    FicChanged()
+                End If
+
+                GereEvt(lFileStr, lNameStr, lArgs)
+                If gWordEvt = 1 Then TraiterDemandeRao(lFileStr)
+                ' Another product of this Word closing is none of the deed's business.
+                If gWordEvt = -1 Then gWordEvt = 0
+
+                If gWordEvt = 2 Then
+                    ActeWatcher.EnableRaisingEvents = False
+                    GereFermetureActe()
+                    If gRetBeforeClose = 6 OrElse gRetBeforeClose = 7 Then Exit Do
+                    gWordEvt = 0
+                    ActeWatcher.EnableRaisingEvents = True
+                End If
+
+                If gActeIsReadOnly = 0 Then ControleSauvegardeAutomatique()
+            Loop
+        Finally
+            lWordFS.EnableRaisingEvents = False
+            RemoveHandler lWordFS.Changed, AddressOf OnChanged
+            lWordFS.Dispose()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The start requests GereEvt leaves pending (gWordEvt 1). DEMARRAGERAO starts or resumes the
+    ''' drafting; FORCEDEMARRAGERAO had GereEvt write DEMARRAGERAO again, which the next pass reads;
+    ''' SUITEDP, SUITEDV and SUITEDIV hand the deed over to the donation or divorce program, unless
+    ''' its lock file (Bloque*.txt) is already there.
+    ''' </summary>
+    Private Sub TraiterDemandeRao(ByVal aFileStr As String)
+        Select Case aFileStr
+            Case "FORCEDEMARRAGERAO"
+                Exit Sub
+            Case "DEMARRAGERAO"
+                If gIsActeSigne = 1 Then
+                    VBCtrlRao()
+                Else
+                    TraiteRao()
+                End If
+            Case "SUITEDP"
+                EtatDP = ""
+                CtrlBloqueDP()
+                If gWordEvt <> 0 Then DP()
+            Case "SUITEDV"
+                EtatDP = ""
+                CtrlBloqueDV()
+                If gWordEvt <> 0 Then DV()
+            Case "SUITEDIV"
+                EtatDP = ""
+                CtrlBloqueDiv()
+                If gWordEvt <> 0 AndAlso Not IsDivorceBloque() Then Div()
+        End Select
+        gWordEvt = 0
+    End Sub
+
+    ''' <summary>
+    ''' The drafting: checks what changed since the last access (NewVBCtrlEntreeRao), then runs the
+    ''' engine from its start (event 4, answers recorded replayed): each event is handled
+    ''' (NewTraiteEvent), then the task the engine leaves (NewTraiteTache), which asks the user or
+    ''' raises the next event, until Word's request or close (9999) or the end of the session
+    ''' (10000) interrupts it.
+    ''' </summary>
+    Private Sub TraiteRao()
+        NewVBCtrlEntreeRao(gNewSumRao)
+        If gWordEvt = 0 Then Exit Sub
+        gWordEvt = 0
+        gRedactionEnCours = True
+        gRaoTermo.ShowMe("Rédaction en cours...")
+        gpxRao.VBCEvent.iSetEvtCode(KConst.KINITIALISER)
+        Do
+            NewTraiteEvent()
+            Dim lCode As Integer = gpxRao.VBCEvent.iGetEvtCode()
+            If lCode = KConst.KQUITTER OrElse lCode = KConst.KUNLOAD Then Exit Do
+            If gpxRao.VBCWhatToDo = KConst.KGETNEXTTACHE Then GetTache(gpxRao, gpxGlo)
+            NewTraiteTache(gpxRao.VBCWhatToDo)
+        Loop
+        gRaoTermo.HideMe()
+        gRedactionEnCours = False
+    End Sub
 End Module

@@ -486,4 +486,293 @@ Partial Friend Module ModSProd
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Builds or opens the products of AVSP.txt in the order of the file, in a Word of their own and,
+    ''' with the new interface, the products window: CREE builds one from its model by type
+    ''' (CreateSProd), VISU opens the document saved, ABORT takes the one already open. With argument 2
+    ''' "PDF..." each document is also exported as PDF and sent to the dossier, Word staying hidden
+    ''' for "PDFCACHE".
+    ''' </summary>
+    Public Sub DoSProd(ByRef aTabSType() As String, ByRef aTabSFonc() As String, ByRef aTabSProd() As String,
+                       ByRef aTabSModel() As String, ByRef aTabSActe() As String, ByRef aTabNomProd() As String,
+                       ByRef aTabIdContact() As String)
+        WriteTrace("DoSProd")
+        gNewInterfaceType = "PROD"
+        gNbDoc = 0
+        gSProdList = ""
+        If aTabSProd Is Nothing Then Exit Sub
+
+        CreateApplicationWord()
+        If gGenerePdfSansOuvrir Then gMonWord.Visible = False
+        If ModNewRao.gNewInterfaceProd AndAlso Not gGenerePdf Then gwNewRao.Show()
+
+        Dim lNbProd As Integer = aTabSProd.Length
+        For i As Integer = 0 To lNbProd - 1
+            Dim lNbDocAvant As Integer = gNbDoc
+            Select Case aTabSFonc(i)
+                Case "CREE"
+                    CreateSProd(aTabSType(i), aTabSProd(i), aTabSModel(i), aTabSActe(i), aTabNomProd(i), aTabIdContact(i), i + 1, lNbProd)
+                Case "VISU"
+                    VisuSProd(aTabSProd(i), aTabNomProd(i), i + 1, lNbProd, aTabSType(i))
+                Case "ABORT"
+                    AbortSProd(aTabSProd(i), i + 1, lNbProd, aTabSType(i))
+            End Select
+            If gGenerePdf AndAlso gNbDoc > lNbDocAvant Then ExporterPdfSProd(gTabDoc(gNbDoc - 1), aTabSProd(i))
+            System.Windows.Forms.Application.DoEvents()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Exports the product as Fichiers\aSProd.pdf and sends it to the dossier.
+    ''' </summary>
+    Private Sub ExporterPdfSProd(ByVal aDoc As Microsoft.Office.Interop.Word.Document, ByVal aSProd As String)
+        Dim lPdf As String = aSProd & ".pdf"
+        Try
+            aDoc.ExportAsFixedFormat(OutputFileName:="C:\Pelvimex\Authentic\Fichiers\" & lPdf,
+                                     ExportFormat:=Microsoft.Office.Interop.Word.WdExportFormat.wdExportFormatPDF)
+            SDosFileSendFtp(lPdf)
+            KillSecure("C:\Pelvimex\Authentic\Fichiers\" & lPdf)
+        Catch ex As Exception
+            WriteTraceException(ex)
+            MsgBoxTrace("Erreur lors de la génération du pdf """ & lPdf & """.", MsgBoxStyle.OkOnly, "Authen.Tic")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the products open until the user has closed them all, from the products window or in
+    ''' Word: follows fiche changes (FicToRao.txt), saves a product on Word's ENREGISTREMENT, changes
+    ''' an address on MODIFADRESSE, and marks a product closed in Word to be sent. In PDF mode the
+    ''' products are closed at once. Returns the number of products handled.
+    ''' </summary>
+    Public Function DoLoopSProd() As Integer
+        WriteTrace("DoLoopSProd")
+        If gGenerePdf Then
+            For i As Integer = 0 To gNbDoc - 1
+                If gTabDoc(i) IsNot Nothing Then
+                    gMonWord.Run("WordStopCancelSave", gTabDocName(i), Process.GetCurrentProcess.Id)
+                    FermerDocSProd(gTabDoc(i))
+                End If
+            Next
+            Return gNbDoc
+        End If
+
+        Dim lWordFS As New FileSystemWatcher("C:\Pelvimex\Authentic\exe\Evt\", "WordToRao.txt")
+        lWordFS.NotifyFilter = NotifyFilters.LastWrite
+        AddHandler lWordFS.Changed, AddressOf OnChanged
+        lWordFS.EnableRaisingEvents = True
+        gWordEvt = 0
+        gMonteFicEvt = 0
+        Try
+            While gTabDocName IsNot Nothing AndAlso gTabDocName.Any(Function(n) Not String.IsNullOrEmpty(n))
+                System.Windows.Forms.Application.DoEvents()
+                System.Threading.Thread.Sleep(KConst.KTIMETOSLEEP)
+
+                If gMonteFicEvt = 2 Then gMonteFicEvt = 0
+                If gMonteFicEvt = 1 Then
+                    gMonteFicEvt = 0
+                    FicChanged()
+                End If
+                If gWordEvt = 1 Then GereEvtSProd()
+                If gWordEvt = 2 OrElse gWordEvt = -1 Then FermetureSProd()
+            End While
+        Finally
+            lWordFS.EnableRaisingEvents = False
+            RemoveHandler lWordFS.Changed, AddressOf OnChanged
+            lWordFS.Dispose()
+        End Try
+        Return gNbDoc
+    End Function
+
+    ''' <summary>
+    ''' Word's request for a product (exe\Evt\WordToRao.txt: the request, then the document).
+    ''' </summary>
+    Private Sub GereEvtSProd()
+        gWordEvt = 0
+        Dim lEvt As String = ""
+        Dim lDoc As String = ""
+        Try
+            Using lLecteur As New StreamReader(File.Open("C:\Pelvimex\Authentic\exe\Evt\WordToRao.txt", FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+                lEvt = lLecteur.ReadLine()
+                lDoc = lLecteur.ReadLine()
+            End Using
+        Catch ex As Exception
+            WriteTrace(" Echec d'accès au fichier WordToRao")
+            Exit Sub
+        End Try
+        WriteTrace(String.Format("**** Evenement produit {0} {1} ****", lEvt, lDoc))
+        If lDoc Is Nothing OrElse Array.IndexOf(gTabDocName, lDoc) < 0 Then Exit Sub
+        Select Case lEvt
+            Case "ENREGISTREMENT"
+                SaveSProd(lDoc, 0)
+            Case "MODIFADRESSE"
+                ExecuteEvtRaoModifAdresse()
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' A product closed in Word (gCurrentDoc): it leaves the products, its file to be sent.
+    ''' </summary>
+    Private Sub FermetureSProd()
+        gWordEvt = 0
+        Dim lNom As String = ""
+        Try
+            lNom = gCurrentDoc.Name
+        Catch ex As Exception
+            Exit Sub
+        End Try
+        Dim i As Integer = Array.IndexOf(gTabDocName, lNom)
+        If i < 0 Then Exit Sub
+        gMonWord.Run("WordStopCancelSave", lNom, Process.GetCurrentProcess.Id)
+        gTabSSave(i) = 1
+        FermerDocSProd(gTabDoc(i))
+        If ModNewRao.gNewInterfaceProd Then
+            For Each lLigne As LigneProduit In ListeRaoProd.ListeProduits.Cast(Of LigneProduit)().ToList()
+                If lLigne.NomDoc = lNom Then ListeRaoProd.ListeProduits.Remove(lLigne)
+            Next
+            ListeRaoProd.RafficherProduits()
+        End If
+        RemoveProdFromTab(lNom)
+    End Sub
+
+    Private Sub FermerDocSProd(ByVal aDoc As Microsoft.Office.Interop.Word.Document)
+        gByPassDocumentBeforeClose = True
+        Try
+            aDoc.Close(False)
+        Catch ex As Exception
+            WriteTrace("Produit déjà fermé")
+        Finally
+            gByPassDocumentBeforeClose = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Saves the product aDocName and marks it to be sent to the dossier when the products close
+    ''' (SProdSendFtp, DtRep with it). aCreation is 1 just after the product was built; 0 for a save
+    ''' the user asks, whose typed values first go into DtRep (Word's NewRepVar).
+    ''' </summary>
+    Public Sub SaveSProd(ByVal aDocName As String, ByVal aCreation As Integer)
+        WriteTrace("SaveSProd " & aDocName)
+        If gTabDocName Is Nothing Then Exit Sub
+        Dim i As Integer = Array.IndexOf(gTabDocName, aDocName)
+        If i < 0 OrElse gTabDoc(i) Is Nothing Then Exit Sub
+        Try
+            If aCreation = 0 Then
+                gTabDoc(i).Activate()
+                gMonWord.Run("NewRepVar")
+            End If
+            ContentSaveSecure(gTabDoc(i))
+            gTabSSave(i) = 1
+        Catch ex As Exception
+            WriteTrace("Echec SaveSProd " & aDocName & " : " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Builds a clause product (type D): its model, then each Bible clause its product file lists
+    ''' ("A:B:C;D.index" a line, ChargeTabSProdClause) with the deed's values at that index
+    ''' (aIdContact when the line gives none); it is then saved, sent, registered and follows fiche
+    ''' changes as the deed products do.
+    ''' </summary>
+    Public Sub CreateClauseSProd(ByVal aSProd As String, ByVal aSModel As String, ByVal aSActe As String, ByVal aNomProd As String,
+                                 ByVal aIdContact As String, ByVal aNumProd As Integer, ByVal aNbProd As Integer)
+        WriteTrace("CreateClauseSProd")
+        Dim lTabClause() As String = Nothing
+        Dim lTabIdx() As String = Nothing
+        ChargeTabSProdClause("C:\Pelvimex\Authentic\Fichiers\" & aSProd, lTabClause, lTabIdx)
+
+        Dim lDoc As Microsoft.Office.Interop.Word.Document
+        If aSModel <> "" Then
+            Try
+                lDoc = gMonWord.Documents.Add("C:\Pelvimex\Authentic\Fichiers\" & aSModel, False, Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, True)
+            Catch
+                MsgBox("Ouverture du modèle C:\Pelvimex\Authentic\Fichiers\" & aSModel & " impossible.")
+                lDoc = gMonWord.Documents.Add()
+            End Try
+        Else
+            lDoc = gMonWord.Documents.Add()
+        End If
+        SProdInitAglae(gMonWordManager.GetOrAddDocument(lDoc), False)
+        AfficherGenerationDocSprod(lDoc, aSProd & ".doc", aNomProd, aNumProd, aNbProd)
+
+        lDoc.Activate()
+        lDoc.ActiveWindow.Selection.EndKey(Microsoft.Office.Interop.Word.WdUnits.wdStory)
+        If lTabClause IsNot Nothing Then
+            For i As Integer = 0 To lTabClause.Length - 1
+                Dim lIndex As Integer = 0
+                If Not Integer.TryParse(lTabIdx(i), lIndex) Then Integer.TryParse(aIdContact, lIndex)
+                Dim lType As Integer = 0
+                Dim lRtf As String = GetRtfClause(lTabClause(i), lType, 0, aSProd, lIndex)
+                If lRtf <> "" Then
+                    lRtf = ReplaceVarRtf(lRtf, lTabClause(i).Replace("/", "\"), aSProd, lIndex, 1, 0, lType)
+                    lRtf = ModStyle.InsertRtfStyle(lRtf)
+                    PutToClipRtf(lDoc.Name, lDoc.ActiveWindow, lRtf, lTabClause(i), 0)
+                End If
+            Next
+        End If
+
+        AddVarDtRepInDoc()
+        AddVarVersionBibleHistoInDoc(1)
+        gIsAuthenticDoc = gMonWord.Run("InitDocumentAuthentic")
+        If gIsAuthenticDoc = 1 Then gMonWord.Run("DocumentAuthentic", 0)
+        Try
+            lDoc.SaveAs("C:\Pelvimex\Authentic\Fichiers\" & aSProd & ".doc")
+        Catch
+            MsgBoxTrace("Erreur lors de l'enregistrement du document """ & aSProd & ".doc"".", MsgBoxStyle.OkOnly, "Authen.Tic")
+            Exit Sub
+        End Try
+        CopyFic("C:\Pelvimex\Authentic\Fichiers\" & lDoc.Name, "C:\Pelvimex\Authentic\Fichiers\SAV_" & lDoc.Name)
+        SDosFileSendRenameFtp("SAV_" & lDoc.Name, lDoc.Name)
+        KillSecure("C:\Pelvimex\Authentic\Fichiers\SAV_" & lDoc.Name)
+
+        AfficherDocSprod(lDoc, aNumProd, aNbProd)
+
+        gNbDoc += 1
+        ReDim Preserve gTabDoc(gNbDoc - 1)
+        ReDim Preserve gTabDocName(gNbDoc - 1)
+        ReDim Preserve gTabSSave(gNbDoc - 1)
+        ReDim Preserve gTabMajDtVar(gNbDoc - 1)
+        ReDim Preserve gTabDocType(gNbDoc - 1)
+        gTabMajDtVar(gNbDoc - 1) = 0
+        gTabSSave(gNbDoc - 1) = 0
+        gTabDoc(gNbDoc - 1) = lDoc
+        gTabDocName(gNbDoc - 1) = lDoc.Name
+        gTabDocType(gNbDoc - 1) = "D"
+
+        gMonWord.Run("WordStartCancelSave", lDoc.Name, Process.GetCurrentProcess.Id)
+        If gSpTexte = 0 Then StartMonteFic(lDoc.Name, gSProdList, If(gCmdArgs(1) = "", 1, 0))
+        SaveSProd(lDoc.Name, 1)
+    End Sub
+
+    ''' <summary>
+    ''' Adds the document to those that follow fiche changes (aSProdList, names joined by "|"): with
+    ''' aMode 1 (the deed is not signed) what the portal writes into exe\Evt\FicToRao.txt sets
+    ''' gMonteFicEvt, which the waiting loops hand to FicChanged.
+    ''' </summary>
+    Public Sub StartMonteFic(ByVal aDocName As String, ByRef aSProdList As String, ByVal aMode As Integer)
+        aSProdList = If(String.IsNullOrEmpty(aSProdList), aDocName, aSProdList & "|" & aDocName)
+        If aMode <> 1 OrElse gMonteFicWatcher IsNot Nothing Then Exit Sub
+        Try
+            gMonteFicWatcher = New FileSystemWatcher("C:\Pelvimex\Authentic\exe\Evt\", "FicToRao.txt")
+            gMonteFicWatcher.NotifyFilter = NotifyFilters.LastWrite Or NotifyFilters.FileName
+            AddHandler gMonteFicWatcher.Changed, AddressOf OnFicChanged
+            AddHandler gMonteFicWatcher.Created, AddressOf OnFicChanged
+            gMonteFicWatcher.EnableRaisingEvents = True
+        Catch ex As Exception
+            WriteTrace("StartMonteFic : " & ex.Message)
+            gMonteFicWatcher = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' No document follows fiche changes any more.
+    ''' </summary>
+    Public Sub StopMonteFic()
+        If gMonteFicWatcher IsNot Nothing Then
+            gMonteFicWatcher.EnableRaisingEvents = False
+            gMonteFicWatcher.Dispose()
+            gMonteFicWatcher = Nothing
+        End If
+        gSProdList = ""
+    End Sub
+
 End Module

@@ -213,4 +213,54 @@ Partial Module ModSProd
   End Sub
 
 
+  ''' <summary>
+  ''' EDIFORM: fills in the form of the deed type aActeType for the client type aClientType, the
+  ''' study's model "aActeType_aClientType.rtf" (SModel), whose fields ("{\*\ffname NAME}" or
+  ''' "[NAME]") are named after the deed's variables and take their values from the engine; then
+  ''' prints it through the print dialog and waits until the user closes it.
+  ''' </summary>
+  Sub EdiForm(ByVal aActeType As String, ByVal aClientType As String)
+    WriteTrace("EdiForm " & aActeType & " " & aClientType)
+    LitParam(gpxGlo, 1)
+    InitGlo(1)
+    InitRaoDataProvider()
+    DtRepRecupFtp()
+    VBCGetDtRep(gpxGlo)
+    VBInitRtf()
+
+    Dim lModele As String = aActeType & "_" & aClientType & ".rtf"
+    Dim lProd As String = "FORM_" & aActeType & "_" & aClientType
+    gRaoFileProvider.EtudeProvider.GetSmodel(lModele, True)
+
+    ' The form's values, written as a product's (ChargeTabSProdVar): "<NAME>value</NAME>" a line.
+    Dim lNoms As New List(Of String)
+    For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(GetFic("C:\Pelvimex\Authentic\Fichiers\" & lModele), "\{\\\*\\ffname ([^}]+)\}|\[([^\[\]{}\\\s]+)\]")
+      Dim lNom As String = (m.Groups(1).Value & m.Groups(2).Value).Trim()
+      If Not lNoms.Contains(lNom) Then lNoms.Add(lNom)
+    Next
+    Dim lValeurs() As String = lNoms.Select(Function(n) GetVariable(If(n.Contains("."), n, n & ".1"))).ToArray()
+    File.WriteAllText("C:\Pelvimex\Authentic\Fichiers\" & lProd,
+                      String.Concat(lNoms.Select(Function(n, k) "<" & n & ">" & lValeurs(k) & "</" & n & ">" & vbCrLf)), System.Text.Encoding.UTF8)
+
+    CreateApplicationWord()
+    gNbDoc = 0
+    CreateFormSProd(lProd, lModele, aActeType, 1, 1, 1)
+    If gNbDoc = 0 Then Exit Sub
+    gDocName = gTabDoc(0).Name
+    gTabDoc(0).Activate()
+    If lNoms.Count > 0 Then gMonWord.Run("SProdFillTheFields", gTabDoc(0), lNoms.Count, lNoms.ToArray(), lValeurs)
+    ContentSaveSecure(gTabDoc(0))
+
+    Dim lAnnuler As Boolean = False
+    EdiForm_BeforePrint(gTabDoc(0), lAnnuler)
+    DoLoopEdiForm()
+
+    KillSecure("C:\Pelvimex\Authentic\Fichiers\" & lProd)
+    KillSecure("C:\Pelvimex\Authentic\Fichiers\" & lProd & ".doc")
+    KillSecure("C:\Pelvimex\Authentic\Fichiers\" & lModele)
+    If gMonWord.Documents.Count = 0 Then CType(gMonWord, Microsoft.Office.Interop.Word._Application).Quit(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
+    VBGloCleanPoste()
+    DeInitGlo()
+  End Sub
+
 End Module

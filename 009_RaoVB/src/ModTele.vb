@@ -148,4 +148,15 @@ Module ModTele
 
   End Function
 
+  ' Colour of the téléacte variables: entry 6 of the document's colour table ("\cf6"), which
+  ' those variables take instead of entry 2 ("\cf2").
+  Public Function GetFinStrCf6() As String
+    Return "6"
+  End Function
+
+  ' The control word "cf6" without its backslash: it replaces "cf2" in a variable's RTF.
+  Public Function GetStrCf6() As String
+    Return "cf" & GetFinStrCf6()
+  End Function
+
 End Module

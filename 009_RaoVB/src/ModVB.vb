@@ -1326,6 +1326,28 @@ Module ModVB
 		Return iRetVB
 	End Function
 
+	''' <summary>
+	'''   Pastes like PutToClipRtf a block whose content ends with the "Sel" bookmark followed by the
+	'''   text "NE PAS SUPPRIMER" (the AGLAE buffer's block): that text is removed and the cursor left
+	'''   at the end of the bookmark, after the content pasted.
+	''' </summary>
+	Public Function NewPutToClipRtf(ByVal aDocName As String, ByRef aPasUtilise As Word.Window, ByVal BlocRtf As String, ByVal aFileName As String) As Integer
+		Dim iRetVB As Integer = PutToClipRtf(aDocName, aPasUtilise, BlocRtf, aFileName, 0)
+		Try
+			Dim lDoc As Word.Document = gMonWord.Documents(aDocName)
+			If lDoc.Bookmarks.Exists("Sel") Then
+				Dim lFin As Integer = lDoc.Bookmarks("Sel").Range.End
+				Dim lMarque As Word.Range = lDoc.Range(lFin, lFin + "NE PAS SUPPRIMER".Length)
+				If lMarque.Text = "NE PAS SUPPRIMER" Then lMarque.Delete()
+				lDoc.Bookmarks("Sel").Delete()
+				lDoc.Range(lFin, lFin).Select()
+			End If
+		Catch ex As Exception
+			WriteTrace("Echec NewPutToClipRtf : " & ex.Message)
+		End Try
+		Return iRetVB
+	End Function
+
 	Public Function ReplaceVarRtf(ByVal BlocRtf As String, ByVal aFileName As String, ByVal aNomMenu As String, ByVal aiIndexe As Integer, ByVal abMemo As Integer, ByVal aIsStrCadastre As Integer, ByVal aTypeClause As Integer, Optional ByVal aManu As Boolean = False, Optional aSaisieLibre As Boolean = False, Optional ByVal aIdxLot As String = "") As String
 		Dim i As Integer
 		Dim j As Integer

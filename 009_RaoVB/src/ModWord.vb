@@ -626,4 +626,49 @@ Partial Module ModWord
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Starts a Word instance for this run: gMonWord and its gMonWordManager, the close of its
+    ''' documents reported to gMonWord_DocumentBeforeClose, saves in .doc and in the foreground.
+    ''' </summary>
+    Public Sub CreateApplicationWord()
+        WriteTrace("CreateApplicationWord")
+        gMonWord = WordHelper.CreateApplication()
+        gMonWordManager = WordManager.GetOrAddManager(gMonWord)
+        AddHandler gMonWord.DocumentBeforeClose, AddressOf gMonWord_DocumentBeforeClose
+        gMonWord.Visible = True
+        Try
+            gMonWord.Application.DefaultSaveFormat = "Doc"
+            gMonWord.Options.BackgroundSave = False
+        Catch ex As Exception
+            WriteTrace("CreateApplicationWord : options " & ex.Message)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' WORD: waits until the user closes the document (gWordEvt 2, set by
+    ''' gMonWord_DocumentBeforeClose), then, unless it was opened read-only (argument 1), saves it
+    ''' and puts it back on the server at aDocName (zone AUTRES), and closes it and Word.
+    ''' </summary>
+    Public Sub DoLoopWord(ByVal hwndObject As IntPtr, ByVal Prev As IntPtr, ByVal aDocName As String, ByVal aFichDoc As String)
+        WriteTrace("DoLoopWord " & aDocName)
+        gWordEvt = 0
+        Do
+            Application.DoEvents()
+            Thread.Sleep(KConst.KTIMETOSLEEP)
+        Loop While gWordEvt = 0
+
+        gMonWord.Run("WordStopCancelSave", gDocName, Process.GetCurrentProcess().Id)
+        If gCmdArgs(1) = "" Then
+            If gDocSaved = 0 Then ContentSaveSecure(gMonDoc)
+            gAsp.PutFile(AspFormatCheminContainers(aDocName), aFichDoc, E_ASP_ZONE.E_ASP_ZONE_AUTRES, gIdAsp, False)
+        End If
+        Try
+            gMonDoc.Close(False)
+        Catch ex As Exception
+            WriteTrace("DoLoopWord : document déjà fermé")
+        End Try
+        If gMonWord.Documents.Count = 0 Then CType(gMonWord, Word._Application).Quit(Word.WdSaveOptions.wdDoNotSaveChanges)
+        gWordEvt = 0
+    End Sub
 End Module

@@ -176,6 +176,32 @@ Public Class RaoAglaeProvider
 
 
 
+    ''' <summary>
+    ''' Gives the document the AGLAE styles, as the buffer's blocks carry them: an empty paragraph
+    ''' with the style sheet is pasted at its start, then taken out again.
+    ''' </summary>
+    Public Sub AglaeInsertStyles(ByVal pDoc As Microsoft.Office.Interop.Word.Document)
+        Try
+            Dim lConvertisseur As New RichTextToRtfConverter(RichTextToRtfConverter.VariableConversionMode.Links, False, False, False)
+            lConvertisseur.UseLinkedStyles = False
+            lConvertisseur.LoadStyleSheet(Me.StyleSheet, 0)
+            lConvertisseur.SetReferenceStyleSheet(Me.StyleSheet)
+            lConvertisseur.AppendText("", False)
+            Dim lOptions As New RichTextFormat.SaveOptions()
+            lOptions.StyleSheetSaveOptions.SaveFormattingProperties = True
+            Dim lRtf As New StringWriter()
+            lConvertisseur.Convert().Save(lRtf, lOptions)
+
+            Dim lLongueur As Integer = pDoc.Content.End
+            pDoc.Range(0, 0).Select()
+            PutToClipRtf(pDoc.Name, pDoc.ActiveWindow, lRtf.ToString(), "Styles AGLAE", 0)
+            Dim lAjout As Integer = pDoc.Content.End - lLongueur
+            If lAjout > 0 Then pDoc.Range(0, lAjout).Delete()
+        Catch ex As Exception
+            log.Error("AglaeInsertStyles", ex)
+        End Try
+    End Sub
+
     Public ReadOnly Property StyleSheetManager As New StyleSheetManager
 
     Private _styleSheet As StyleSheet = Nothing
