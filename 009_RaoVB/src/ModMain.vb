@@ -1239,4 +1239,74 @@ Module ModMain
     End Sub
 
 
+    ''' <summary>
+    ''' RAO, MOD, DIV, DP, DV: drafts the deed of Fparam.txt (aiRao is the tab LitParam and InitGlo
+    ''' read). Reads the deed (its parameters, the office's, dossier's and deed's files, the tree and
+    ''' the answers recorded), opens it in Word, read-only when it is signed or locked (argument 1),
+    ''' shows the drafting window once the engine holds it, and answers Word's requests until the
+    ''' deed is closed (GereFermetureActe). Private: a module member named Rao would hide the
+    ''' Authentic.Rao namespace from the other modules.
+    ''' </summary>
+    Private Sub Rao(ByVal aiRao As Integer)
+        WriteTrace("Rao")
+        gNewInterfaceType = "RAO"
+        gRaoTermo.ShowMe("Ouverture de l'acte...")
+
+        LitParam(gpxGlo, aiRao)
+        InitGlo(aiRao)
+        InitRaoDataProvider()
+        HistoGetNumVersionActe(gAjourBibleHisto, gVersionBibleHisto)
+        VBInitRtf()
+        DocRecupFtp()
+        ' After DocRecupFtp: a deed another user holds may have been switched to "BLOCAGE".
+        VBGetActeSigne()
+        gActeIsReadOnly = gIsActeSigne
+        ArborRecupFtp()
+        GetArboFileName()
+        CAllocInit(gpxRao, gpxGlo, giTypeProd, If(giTypeProd = 0, 0, CInt(gCmdArgs(4))), gNewSumRao)
+        RaoRecupFtp()
+        InitTabClausePerso()
+        Try
+            CalculFiscRecupFtp()
+            ChargeFicCalcul()
+        Catch ex As Exception
+            WriteTrace("Rao : fichiers de calcul absents " & ex.Message)
+        End Try
+        gRaoTermo.ProgressBar1.Increment(30)
+
+        OuvrirActeRao()
+        gRaoTermo.ProgressBar1.Increment(30)
+
+        If gIsActeSigne = 0 Then
+            NewVBCtrlEntreeActe(gNewSumRao)
+            StartMonteFic(gDocName, gSProdList, 1)
+            Try
+                ChargerVarCleDP()
+                ChargerVarCleDiv()
+            Catch ex As Exception
+                WriteTrace("Rao : variables clés " & ex.Message)
+            End Try
+        End If
+
+        gRaoTermo.HideMe()
+        gwNewRao.Show()
+        If gNewUserWindowActive Then NewActiveHiddenWindow()
+        VBCtrlRao()
+
+        DoLoopRao()
+
+        StopMonteFic()
+        ' The locks of the donation and divorce programs this run took are given back.
+        If gBloqueDPCreate = 1 Then KillSecure(cStrPathAFTP & "\exe\Evt\BloqueDP.txt")
+        If gBloqueDVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDV.txt")
+        If gBloqueDIVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDIV.txt")
+        CDeAlloc(gpxRao)
+        DeInitGlo()
+        Try
+            If gMonWord.Documents.Count = 0 Then CType(gMonWord, Microsoft.Office.Interop.Word._Application).Quit(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
+        Catch ex As Exception
+            WriteTrace("Rao : fermeture de Word " & ex.Message)
+        End Try
+    End Sub
+
 End Module

@@ -376,90 +376,10 @@ Module ModRao
     End Sub
 
     ''' <summary>
-    ''' Watches the deed's DtRep, which Word's variable macros rewrite, for OnDtRepChanged.
-    ''' </summary>
-    Private mDtRepWatcher As FileSystemWatcher
-
-    ''' <summary>
-    ''' RAO, MOD, DIV, DP, DV: drafts the deed of Fparam.txt (aiRao is the tab LitParam and InitGlo
-    ''' read). Reads the deed (its parameters, the office's, dossier's and deed's files, the tree and
-    ''' the answers recorded), opens it in Word, read-only when it is signed or locked (argument 1),
-    ''' shows the drafting window once the engine holds it, and answers Word's requests until the
-    ''' deed is closed (GereFermetureActe).
-    ''' </summary>
-    Public Sub Rao(ByVal aiRao As Integer)
-        WriteTrace("Rao")
-        gNewInterfaceType = "RAO"
-        gRaoTermo.ShowMe("Ouverture de l'acte...")
-
-        LitParam(gpxGlo, aiRao)
-        InitGlo(aiRao)
-        InitRaoDataProvider()
-        HistoGetNumVersionActe(gAjourBibleHisto, gVersionBibleHisto)
-        VBInitRtf()
-        DocRecupFtp()
-        ' After DocRecupFtp: a deed another user holds may have been switched to "BLOCAGE".
-        VBGetActeSigne()
-        gActeIsReadOnly = gIsActeSigne
-        ArborRecupFtp()
-        GetArboFileName()
-        CAllocInit(gpxRao, gpxGlo, giTypeProd, If(giTypeProd = 0, 0, CInt(gCmdArgs(4))), gNewSumRao)
-        RaoRecupFtp()
-        InitTabClausePerso()
-        Try
-            CalculFiscRecupFtp()
-            ChargeFicCalcul()
-        Catch ex As Exception
-            WriteTrace("Rao : fichiers de calcul absents " & ex.Message)
-        End Try
-        gRaoTermo.ProgressBar1.Increment(30)
-
-        OuvrirActeRao()
-        gRaoTermo.ProgressBar1.Increment(30)
-
-        If gIsActeSigne = 0 Then
-            NewVBCtrlEntreeActe(gNewSumRao)
-            StartMonteFic(gDocName, gSProdList, 1)
-            Try
-                ChargerVarCleDP()
-                ChargerVarCleDiv()
-            Catch ex As Exception
-                WriteTrace("Rao : variables clés " & ex.Message)
-            End Try
-        End If
-
-        gRaoTermo.HideMe()
-        gwNewRao.Show()
-        If gNewUserWindowActive Then NewActiveHiddenWindow()
-        VBCtrlRao()
-
-        DoLoopRao()
-
-        StopMonteFic()
-        If mDtRepWatcher IsNot Nothing Then
-            mDtRepWatcher.EnableRaisingEvents = False
-            mDtRepWatcher.Dispose()
-            mDtRepWatcher = Nothing
-        End If
-        ActeWatcher.EnableRaisingEvents = False
-        ' The locks of the donation and divorce programs this run took are given back.
-        If gBloqueDPCreate = 1 Then KillSecure(cStrPathAFTP & "\exe\Evt\BloqueDP.txt")
-        If gBloqueDVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDV.txt")
-        If gBloqueDIVCreate = 1 Then KillSecure("C:\Pelvimex\Authentic\exe\Evt\BloqueDIV.txt")
-        CDeAlloc(gpxRao)
-        DeInitGlo()
-        Try
-            If gMonWord.Documents.Count = 0 Then CType(gMonWord, Microsoft.Office.Interop.Word._Application).Quit(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
-        Catch ex As Exception
-            WriteTrace("Rao : fermeture de Word " & ex.Message)
-        End Try
-    End Sub
-
-    ''' <summary>
     ''' Opens the deed in a new Word, names its DtRep and Bible version in it (unless read-only),
     ''' tells the add-in RaoVB handles its saving, and builds the AGLAE provider on it.
     ''' </summary>
-    Private Sub OuvrirActeRao()
+    Friend Sub OuvrirActeRao()
         Dim lFichier As String = ""
         VBGetNameLocal(lFichier, gpxGlo, A0PT_DTACTE)
         CreateApplicationWord()
@@ -485,29 +405,13 @@ Module ModRao
         VBGetActeRebalise()
         LireDateSignature()
 
-        Try
-            ' Word's owner file of the deed ("~$" and its name from the third character).
-            ActeWatcher.Path = gActe0Doc.Path
-            ActeWatcher.Filter = "~$" & gActe0Doc.Name.Substring(2)
-            AddHandler ActeWatcher.Deleted, AddressOf OnChangedActe
-            ActeWatcher.EnableRaisingEvents = True
-
-            Dim lDtRep As String = ""
-            VBGetNameLocal(lDtRep, gpxGlo, A0PT_DTREP)
-            mDtRepWatcher = New FileSystemWatcher(Path.GetDirectoryName(lDtRep), Path.GetFileName(lDtRep))
-            mDtRepWatcher.NotifyFilter = NotifyFilters.LastWrite
-            AddHandler mDtRepWatcher.Changed, AddressOf OnDtRepChanged
-            mDtRepWatcher.EnableRaisingEvents = True
-        Catch ex As Exception
-            WriteTrace("Rao : surveillance des fichiers " & ex.Message)
-        End Try
     End Sub
 
     ''' <summary>
     ''' Word's requests for the deed, from exe\Evt\WordToRao.txt (GereEvt handles most), and its
     ''' close, until GereFermetureActe has saved (6) or given up (7) the deed.
     ''' </summary>
-    Private Sub DoLoopRao()
+    Friend Sub DoLoopRao()
         Dim lFileStr As String = ""
         Dim lNameStr As String = ""
         Dim lArgs() As String = Nothing
@@ -515,6 +419,23 @@ Module ModRao
         lWordFS.NotifyFilter = NotifyFilters.LastWrite
         AddHandler lWordFS.Changed, AddressOf OnChanged
         lWordFS.EnableRaisingEvents = True
+        ' DtRep, which Word's variable macros rewrite, goes back to the engine (OnDtRepChanged).
+        Dim lDtRep As String = ""
+        VBGetNameLocal(lDtRep, gpxGlo, A0PT_DTREP)
+        Dim lDtRepFS As FileSystemWatcher = Nothing
+        Try
+            lDtRepFS = New FileSystemWatcher(Path.GetDirectoryName(lDtRep), Path.GetFileName(lDtRep))
+            lDtRepFS.NotifyFilter = NotifyFilters.LastWrite
+            AddHandler lDtRepFS.Changed, AddressOf OnDtRepChanged
+            lDtRepFS.EnableRaisingEvents = True
+            ' Word's owner file of the deed ("~$" and its name from the third character).
+            ActeWatcher.Path = gActe0Doc.Path
+            ActeWatcher.Filter = "~$" & gActe0Doc.Name.Substring(2)
+            AddHandler ActeWatcher.Deleted, AddressOf OnChangedActe
+            ActeWatcher.EnableRaisingEvents = True
+        Catch ex As Exception
+            WriteTrace("Rao : surveillance des fichiers " & ex.Message)
+        End Try
         gWordEvt = 0
         Try
             Do
@@ -546,6 +467,13 @@ Module ModRao
             lWordFS.EnableRaisingEvents = False
             RemoveHandler lWordFS.Changed, AddressOf OnChanged
             lWordFS.Dispose()
+            If lDtRepFS IsNot Nothing Then
+                lDtRepFS.EnableRaisingEvents = False
+                RemoveHandler lDtRepFS.Changed, AddressOf OnDtRepChanged
+                lDtRepFS.Dispose()
+            End If
+            ActeWatcher.EnableRaisingEvents = False
+            RemoveHandler ActeWatcher.Deleted, AddressOf OnChangedActe
         End Try
     End Sub
 
