@@ -424,7 +424,7 @@ Module ModRao
         VBGetNameLocal(lDtRep, gpxGlo, A0PT_DTREP)
         Dim lDtRepFS As FileSystemWatcher = Nothing
         Try
-            lDtRepFS = New FileSystemWatcher(Path.GetDirectoryName(lDtRep), Path.GetFileName(lDtRep))
+            lDtRepFS = New FileSystemWatcher(lDtRep.Substring(0, lDtRep.LastIndexOf("\") + 1), lDtRep.Substring(lDtRep.LastIndexOf("\") + 1))
             lDtRepFS.NotifyFilter = NotifyFilters.LastWrite
             AddHandler lDtRepFS.Changed, AddressOf OnDtRepChanged
             lDtRepFS.EnableRaisingEvents = True

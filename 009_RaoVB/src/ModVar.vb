@@ -174,9 +174,9 @@ Partial Module ModVar
     ''' <summary>
     ''' Puts new values into the variables of the open document aDocName after a fiche changed
     ''' (FicToRao.txt aFicTxt), a drafting or an edit: a variable in state 2 (changed), or any when
-    ''' aMajAddLien = 1, is rewritten; one in state 1 only where the document shows another value;
-    ''' state 0 (unknown) is left. A value that is RTF (origins of title, furniture table) is pasted.
-    ''' aMajDoc is 1 from every caller.
+    ''' aMajAddLien = 1, is rewritten; another only where the document shows a different value; one
+    ''' the engine does not know (state 0) is left. A value that is RTF (origins of title, furniture
+    ''' table) is pasted. aMajDoc is 1 from every caller.
     ''' </summary>
     Public Sub MajDocAfterMonteFic(ByVal aDocName As String, ByVal aFicTxt As String, ByVal aTabNomVar() As String,
                                    ByVal aTabEtatVar() As String, ByVal aTabValVar() As String, ByVal aTabIdVar() As String,
@@ -197,7 +197,7 @@ Partial Module ModVar
             If lValeur Is Nothing Then Continue For
             lValeur = lValeur.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
             For Each lVar As VarDoc In lVars.Where(Function(v) MemeNom(v.Nom, aTabNomVar(i)))
-                If aMajAddLien = 1 OrElse lEtat = "2" OrElse (lEtat = "1" AndAlso lVar.Valeur <> lValeur) Then
+                If lEtat <> "0" AndAlso (aMajAddLien = 1 OrElse lEtat = "2" OrElse lVar.Valeur <> lValeur) Then
                     lChangements.Add(New KeyValuePair(Of VarDoc, String)(lVar, lValeur))
                 End If
             Next
@@ -221,7 +221,7 @@ Partial Module ModVar
     Public Sub AddVarDtRepInDoc()
         Dim lDtRep As String = ""
         VBGetNameLocal(lDtRep, gpxGlo, A0PT_DTREP)
-        EcrireVarDoc(gMonWord.ActiveDocument, "DtRep", Path.GetFileName(lDtRep), True)
+        EcrireVarDoc(gMonWord.ActiveDocument, "DtRep", lDtRep.Substring(lDtRep.LastIndexOf("\") + 1), True)
     End Sub
 
     ''' <summary>
@@ -324,8 +324,8 @@ Partial Module ModVar
     Public Sub WriteVarToRep(ByRef aPath As String, ByRef aNomFic As String, ByVal aNb As Integer, ByVal aTabNom() As String, ByVal aTabVal() As String)
         If aPath = "" OrElse aNomFic = "" Then
             Dim lFichier As String = FichierRep()
-            aPath = Path.GetDirectoryName(lFichier)
-            aNomFic = Path.GetFileName(lFichier)
+            aPath = lFichier.Substring(0, lFichier.LastIndexOf("\"))
+            aNomFic = lFichier.Substring(lFichier.LastIndexOf("\") + 1)
         End If
         Dim lTexte As New StringBuilder
         For i As Integer = 0 To Math.Min(aNb, aTabNom.Length) - 1
@@ -337,7 +337,7 @@ Partial Module ModVar
         Next
         WritingVarToRep = True
         Try
-            SetFic(Path.Combine(aPath, aNomFic), lTexte.ToString())
+            SetFic(aPath.TrimEnd("\"c) & "\" & aNomFic, lTexte.ToString())
         Finally
             WritingVarToRep = False
         End Try
@@ -468,9 +468,9 @@ Partial Module ModVar
     End Sub
 
     ''' <summary>
-    ''' VARACTE: exports the deed's variables (those its last drafting left, valued by the engine:
-    ''' DtRep, fiches, DtVar) as Fichiers\VarActe_n.xml (Variables/TabVar/Var) into the deed's
-    ''' folder on the server.
+    ''' VARACTE: exports the deed's own variables (V_) as its last drafting left them, valued by the
+    ''' engine (DtRep, then the fiches, then DtVar), into the deed-variables fiche (type 26,
+    ''' VarActe_n.txt), which is sent back to the deed's folder.
     ''' </summary>
     Public Sub VarActe()
         WriteTrace("VarActe")
@@ -486,15 +486,24 @@ Partial Module ModVar
         VBGetTabVarFromStartRao(lNom, lEtat, lVal, lId)
         If lNom.Length > 0 Then VBGetTabVarFromC(lNom, lEtat, lVal, lId, 1, 1)
 
-        Dim lVariables As New Variables
-        lVariables.TabVar = Enumerable.Range(0, lNom.Length).Select(Function(i) New Var With {.Nom = lNom(i), .Text = lVal(i)}).ToArray()
-
-        Dim lActe As String = ""
-        VBGetNameLocal(lActe, gpxGlo, A0PT_DTACTE)
-        Dim lNomFic As String = "VarActe_" & Path.GetFileNameWithoutExtension(lActe).Substring(Path.GetFileNameWithoutExtension(lActe).LastIndexOf("_") + 1) & ".xml"
-        SerializeObjectUtf8("C:\Pelvimex\Authentic\Fichiers\" & lNomFic, lVariables)
-        SDosFileSendFtp(lNomFic)
-        KillSecure("C:\Pelvimex\Authentic\Fichiers\" & lNomFic)
+        Dim lFichier As String = ""
+        VBGetNameLocal(lFichier, gpxGlo, A0PT_VARACTE)
+        Dim lEntrees As List(Of KeyValuePair(Of String, String)) = Nothing
+        LireRep(lFichier, lEntrees)
+        For i As Integer = 0 To lNom.Length - 1
+            Dim lNomVar As String = If(lNom(i), "").TrimStart(":"c)
+            If Not lNomVar.StartsWith("V_") OrElse String.IsNullOrEmpty(lVal(i)) Then Continue For
+            Dim lPos As Integer = lEntrees.FindIndex(Function(e) e.Key IsNot Nothing AndAlso String.Equals(e.Key, lNomVar, StringComparison.OrdinalIgnoreCase))
+            If lPos >= 0 Then
+                lEntrees(lPos) = New KeyValuePair(Of String, String)(lEntrees(lPos).Key, lVal(i))
+            Else
+                lEntrees.Add(New KeyValuePair(Of String, String)(lNomVar, lVal(i)))
+            End If
+        Next
+        Dim lPath As String = lFichier.Substring(0, lFichier.LastIndexOf("\"))
+        Dim lNomFic As String = lFichier.Substring(lFichier.LastIndexOf("\") + 1)
+        WriteVarToRep(lPath, lNomFic, lEntrees.Count, lEntrees.Select(Function(e) If(e.Key, "")).ToArray(), lEntrees.Select(Function(e) e.Value).ToArray())
+        FileSendFtp("C:\Pelvimex\Authentic\Fichiers", A0PT_VARACTE)
         VBGloCleanPoste()
         DeInitGlo()
     End Sub
