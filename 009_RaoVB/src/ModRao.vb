@@ -488,11 +488,12 @@ Module ModRao
             Case "FORCEDEMARRAGERAO"
                 Exit Sub
             Case "DEMARRAGERAO"
-                If gIsActeSigne = 1 Then
-                    VBCtrlRao()
-                Else
+                If gIsActeSigne = 0 Then
+                    ' Whatever Word asked during the drafting stays pending for this loop.
                     TraiteRao()
+                    Exit Sub
                 End If
+                VBCtrlRao()
             Case "SUITEDP"
                 EtatDP = ""
                 CtrlBloqueDP()
