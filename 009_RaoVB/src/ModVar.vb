@@ -437,22 +437,25 @@ Partial Module ModVar
         VBCGetDtRep(gpxGlo)
         VBInitRtf()
 
+        ' Argument 1, a signature date or "BLOCAGE", opens the deed read-only.
+        VBGetActeSigne()
         Dim lFichier As String = ""
         VBGetNameLocal(lFichier, gpxGlo, A0PT_DTACTE)
         CreateApplicationWord()
-        gActe0Doc = OpenDocSecure(gMonWord, lFichier, gCmdArgs(1) <> "")
+        gActe0Doc = OpenDocSecure(gMonWord, lFichier, gIsActeSigne = 1)
         gActe0Win = gActe0Doc.ActiveWindow
         gDocName = gActe0Doc.Name
         gDocNameOri = gDocName
         gActe0Doc.Activate()
         AddVarDtRepInDoc()
         gMonWord.Run("WordStartCancelSave", gDocName, Process.GetCurrentProcess.Id)
+        Dim lTexteAvant As String = gActe0Doc.Content.Text
 
         gwDialVar = New FenSaisieVar
         gwDialVar.ShowDialog()
 
         gMonWord.Run("WordStopCancelSave", gDocName, Process.GetCurrentProcess.Id)
-        If gCmdArgs(1) = "" AndAlso Not gActe0Doc.Saved Then
+        If gIsActeSigne = 0 AndAlso gActe0Doc.Content.Text <> lTexteAvant Then
             gMonWord.Run("NewRepVar")
             ContentSaveSecure(gActe0Doc)
             CopyFic("C:\Pelvimex\Authentic\Fichiers\" & gDocNameOri, "C:\Pelvimex\Authentic\Fichiers\SAV_" & gDocNameOri)
