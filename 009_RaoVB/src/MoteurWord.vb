@@ -1,6 +1,7 @@
 Imports System.Threading
 Imports Common.Logging
-Imports Telmenia.Utile.Logging
+Imports Authentic.Utile.Logging
+Imports Telmenia = Authentic
 Imports Word = Microsoft.Office.Interop.Word
 Partial Public Class MoteurWord
 
