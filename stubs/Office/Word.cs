@@ -982,7 +982,8 @@ namespace Microsoft.Office.Interop.Word
         public int Start { get { return debut; } set { Placer(value, Math.Max(value, fin)); } }
         public int End { get { return fin; } set { Placer(Math.Min(debut, value), value); } }
         public string Text { get { return Edition.Texte(this); } set { Edition.DefinirTexte(this, value); } }
-        public Find Find { get { return new Find(this); } }
+        public Find Find { get { return find ?? (find = new Find(this)); } }
+        Find find;
         public Font Font { get { return new Font(this); } }
         public ParagraphFormat ParagraphFormat { get { return new ParagraphFormat(this); } }
         public Paragraphs Paragraphs { get { return new Paragraphs(doc, debut, fin); } }
@@ -1016,7 +1017,8 @@ namespace Microsoft.Office.Interop.Word
         public int End { get { return fin; } set { Placer(Math.Min(debut, value), value); } }
         public Range Range { get { return new Range(Document, debut, fin); } }
         public string Text { get { return Edition.Texte(this); } set { Edition.DefinirTexte(this, value); } }
-        public Find Find { get { return new Find(this); } }
+        public Find Find { get { return find ?? (find = new Find(this)); } }
+        Find find;
         public Font Font { get { return new Font(this); } }
         public ParagraphFormat ParagraphFormat { get { return new ParagraphFormat(this); } }
         public HeaderFooter HeaderFooter { get { return Document.HeaderFooter; } }
