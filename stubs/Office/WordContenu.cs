@@ -118,7 +118,6 @@ namespace Microsoft.Office.Interop.Word
         static readonly HashSet<string> MotsCar = new HashSet<string> { "b", "i", "ul", "ulnone", "uld", "uldb", "ulw", "ulth", "uldash", "strike", "striked", "f", "fs", "cf", "cb", "chcbpat", "highlight", "caps", "scaps", "super", "sub", "nosupersub", "up", "dn", "expnd", "expndtw", "kerning", "charscale", "lang", "langfe", "langnp", "langfenp", "cs", "outl", "shad", "embo", "impr", "loch", "hich", "dbch", "af", "afs", "ab", "ai" };
         static readonly HashSet<string> MotsPar = new HashSet<string> { "ql", "qr", "qc", "qj", "li", "ri", "fi", "lin", "rin", "sb", "sa", "sl", "slmult", "keep", "keepn", "s", "tx", "tqr", "tqc", "tqdec", "tldot", "tlhyph", "tlul", "tlth", "tleq", "tb", "intbl", "widctrl", "nowidctl", "outlinelevel", "pagebb", "hyphpar", "faauto", "adjustright", "aspalpha", "aspnum", "itap", "nooverflow", "sbauto", "saauto", "contextualspace", "rtlpar", "ltrpar", "brdrt", "brdrb", "brdrl", "brdrr", "box", "shading", "cbpat", "cfpat", "ls", "ilvl" };
         static readonly HashSet<string> Entetes = new HashSet<string> { "fonttbl", "colortbl", "stylesheet", "listtable", "listoverridetable", "header", "headerl", "headerr", "headerf", "footer", "footerl", "footerr", "footerf", "latentstyles", "pgdsctbl", "rsidtbl", "themedata", "colorschememapping", "defchp", "defpap", "xmlnstbl", "mmathPr", "revtbl" };
-        static readonly HashSet<string> Ignores = new HashSet<string> { "info", "generator", "datastore", "filetbl", "nonshppict", "fldtype", "bkmkcolf", "bkmkcoll", "annotation", "atnid", "atnauthor", "xmlopen", "xmlclose", "pnseclvl", "listtext", "pntext", "wgrffmtfilter", "panose", "falt", "fname", "ftnsep", "ftnsepc", "ftncn", "aftnsep", "aftnsepc", "aftncn", "template", "oldcprops", "oldpprops", "oldtprops", "oldsprops", "pn", "sp", "sn", "sv" };
         static readonly HashSet<string> Premiers = new HashSet<string> { "rtf", "ansi", "mac", "pc", "pca", "deff", "fromtext", "fromhtml" };
         static readonly HashSet<string> Objets = new HashSet<string> { "pict", "shppict", "object", "shp", "footnote" };
 
@@ -173,7 +172,7 @@ namespace Microsoft.Office.Interop.Word
                         int fin = FinGroupe(s, i);
                         string brut = s.Substring(i, fin - i + 1);
                         if (Entetes.Contains(mot)) entete.Append(brut);
-                        else if (mot != "nonshppict") { Contenu.Ajouter(mot == "footnote" ? '\u0002' : '\u0001', FormatCourant(etat)); Contenu.Objets.Add(brut); }
+                        else { Contenu.Ajouter(mot == "footnote" ? '\u0002' : '\u0001', FormatCourant(etat)); Contenu.Objets.Add(brut); }
                         etat = pile.Pop();
                         i = fin;
                     }
