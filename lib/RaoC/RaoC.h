@@ -68,6 +68,9 @@ I32 VBCDtChoixCtrlPartie(XVBCGlo *g, XVBC *r);                                  
 I32 VBCDtChoixCtrlPosRep(XVBCGlo *g, XVBC *r);                                         /* _VBCDtChoixCtrlPosRep@8 */
 I32 VBCGetSumRaoOld(I32 *sum, XVBCGlo *g);                                             /* _VBCGetSumRaoOld@8 */
 I32 VBCSetSumRaoNew(XVBCGlo *g, I32 sum);                                              /* _VBCSetSumRaoNew@8 */
+I32 CAllocInit(XVBC *r, XVBCGlo *g, I32 typeArbor, I32 numProd, I32 *sum);           /* _CAllocInit@20 */
+I32 CDeAlloc(XVBC *r);                                                                 /* _CDeAlloc@4 */
+I32 GetTache(XVBC *r, XVBCGlo *g);                                                     /* _GetTache@8 */
 I32 VBCResetRao(XVBC *r);                                                              /* _VBCResetRao@4 */
 I32 MenuSuivant(XVBC *r);                                                              /* _MenuSuivant@4 */
 I32 MenuPrecedent(XVBC *r);                                                            /* _MenuPrecedent@4 */
@@ -112,7 +115,7 @@ I32 GetTabContact(XVBCTABVARIABLE *t, XVBCGlo *g, XVBC *r);                     
 /* ---- shared inside the engine ---- */
 #pragma GCC visibility push(hidden)
 #define FICHIERS "C:\\Pelvimex\\Authentic\\Fichiers\\"
-enum { T_INDEXAUTRE = 6, T_CONTACT = 7, T_BIEN = 8, T_INTERV = 11 };
+enum { T_INDEXAUTRE = 6, T_CONTACT = 7, T_BIEN = 8, T_GETNEXTTACHE = 9, T_INTERV = 11 };
 
 /* util.c */
 int raocLock(void);
@@ -162,6 +165,7 @@ typedef struct {
 } Arbor;
 extern Arbor gArbor;
 void arborEnsure(void);
+void arborFree(void);
 int menuByName(const char *nom);
 int blockByCode(int code);
 int blockByName(const char *nom);                     /* INDEXAnn or INDEXEn */

@@ -7,7 +7,7 @@
 
 Arbor gArbor;
 
-static void arborFree(void)
+void arborFree(void)
 {
     for (int i = 0; i < gArbor.nparts; i++) free(gArbor.parts[i]);
     for (int i = 0; i < gArbor.nmenus; i++) {
@@ -108,6 +108,7 @@ void arborEnsure(void)
     gArbor.path = xstrdup(path);
     gArbor.stamp = stamp;
     char *text = readText(path);
+    gArbor.sum = text ? VBCStrSum(text) : 0;   /* the tree's checksum, before the parse cuts the text */
     if (text) arborParse(text);
     free(text);
 }

@@ -341,20 +341,78 @@ static I32 askAt(XVBC *r, int p, int o)
     return r->VBCWhatToDo = 1;
 }
 
-/* Reset la sturcture XVBC: a new pass from the tree's first step. */
-I32 VBCResetRao(XVBC *r)
+/* The exchange structure without a pass: what RaoVB reads of it is empty (the engine's strings and
+ * tables it handed out are RaoVB's to free). */
+static void xvbcClear(XVBC *r)
 {
-    LOCKED;
-    walkArrays();
     memset(&r->VBCWhatToAff, 0, sizeof r->VBCWhatToAff);
     memset(&r->VBCClause, 0, sizeof r->VBCClause);
     memset(&r->VBCPartie, 0, sizeof r->VBCPartie);
     memset(&r->VBCMenuRep, 0, sizeof r->VBCMenuRep);
     memset(&r->VBCIndex, 0, sizeof r->VBCIndex);
     r->VBCWhatToAff.VbLastRep = -1;
+}
+
+/* The drafting's answers, occurrences, checksums and pass, all dropped. */
+static void walkFree(void)
+{
+    while (gNAns) ansDel(&gAns[gNAns - 1]);
+    free(gAns); free(gOccs); free(gHist); free(gReplay); free(gClosed);
+    gAns = NULL; gOccs = NULL; gHist = NULL; gReplay = NULL; gClosed = NULL;
+    gCAns = gNOccs = gCOccs = gNHist = gCHist = gWalkBlocks = 0;
+    gPos = gIdxBlock = -1;
+    gOcc = gIdxOcc = 0;
+    gSumOld = gSumNew = gSumNewSet = 0;
+}
+
+/* Allocation et initialisation Sucture: the tree of the deed's nature (typeArbor 0) or of product
+ * numProd is loaded for the drafting, with no answer nor occurrence yet (VBCGetDtChoix and
+ * VBCGetDtIndexa read the deed's); *sum is its checksum (RaoVB's new sum, VBCSetSumRaoNew).
+ * 0 when the tree was read. */
+I32 CAllocInit(XVBC *r, XVBCGlo *g, I32 typeArbor, I32 numProd, I32 *sum)
+{
+    LOCKED;
+    int rc = VBCGetArboFileName(g, NULL, 0, typeArbor, numProd);
+    walkFree();
+    arborFree();
+    walkArrays();
+    xvbcClear(r);
+    r->VBCWhatToDo = 0;
+    if (sum) *sum = gArbor.sum;
+    return rc || !gArbor.nsteps;
+}
+
+/* Libére la Structure XVBC: what CAllocInit and the drafting hold goes; a later call loads the tree again. */
+I32 CDeAlloc(XVBC *r)
+{
+    LOCKED;
+    walkFree();
+    arborFree();
+    if (r) {
+        xvbcClear(r);
+        r->VBCWhatToDo = 0;
+    }
+    return 0;
+}
+
+/* Reset la sturcture XVBC: a new pass from the tree's first step. */
+I32 VBCResetRao(XVBC *r)
+{
+    LOCKED;
+    walkArrays();
+    xvbcClear(r);
     gNHist = 0;
     gIdxBlock = -1;
     setPosition(r, -1, 0);
+    return advance(r);
+}
+
+/* The task after the step the pass was put on (VBCWhatToDo 9, KGETNEXTTACHE, left by ResetIndex,
+ * SetMenuCourToLastMenu and NewSetPosMenuINDEXFOfHistMenu): the same as MenuSuivant from there. */
+I32 GetTache(XVBC *r, XVBCGlo *g)
+{
+    LOCKED;
+    (void)g;
     return advance(r);
 }
 
@@ -695,7 +753,7 @@ I32 ModifMenuCour(XVBC *r)
     return askAt(r, p, ST[p].block >= 0 ? r->VBCIndex.VbIdxNum : 0);
 }
 
-/* The pass stands on the last answered menu (not an index); MenuSuivant goes on from there. */
+/* The pass stands on the last answered menu (not an index); GetTache or MenuSuivant goes on from there. */
 I32 SetMenuCourToLastMenu(XVBC *r)
 {
     LOCKED;
@@ -705,7 +763,7 @@ I32 SetMenuCourToLastMenu(XVBC *r)
     while (k >= 0 && rows[k].menu < 0) k--;
     setPosition(r, k >= 0 ? rows[k].pos : -1, k >= 0 ? rows[k].occ : 0);
     free(rows);
-    return r->VBCWhatToDo = 0;
+    return r->VBCWhatToDo = T_GETNEXTTACHE;
 }
 
 /* Drops the answers from (posMenu, numIdx) to the end: how many answers and occurrences went. */
@@ -855,7 +913,7 @@ I32 AjoutIndex(XVBC *r, I32 lastIdx)
     return 0;
 }
 
-/* The drafter stops giving occurrences of block VbIcode: the pass stands at the block's end. */
+/* The drafter stops giving occurrences of block VbIcode: the pass stands at the block's end (task 9). */
 I32 ResetIndex(XVBC *r)
 {
     LOCKED;
@@ -869,6 +927,7 @@ I32 ResetIndex(XVBC *r)
     gReplay[b] = occCount(gArbor.blocks[b].code);
     gPos = gArbor.blocks[b].stepF;
     gOcc = 0;
+    r->VBCWhatToDo = T_GETNEXTTACHE;
     return 0;
 }
 
@@ -927,8 +986,8 @@ I32 NewSupprDtIdx(XVBC *r)
     return 0;
 }
 
-/* The pass stands at the end of occurrence VbIdxNum of the block; MenuSuivant goes on from there
- * (the next occurrence, another one asked, or past the block). */
+/* The pass stands at the end of occurrence VbIdxNum of the block; GetTache or MenuSuivant goes on
+ * from there (the next occurrence, another one asked, or past the block). */
 I32 NewSetPosMenuINDEXFOfHistMenu(XVBC *r)
 {
     LOCKED;
@@ -936,7 +995,7 @@ I32 NewSetPosMenuINDEXFOfHistMenu(XVBC *r)
     int b = blockSel(r);
     if (b < 0) return -1;
     setPosition(r, gArbor.blocks[b].stepF, r->VBCIndex.VbIdxNum);
-    return r->VBCWhatToDo = 0;
+    return r->VBCWhatToDo = T_GETNEXTTACHE;
 }
 
 /* Retour ligne derniere index normal: block icode is open again, its occurrences are asked for once more. */
