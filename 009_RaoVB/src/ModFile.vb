@@ -151,7 +151,7 @@ Module ModFile
         monProcess.StartInfo.FileName = "cmd.exe"
 
 
-        monProcess.StartInfo.Arguments = "/C """ & "COPY """ & SrcFile & """ """ & DestFile & """"""
+        monProcess.StartInfo.Arguments = "/C COPY """ & SrcFile & """ """ & DestFile & """"
         monProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
         monProcess.StartInfo.UseShellExecute = False
         monProcess.StartInfo.CreateNoWindow = True
