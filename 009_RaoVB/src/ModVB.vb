@@ -106,7 +106,7 @@ Module ModVB
 		gFullImport = VBCDtChoixCtrlPartie(gpxGlo, gpxRao)
 		ReDim gTabTagMenuIdxImport(gpxRao.VBCMenuRep.VbMenuRepNb - 1)
 		For i = 0 To gpxRao.VBCMenuRep.VbMenuRepNb - 1
-			piTag = System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, i * 4)
+			piTag = System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, i * IntPtr.Size)
 			gTabTagMenuIdxImport(i) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(piTag) & "-" & System.Runtime.InteropServices.Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabIdx, i * 4)
 			System.Runtime.InteropServices.Marshal.FreeCoTaskMem(piTag)
 		Next i
@@ -405,7 +405,7 @@ Module ModVB
 					NomClauseAnnexe = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(pTabClause)
 					System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pTabClause)
 					NomClause = NomMenu & "-" & iIndexe & "-" & NomClauseAnnexe
-					j += 4
+					j += IntPtr.Size
 
 
 					WriteTrace("  Insertion Clause : " & NomClause & " apres le menu : " & ModNewRao.gNewLastMenuRao & "-" & ModNewRao.gNewLastIndexRao & "-")
@@ -1323,6 +1323,28 @@ Module ModVB
 			iRetVB = 1
 		End Try
 		SetClipRtf(aBlocRtfOri)
+		Return iRetVB
+	End Function
+
+	''' <summary>
+	'''   Pastes like PutToClipRtf a block whose content ends with the "Sel" bookmark followed by the
+	'''   text "NE PAS SUPPRIMER" (the AGLAE buffer's block): that text is removed and the cursor left
+	'''   at the end of the bookmark, after the content pasted.
+	''' </summary>
+	Public Function NewPutToClipRtf(ByVal aDocName As String, ByRef aPasUtilise As Word.Window, ByVal BlocRtf As String, ByVal aFileName As String) As Integer
+		Dim iRetVB As Integer = PutToClipRtf(aDocName, aPasUtilise, BlocRtf, aFileName, 0)
+		Try
+			Dim lDoc As Word.Document = gMonWord.Documents(aDocName)
+			If lDoc.Bookmarks.Exists("Sel") Then
+				Dim lFin As Integer = lDoc.Bookmarks("Sel").Range.End
+				Dim lMarque As Word.Range = lDoc.Range(lFin, lFin + "NE PAS SUPPRIMER".Length)
+				If lMarque.Text = "NE PAS SUPPRIMER" Then lMarque.Delete()
+				lDoc.Bookmarks("Sel").Delete()
+				lDoc.Range(lFin, lFin).Select()
+			End If
+		Catch ex As Exception
+			WriteTrace("Echec NewPutToClipRtf : " & ex.Message)
+		End Try
 		Return iRetVB
 	End Function
 
@@ -2987,7 +3009,7 @@ Module ModVB
 						NomClauseAnnexe = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(pTabClause)
 						System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pTabClause)
 						NomClause = NomMenu & "-" & iIndexe & "-" & NomClauseAnnexe
-						j += 4
+						j += IntPtr.Size
 
 						If gTabInsertNomClause(i) <> NomClause Then
 							bMenuClause = 0
