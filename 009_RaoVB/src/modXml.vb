@@ -677,19 +677,19 @@ Partial Module ModXml
                         End If
                     Next
                 Case "emdash"
-                    Texte("—")
+                    Texte(ChrW(&H2014))
                 Case "endash"
-                    Texte("–")
+                    Texte(ChrW(&H2013))
                 Case "bullet"
-                    Texte("•")
+                    Texte(ChrW(&H2022))
                 Case "lquote"
-                    Texte("‘")
+                    Texte(ChrW(&H2018))
                 Case "rquote"
-                    Texte("’")
+                    Texte(ChrW(&H2019))
                 Case "ldblquote"
-                    Texte("“")
+                    Texte(ChrW(&H201C))
                 Case "rdblquote"
-                    Texte("”")
+                    Texte(ChrW(&H201D))
                 Case Else
                     If Array.IndexOf(cIgnores, lMot) >= 0 Then mEtat.Ignore = True
             End Select
