@@ -1,4 +1,5 @@
 Imports System.IO
+Imports IO = System.IO
 Imports Authentic.Outils.OutilsException
 Imports Authentic.Utile
 Imports System.Xml.Serialization
