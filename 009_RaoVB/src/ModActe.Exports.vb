@@ -29,16 +29,16 @@ Partial Module ModActe
     End Function
 
     ''' <summary>
-    ''' EXPORTACTETXT: the deed's text (its tagged text without the tags, ModXml.GetBlocActe), in
-    ''' ISO-8859-1 beside the deed (AC_n.txt) in its sub-folder on the server. 0 once sent, 1 when
-    ''' there is no deed.
+    ''' EXPORTACTETXT: the deed's text (its tagged text without the tags, ModXml.GetBlocActe, a
+    ''' table's cells separated by a tab), in ISO-8859-1 beside the deed (AC_n.txt) in its
+    ''' sub-folder on the server. 0 once sent, 1 when there is no deed.
     ''' </summary>
     Public Function ExportActeTxt() As Integer
         Dim lActe As String = GetFichierActe()
         If lActe = "" Then Return 1
 
         Dim lMarge As String = ""
-        Dim lTexte As String = Regex.Replace(ModXml.GetBlocActe(lActe, lMarge, lMarge, lMarge, lMarge), "<\$.*?\$>", "")
+        Dim lTexte As String = Regex.Replace(ModXml.GetBlocActe(lActe, lMarge, lMarge, lMarge, lMarge).Replace("<$FCELL$>", vbTab), "<\$.*?\$>", "")
         Dim lNom As String = Path.GetFileNameWithoutExtension(lActe) & ".txt"
         ModFile.SetFic("C:\Pelvimex\Authentic\Fichiers\" & lNom, lTexte)
         SDosFileSendFtp(lNom)

@@ -885,15 +885,16 @@ Module ModPdf
 
     ''' <summary>
     ''' ENVOITELEPDF: the deed (Fparam.txt type 25) as a PDF through CreerPdf. Of its tagged text
-    ''' (ModXml.GetBlocActe) only the page marks stay, lines are cut at 80 characters, and AC_n.pdf
-    ''' is written beside the deed and sent to its sub-folder.
+    ''' (ModXml.GetBlocActe) only the page marks stay (a table's cells are separated by a tab),
+    ''' lines are cut at 80 characters, and AC_n.pdf is written beside the deed and sent to its
+    ''' sub-folder.
     ''' </summary>
     Public Sub ExportActePdf()
         Dim lActe As String = GetFichierActe()
         If lActe = "" Then Exit Sub
 
         Dim lMarge As String = ""
-        Dim lTexte As String = System.Text.RegularExpressions.Regex.Replace(ModXml.GetBlocActe(lActe, lMarge, lMarge, lMarge, lMarge), "<\$(?!P\$>).*?\$>", "")
+        Dim lTexte As String = System.Text.RegularExpressions.Regex.Replace(ModXml.GetBlocActe(lActe, lMarge, lMarge, lMarge, lMarge).Replace("<$FCELL$>", vbTab), "<\$(?!P\$>).*?\$>", "")
         Dim lNom As String = Path.GetFileNameWithoutExtension(lActe) & ".pdf"
         CreerPdf("C:\Pelvimex\Authentic\Fichiers\" & lNom, InsertCrAt70Car(lTexte))
         SDosFileSendFtp(lNom)

@@ -124,9 +124,9 @@ Module ModWindows
     Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Long
     ''' <summary>
     ''' FILTREDOC: when a window whose title holds pTitre is open (a RaoVB or its Word left
-    ''' blocked), asks what to do with the other RaoVB processes: Oui ends them at once, Non asks
-    ''' them to close their window (a forced close, not advised). 0 when no such window is open,
-    ''' 1 otherwise.
+    ''' blocked), asks what to do with the other RaoVB processes of the session: Oui ends them at
+    ''' once, Non asks them to close their window (a forced close, not advised). 0 when no such
+    ''' window is open, 1 otherwise.
     ''' </summary>
     Public Function FiltreDoc(ByVal pTitre As String) As Integer
         Dim lFenetres As ArrayList = Nothing
@@ -135,10 +135,17 @@ Module ModWindows
         Dim lReponse As MsgBoxResult = MsgBox("Cliquer sur le bouton ""Oui"" pour tuer immédiatement le processus," & vbCrLf &
                                               "ou sur le bouton ""Non"" pour tenter tout de même de forcer la fermeture (non conseillé).",
                                               MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "RaoVB V1.0 est ouvert")
-        For Each lProcessus As Process In Process.GetProcessesByName("RaoVB")
-            If lProcessus.Id <> Process.GetCurrentProcess().Id Then
-                If lReponse = MsgBoxResult.Yes Then lProcessus.Kill() Else lProcessus.CloseMainWindow()
-            End If
+        ' A RaoVB process is known by its RaoVB.exe module, which is also how it shows under a runtime
+        ' that names the process after itself.
+        For Each lProcessus As Process In Process.GetProcesses()
+            Try
+                If lProcessus.Id <> Process.GetCurrentProcess().Id AndAlso
+                   lProcessus.Modules.Cast(Of ProcessModule)().Any(Function(m) String.Equals(m.ModuleName, "RaoVB.exe", StringComparison.OrdinalIgnoreCase)) Then
+                    If lReponse = MsgBoxResult.Yes Then lProcessus.Kill() Else lProcessus.CloseMainWindow()
+                End If
+            Catch ex As Exception
+                ' A process this user may not look into is not a RaoVB of his.
+            End Try
         Next
         Return 1
     End Function
