@@ -419,11 +419,11 @@ Partial Module ModXml
 
     ''' <summary>
     ''' TEST: the deed's values exported as Acte+.xml (ExportPervalXml) must read back through the
-    ''' serialiser's classes: 0 when they do, 1 otherwise.
+    ''' serialiser's classes: 0 when they do, 1 when the export or the reading fails (traced).
     ''' </summary>
     Public Function Test() As Integer
-        ExportPervalXml()
         Try
+            ExportPervalXml()
             Return If(DeSerializeObject("C:\Pelvimex\Authentic\Fichiers\Acte+.xml", GetType(acte)) Is Nothing, 1, 0)
         Catch ex As Exception
             WriteTrace("ECHEC ModXml.Test : " & ex.Message)
