@@ -1,13 +1,13 @@
-Imports Telmenia.FtpRedact
-Imports Telmenia.FtpRedact.Asp
-Imports Telmenia.Portail
-Imports Telmenia.Portail.Services.Rao
-Imports Telmenia.Portail.Services.Rest.Rao
+Imports Authentic.IO.FtpRedact
+Imports Authentic.FtpRedact.Asp
+Imports Authentic.Portail
+Imports Authentic.Portail.Services.Rao
+Imports Authentic.Portail.Services.Rest.Rao
 
 Imports Common.Logging
-Imports Telmenia.Utile.Logging
+Imports Authentic.Utile.Logging
 
-Imports Telmenia.Utile.IO
+Imports Authentic.Utile.IO
 
 ''' <summary>Cette classe permet de centraliser l'ensemble des fournisseur de fichiers présent dans la solution Rao.
 ''' </summary>
@@ -102,7 +102,7 @@ Public Class RaoFileProvider
         Me.TeleacteFileProvider = Me.ActeProvider.TeleacteFileProvider
 
         'Construction d'AglaeProvider
-        Dim TelmeniaToken As New TelmeniaToken(gAsp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
+        Dim TelmeniaToken As New AuthenticToken(gAsp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
         ' The token uses gAsp's base URL, as does the file provider above.
         Me.AglaeProvider = New AglaeService(TelmeniaToken)
 
@@ -124,7 +124,7 @@ Public Class RaoFileProvider
 
         ' "...\Container12\Dossier345\Sous6" gives Container12, Dossier345 and Sous6. Prefixes are
         ' matched without regard to case, and a later matching segment replaces an earlier one.
-        For Each Element As String In Telmenia.Utile.StringEx.Split(pSousDir, "\", StringSplitOptions.None)
+        For Each Element As String In Authentic.Utile.StringEx.Split(pSousDir, "\", StringSplitOptions.None)
 
             ' Checked in this order, so a segment is classed by the first prefix that matches.
             If Element.ToLower.StartsWith("container") Then
@@ -155,7 +155,7 @@ Public Class RaoFileProvider
         Dim TeleacteFileProvider As ITeleacteFileProvider = ActeProvider.TeleacteFileProvider
 
         'Construction d'AglaeProvider
-        Dim TelmeniaToken As New TelmeniaToken(gAsp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
+        Dim TelmeniaToken As New AuthenticToken(gAsp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
 
         Dim AglaeProvider As New AglaeService(TelmeniaToken)
 
@@ -171,11 +171,11 @@ Public Class RaoFileProvider
 
         Dim FparamFileInfo As New IO.FileInfo(pCheminFparam)
 
-        Dim Etude As New Telmenia.Data.Etude()
+        Dim Etude As New Authentic.Data.Etude()
         ' The Fparam file is read with a new default Etude.
-        Dim FichierFparam As New Telmenia.Data.Rao.Fichiers.Actes.FichierActe(FparamFileInfo, Etude)
+        Dim FichierFparam As New Authentic.Data.Rao.Fichiers.Actes.FichierActe(FparamFileInfo, Etude)
 
-        Dim ActeParam As Telmenia.Notariat.Actes.Acte = FichierFparam.Lire
+        Dim ActeParam As Authentic.Notariat.Actes.Acte = FichierFparam.Lire
 
 
         ' The sub-folder path and acte Id read from the file decide the provider chain.
@@ -185,7 +185,7 @@ Public Class RaoFileProvider
 
     ''' <summary>Cette sous fonction permet de construire une instance de RaoFileProvider.</summary>
     ''' <param name="pActe">Fichier acte pour afficher les chemins.</param>
-    Public Shared Function CreateWithActe(ByVal pActe As Telmenia.Notariat.Actes.Acte) As RaoFileProvider
+    Public Shared Function CreateWithActe(ByVal pActe As Authentic.Notariat.Actes.Acte) As RaoFileProvider
 
         ' Same as CreateWithFParam, but without reading a file.
         Return CreateWithSousActe(pActe.CheminCompletSousDossier, pActe.Id)
@@ -197,9 +197,9 @@ Public Class RaoFileProvider
     Public Shared Function Create(ByVal asp As Asp.AccesAsp) As RaoFileProvider
         ' Uses the given asp and a fixed folder, not gAsp and the RepertoireTravail setting; only
         ' the study-level providers and Aglae are set.
-        Dim FtpRedact As New AspFtpRedactFileProvider(asp, New IO.DirectoryInfo("C:\Pelvimex\Telmenia\Fichiers\"))
+        Dim FtpRedact As New AspFtpRedactFileProvider(asp, New IO.DirectoryInfo("C:\Pelvimex\Authentic\Fichiers\"))
         Dim EtudeProvider As IEtudeFileProvider = FtpRedact.CreateEtudeProvider("")
-        Dim TelmeniaToken As New TelmeniaToken(asp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
+        Dim TelmeniaToken As New AuthenticToken(asp.BaseServerUrl, "AGLAE_APP_TOKEN_PLACEHOLDER")
         Dim AglaeProvider As New AglaeService(TelmeniaToken)
         Return New RaoFileProvider(FtpRedact, EtudeProvider, AglaeProvider)
     End Function
