@@ -211,11 +211,11 @@ Public Class ClassAglaeBuffer
                     Dim varG As VariableGeneree = bufferVarDic.GetOrAddVariableGeneree(realvar, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
                     lstVariables_Buffer.Add(varG)
                     'Si existe montant mobilier 
-                    If realvar Is Acte.MontantMobilierModifiable Then
-                        varG = bufferVarDic.GetOrAddVariableGeneree(Acte.MontantMobilier, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
+                    If realvar Is Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierModifiable Then
+                        varG = bufferVarDic.GetOrAddVariableGeneree(Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilier, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
                         lstVariables_Buffer.Add(varG)
-                    ElseIf realvar Is Acte.MontantMobilierEnLettresModifiable Then
-                        varG = bufferVarDic.GetOrAddVariableGeneree(Acte.MontantMobilierEnLettres, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
+                    ElseIf realvar Is Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierEnLettresModifiable Then
+                        varG = bufferVarDic.GetOrAddVariableGeneree(Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierEnLettres, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
                         lstVariables_Buffer.Add(varG)
                     End If
                 End If
@@ -269,14 +269,14 @@ Public Class ClassAglaeBuffer
                         ' A value for the base montant mobilier also seeds the modifiable variant,
                         ' but only while that variant is empty. The seeded values are then sent
                         ' back through AjoutVarDtRep.
-                        If VarG.Variable Is Acte.MontantMobilier Then
-                            Dim montmb As VariableGeneree = bufferVarDic.GetVariableGeneree(Acte.MontantMobilierModifiable, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
+                        If VarG.Variable Is Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilier Then
+                            Dim montmb As VariableGeneree = bufferVarDic.GetVariableGeneree(Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierModifiable, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
                             If String.IsNullOrEmpty(montmb.Value) Then
                                 montmb.Value = VarG.Value
                                 lstAjouter.Add(montmb)
                             End If
-                        ElseIf VarG.Variable Is Acte.MontantMobilierEnLettres Then
-                            Dim montmbl As VariableGeneree = bufferVarDic.GetVariableGeneree(Acte.MontantMobilierEnLettresModifiable, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
+                        ElseIf VarG.Variable Is Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierEnLettres Then
+                            Dim montmbl As VariableGeneree = bufferVarDic.GetVariableGeneree(Authentic.Rao.Data.Variables.Notariat.Actes.Acte.MontantMobilierEnLettresModifiable, CInt(IIf(aiIndexe = 0, 1, aiIndexe)))
                             If String.IsNullOrEmpty(montmbl.Value) Then
                                 montmbl.Value = VarG.Value
                                 lstAjouter.Add(montmbl)

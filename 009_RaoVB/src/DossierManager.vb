@@ -26,7 +26,7 @@ Public Class DossierManager
     Private id As String
     Private fichier As FileInfo
     Private fichierServeur As String
-    Private acte As Acte
+    Private acte As Authentic.Notariat.Actes.Acte
 #End Region
 
     Public Sub New(token As AuthenticToken)
@@ -124,7 +124,7 @@ Public Class DossierManager
             ' == On met à jour l'objet F="AC_Notariat" ==
             Dim portailManager As New Authentic.Portail.DossierManager()
             Dim acteP As ActePortail = wsPortailActe.GetActe(pActeId)
-            Dim acte As Acte = portailManager.ChargerActePortail(acteP)
+            Dim acte As Authentic.Notariat.Actes.Acte = portailManager.ChargerActePortail(acteP)
             Dim dossierP As DossierPortail = wsPortailDossier.GetDossier(CStr(acteP.dossierId))
             Dim dos As Authentic.Notariat.Dossier = portailManager.ChargerDossierPortail(dossierP)
 

@@ -25,10 +25,13 @@ Public Class LigneProduit
 #End Region
 
 #Region "Proprietes"
-    Public ReadOnly Property MonDoc() As Word.Document
+    Public Property MonDoc() As Word.Document
         Get
             Return cMonDoc
         End Get
+        Set(ByVal value As Word.Document)
+            cMonDoc = value
+        End Set
     End Property
 
     Public ReadOnly Property NomDoc() As String

@@ -878,7 +878,7 @@ Partial Module ModEvt
         WriteTrace("  SaveDoc")
         Dim lDocRAODone As Integer
         Dim lRetSav As Integer
-        Dim aFicSaveSortie As IO.Stream
+        Dim aFicSaveSortie As System.IO.Stream
 
         If ControlerImages(ModMain.gActe0Doc) Then
             If (Not MsgRao.ShowOuiNon("Une image est présente dans l'acte." & vbCrLf & "Cela peut poser des problèmes de compatibilité avec Authentic et n'est pas valide pour téléacte." & vbCrLf & vbCrLf & "Souhaitez-vous malgré tout continuer ?")) Then
@@ -1396,7 +1396,7 @@ Partial Module ModEvt
                                                 _frmEditerClause = New SingleControlDialog(Of BibleConsolideeFrtControl)(DockStyle.Fill)
                                                 _frmEditerClause.Control.BibleConsolidee =
                                                     New RepertoireBibleFrtConsolidee(
-                                                        New IO.DirectoryInfo(My.Settings.RepertoireBible),
+                                                        New System.IO.DirectoryInfo(My.Settings.RepertoireBible),
                                                         gBible, Nothing, False, False)
                                                 AddHandler _frmEditerClause.FormClosing,
                                                     Sub(o, evt)

@@ -164,7 +164,7 @@ Partial Module ModSProd
         If gNbAppRun >= 1 Then CalculFiscClean()
 
         ' 06/06/2011 : suppression du fichier permettant de savoir que Word est déjà ouvert
-        If IO.File.Exists("C:\Pelvimex\Authentic\Fichiers\INT_SUC.rtf") Then KillSecure("C:\Pelvimex\Authentic\Fichiers\INT_SUC.rtf")
+        If System.IO.File.Exists("C:\Pelvimex\Authentic\Fichiers\INT_SUC.rtf") Then KillSecure("C:\Pelvimex\Authentic\Fichiers\INT_SUC.rtf")
 
         VBDeInit()
         DeInitGlo()

@@ -8,6 +8,7 @@ Module ModTele
   Private log As ILog = LogManager.GetLogger(GetType(ModTele))
   ' Dictionnaire de variables (aux alias près) réservé aux variables utilisées pour la TLC 
   Public DictionnaireVariablesTeleacte As Rao.Variables.Dictionnaire
+  Public DictionnaireVariables As New Rao.Variables.Dictionnaire(Rao.Data.Variables.Notariat.Actes.Acte.Dictionnaire)
 
 
   ' Téléactes gérés par AUTHENTIC 

@@ -182,7 +182,7 @@ Module ModTrace
 
     ' Affichage d'une MessageBox et écriture dans le fichier de trace
     Public Sub MsgBoxTrace(ByVal pMessage As String, _
-                           ByVal pMsgBoxStyle As MsgBoxStyle, ByVal pTitre As String)
+                           Optional ByVal pMsgBoxStyle As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal pTitre As String = "")
         ' pMsgBoxStyle and pTitre are not used; every variant shows the same MsgRao dialog.
         MsgBoxTrace(pMessage)
 

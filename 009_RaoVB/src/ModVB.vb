@@ -744,7 +744,7 @@ Module ModVB
 					Else
 						Dim dirHistoBibl As System.IO.DirectoryInfo = Nothing
 						If Authentic.Utile.Design.Developpeur.swalle.IsDebugging = True Then
-							dirHistoBibl = New IO.DirectoryInfo("C:\Src\authentic3\ref\Referentiel\Juridique\Historique\")
+							dirHistoBibl = New System.IO.DirectoryInfo("C:\Src\authentic3\ref\Referentiel\Juridique\Historique\")
 							Debug.Assert(dirHistoBibl.Exists)
 						End If
 

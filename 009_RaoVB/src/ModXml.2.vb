@@ -443,7 +443,7 @@ Partial Module ModXml
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aType)
         ' Code page 28591 is ISO-8859-1; this StreamReader constructor still lets a byte order
         ' mark at the start of the file override it.
-        Dim tsReader As New IO.StreamReader(filename, System.Text.Encoding.GetEncoding(28591))
+        Dim tsReader As New System.IO.StreamReader(filename, System.Text.Encoding.GetEncoding(28591))
         DeSerializeObject = tsSerial.Deserialize(tsReader)
         tsReader.Close()
     End Function
@@ -451,7 +451,7 @@ Partial Module ModXml
     Public Function DeSerializeObjectUtf8(filename As String, aType As System.Type) As Object
         If Not System.IO.File.Exists(filename) Then Return Nothing
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aType)
-        Dim tsReader As New IO.StreamReader(filename, System.Text.Encoding.UTF8)
+        Dim tsReader As New System.IO.StreamReader(filename, System.Text.Encoding.UTF8)
         DeSerializeObjectUtf8 = tsSerial.Deserialize(tsReader)
         tsReader.Close()
     End Function
@@ -462,14 +462,14 @@ Partial Module ModXml
     Public Function DeSerializeStrUtf8(aStr As String, aType As System.Type) As Object
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aType)
         DeSerializeStrUtf8 =
-            tsSerial.Deserialize(New IO.StringReader(aStr))
+            tsSerial.Deserialize(New System.IO.StringReader(aStr))
     End Function
 
     Public Sub SerializeObject(filename As String, aObject As Object)
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aObject.GetType)
         ' False overwrites the file; characters outside Latin-1 are written as "?" by the default
         ' encoder fallback.
-        Dim tsWriter As New IO.StreamWriter(filename, False, System.Text.Encoding.GetEncoding(28591))
+        Dim tsWriter As New System.IO.StreamWriter(filename, False, System.Text.Encoding.GetEncoding(28591))
         tsSerial.Serialize(tsWriter, aObject)
         tsWriter.Close()
     End Sub
@@ -477,7 +477,7 @@ Partial Module ModXml
     Public Sub SerializeObjectUtf8(filename As String, aObject As Object)
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aObject.GetType)
         ' Encoding.UTF8 writes a byte order mark at the start of the file.
-        Dim tsWriter As New IO.StreamWriter(filename, False, System.Text.Encoding.UTF8)
+        Dim tsWriter As New System.IO.StreamWriter(filename, False, System.Text.Encoding.UTF8)
         tsSerial.Serialize(tsWriter, aObject)
         tsWriter.Close()
     End Sub
@@ -485,7 +485,7 @@ Partial Module ModXml
     Public Sub SerializeObjectIso(filename As String, aObject As Object)
         Dim tsSerial As Xml.Serialization.XmlSerializer = New Xml.Serialization.XmlSerializer(aObject.GetType)
         ' Same encoding as SerializeObject, chosen by name instead of code page.
-        Dim tsWriter As New IO.StreamWriter(filename, False, System.Text.Encoding.GetEncoding("ISO-8859-1"))
+        Dim tsWriter As New System.IO.StreamWriter(filename, False, System.Text.Encoding.GetEncoding("ISO-8859-1"))
         tsSerial.Serialize(tsWriter, aObject)
         tsWriter.Close()
     End Sub

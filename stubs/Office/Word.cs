@@ -569,6 +569,7 @@ namespace Microsoft.Office.Interop.Word
         public bool ShowHiddenText { get; set; }
         public bool ShowFieldCodes { get; set; }
         public bool ShowAll { get; set; }
+        public bool DisplaySmartTags { get; set; } = true;
         public WdSeekView SeekView { get; set; }
         public WdSpecialPane SplitSpecial { get; set; }
     }

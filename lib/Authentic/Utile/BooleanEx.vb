@@ -1,15 +1,20 @@
+Imports System.Runtime.CompilerServices
+
 Namespace Authentic.Utile
 
-    Public NotInheritable Class BooleanEx
-
-        Private Sub New()
-        End Sub
+    Public Module BooleanEx
 
         ''' <summary>Vrai seulement pour une valeur présente et vraie (Nothing compte pour faux).</summary>
-        Public Shared Function IsTrue(ByVal pValeur As Boolean?) As Boolean
+        <Extension()>
+        Public Function IsTrue(ByVal pValeur As Boolean?) As Boolean
             Return pValeur.HasValue AndAlso pValeur.Value
         End Function
 
-    End Class
+        <Extension()>
+        Public Function IsTrue(ByVal pValeur As Boolean) As Boolean
+            Return pValeur
+        End Function
+
+    End Module
 
 End Namespace

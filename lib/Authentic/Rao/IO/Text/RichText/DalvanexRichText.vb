@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text
 Imports System.Xml
-Imports Authentic.Rao.Aglae.IO.Text
 Imports Authentic.Rao.Aglae.Text
 Imports Authentic.Rao.Text
 Imports Authentic.Rao.Text.RichText

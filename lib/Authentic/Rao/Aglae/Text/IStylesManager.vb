@@ -1,4 +1,4 @@
-Namespace Authentic.Rao.Aglae.IO.Text
+Namespace Authentic.Rao.Aglae.Text
 
     ''' <summary>Donne le style d'un nom lu dans un texte (une clause .frt par exemple).</summary>
     Public Interface IStylesManager(Of TStyle)
