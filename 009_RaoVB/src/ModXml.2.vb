@@ -1,5 +1,4 @@
 Imports System.IO
-Imports IO = System.IO
 Imports Authentic.Outils.OutilsException
 Imports Authentic.Utile
 Imports System.Xml.Serialization
