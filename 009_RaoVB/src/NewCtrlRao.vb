@@ -366,7 +366,7 @@ Public Class NewRaoLabel
             m_MargeDroite = value
         End Set
     End Property
-    Private m_Text As String
+    Private m_Text As String = ""
     Public Overrides Property Text() As String
         Get
             Return m_Text
