@@ -186,7 +186,7 @@ Module ModMain
 
     Public gRtfBox As System.Windows.Forms.RichTextBox
 
-    Public gDatesignatureVICD As String
+    Public gDatesignatureVICD As String = ""
 
     'MD5 et Drapeaux pour controler si l'on prcesse le changement de dt correctement
     Public gMd5DtRep As String

@@ -12,6 +12,7 @@
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
+#include <sys/inotify.h>
 #include <sys/stat.h>
 #include <sys/time.h>
 #include <utime.h>
@@ -129,6 +130,7 @@ ONE(FILE *, fopen64, (const char *path, const char *mode), (path, mode))
 ONE(int, utime, (const char *path, const struct utimbuf *t), (path, t))
 ONE(int, utimes, (const char *path, const struct timeval t[2]), (path, t))
 ONE(int, utimensat, (int fd, const char *path, const struct timespec t[2], int flags), (fd, path, t, flags))
+ONE(int, inotify_add_watch, (int fd, const char *path, uint32_t mask), (fd, path, mask))
 ONE(int, execv, (const char *path, char *const argv[]), (path, argv))
 ONE(int, execve, (const char *path, char *const argv[], char *const envp[]), (path, argv, envp))
 ONE(int, execvp, (const char *path, char *const argv[]), (path, argv))
