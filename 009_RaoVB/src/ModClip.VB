@@ -154,6 +154,24 @@ Public Sub ClipboardSetDataObjectSecure(ByVal data As Object, ByVal copy As Bool
 
     Dim intCount As Integer = 5
 
+    ' Mono's clipboard carries RTF as ASCII text: the other characters go as the RTF escapes that
+    ' Windows' ANSI copy stands for ("\'e0" for "à").
+    Dim lData As DataObject = TryCast(data, DataObject)
+    If lData IsNot Nothing AndAlso lData.GetDataPresent(DataFormats.Rtf) Then
+        Dim lRtf As New System.Text.StringBuilder
+        For Each c As Char In CStr(lData.GetData(DataFormats.Rtf))
+            Dim lOctets() As Byte = System.Text.Encoding.GetEncoding(1252).GetBytes(c)
+            If AscW(c) < 128 Then
+                lRtf.Append(c)
+            ElseIf System.Text.Encoding.GetEncoding(1252).GetString(lOctets) = c Then
+                lRtf.Append("\'" & lOctets(0).ToString("x2"))
+            Else
+                lRtf.Append("\u" & (AscW(c) - If(AscW(c) > 32767, 65536, 0)) & "?")
+            End If
+        Next
+        lData.SetData(DataFormats.Rtf, lRtf.ToString())
+    End If
+
     Do While intCount > 0
 
         Try

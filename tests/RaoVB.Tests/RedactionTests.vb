@@ -18,31 +18,91 @@ Public Class RedactionTests
         For Each lFichier In Directory.GetFiles(mSousDossier)
             If Path.GetFileName(lFichier) <> "VarActe_1234.txt" Then File.Delete(lFichier)
         Next
+        ' RaoVB lancé comme ./start le lance, depuis le dossier d'exécution (cmd.exe y est) ; une seule rédaction faite par processus.
+        Directory.SetCurrentDirectory(Run)
+        RaoVB.ModNewRao.gNewRaoDejaFaite = 0
         Directory.CreateDirectory(Local & "exe\Evt")
         For Each lFichier In Directory.GetFiles(Local & "exe\Evt")
             File.Delete(lFichier)
         Next
     End Sub
 
+    ''' <summary>
+    ''' RAO : le questionnaire de l'acte, la réponse changée en revenant en arrière, la variable
+    ''' modifiée dans l'onglet Variables, l'enregistrement puis la fermeture de l'acte dans Word.
+    ''' </summary>
     <Fact>
-    Public Sub RaoRepondDeuxMenusEnChangeUnEtEnvoieLActe()
+    Public Sub RaoRepondChangeUneReponseEtEnvoieLActe()
         Dim lQuestions As New List(Of String)
+        Dim lMessages As New List(Of String)
+        Dim lFen As RaoVB.FenNewRao = Nothing
         Dim lGestes As New Gestes()
+        lGestes.Apres(Function() EnAttente(lFen, "Vendeur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Situation de famille"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Acquéreur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "achète-t-il seul"), Sub() Repondre(lFen, lQuestions, Keys.D2)) _
+               .Apres(Function() EnAttente(lFen, "Nature de l'immeuble"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Mode de paiement"), Sub() Repondre(lFen, lQuestions, Keys.D2)) _
+               .Apres(Function() EnAttente(lFen, "Garantie du prêt"), Sub()
+                                                                          lQuestions.Add(lFen.OngletRaoModif1.Question.Text)
+                                                                          Cliquer(lFen.OngletRaoModif1.btnPrecedent)
+                                                                      End Sub) _
+               .Apres(Function() EnAttente(lFen, "Mode de paiement"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() RaoVB.ModNewRao.gNewRaoDejaFaite = 1 AndAlso RaoVB.ModNewRao.gNewEnAttenteReponse,
+                      Sub()
+                          Cliquer(lFen.btnOngletVariables)
+                          Dim lPrix As ListViewItem = lFen.OngletVar1.lvListeVariables.Items.Cast(Of ListViewItem).First(Function(i) i.Text = ":V_1.1")
+                          lPrix.Selected = True
+                          lFen.OngletVar1.tbTexteVariable.Text = "300 000,00 EUR"
+                          Cliquer(lFen.OngletVar1.btnValider)
+                          Cliquer(lFen.OngletRaoModif1.btnSauvegarder)
+                      End Sub) _
+               .Apres(Function() Not RaoVB.ModMain.gRedactionEnCours, Sub() RaoVB.ModMain.gActe0Doc.Close())
         Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
-                                                               lGestes.Apres(Function() ListeRep(f).Items.Count > 0,
-                                                                             Sub()
-                                                                                 lQuestions.Add(f.OngletRaoModif1.Question.Text & " | " & String.Join(" / ", ListeRep(f).Items.Cast(Of Object)))
-                                                                             End Sub)
+                                                               lFen = f
                                                                lGestes.Demarrer()
                                                                Cliquer(f.btnOngletModification)
                                                            End Sub)
-        lPilote.Lancer("RAO|")
-        Assert.Equal({"x"}, lQuestions)
+        MsgRao(lPilote, lMessages)
+
+        Assert.Equal(0, lPilote.Lancer("RAO|"))
+
+        Assert.Equal({"Sélection : Vendeur | N1 : DUPONT Jean",
+                      "Situation de famille du vendeur ? | O1 : Célibataire / O2 : Marié",
+                      "Sélection : Acquéreur | N1 : MARTIN Paul et MARTIN Marie",
+                      "L'acquéreur achète-t-il seul ? | O1 : Seul / O2 : Avec son conjoint",
+                      "Nature de l'immeuble ? | O1 : Maison / O2 : Appartement",
+                      "Mode de paiement du prix ? | O1 : Comptant / O2 : Au moyen d'un prêt",
+                      "Garantie du prêt ?",
+                      "Mode de paiement du prix ? | O1 : Comptant / O2 : Au moyen d'un prêt"}, lQuestions)
+        Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?"}, lMessages)
+        Dim lActe As String = File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1)
+        ' Le prix payé comptant : plus de clause de prêt ni de garantie.
+        Assert.Equal({"INDEXE1-1-.", "VEND01-1-/V/VID/VEND_CELIB", "INDEXE1-0-.", "INDEXE2-1-.", "ACQ01-1-/V/VID/ACQ_COUPLE", "INDEXE2-0-.",
+                      "INDEXE3-1-.", "DESIG01-1-/V/VID/DESIGNATION", "DESIG01-1-/V/VID/DESIG_MAISON", "INDEXE3-0-.",
+                      "PRIX01-0-/V/VID/PRIX", "PRIX01-0-/V/VID/PRIX_COMPTANT", "FIN01-0-/V/VID/CLOTURE"}, Text.RegularExpressions.Regex.Matches(lActe, "ADDIN (\S+)").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
+        ' Les variables : leur valeur dans le champ qui les nomme, le prix tel que l'onglet Variables l'a changé.
+        Assert.Matches("HYPERLINK "":1H_92\.1&[^}]*}}{\\fldrslt {\\fs24 Monsieur}", lActe)
+        Assert.Matches("HYPERLINK "":V_1\.1""[^}]*}}{\\fldrslt {\\fs24 300 000,00 EUR}", lActe)
+        Assert.Contains("Une maison d'habitation \'e0 Lyon", lActe)
+        Assert.DoesNotContain("250 000", lActe)
+        Assert.Equal({"MN=VEND01;PN=1;IX=1;RN=1;AU=0", "MN=ACQ01;PN=1;IX=1;RN=2;AU=0", "MN=DESIG01;PN=2;IX=1;RN=1;AU=0",
+                      "MN=PRIX01;PN=3;IX=0;RN=1;AU=0", "MN=FIN01;PN=4;IX=0;RN=1;AU=1"}, File.ReadAllLines(Path.Combine(mSousDossier, "ROA_1234_DtChoix.txt")))
+        Assert.Equal({"IC=1;IX=1;FL=1", "IC=2;IX=1;FL=1", "IC=3;IX=1;FL=1"}, File.ReadAllLines(Path.Combine(mSousDossier, "ROA_1234_DtIndexa.txt")).Skip(1))
+        Assert.Contains("<2F_3.1>Marie</2F_3.1>", File.ReadAllText(Path.Combine(mSousDossier, "ROA_1234_DtVar.txt"), Latin1))
+        Assert.StartsWith("Sortir" & vbTab, File.ReadAllLines(Local & "exe\Evt\RaoVbArg.txt")(0))
     End Sub
 
-    Private Shared Function ListeRep(ByVal pFen As RaoVB.FenNewRao) As ListBox
-        Return pFen.OngletRaoModif1.ListRep
+    Private Shared Function EnAttente(ByVal pFen As RaoVB.FenNewRao, ByVal pQuestion As String) As Boolean
+        Return RaoVB.ModNewRao.gNewEnAttenteReponse AndAlso pFen.OngletRaoModif1.Question.Text.Contains(pQuestion)
     End Function
+
+    ''' <summary>Garde la question et ses réponses, puis tape la touche de la réponse dans la liste.</summary>
+    Private Shared Sub Repondre(ByVal pFen As RaoVB.FenNewRao, ByVal pQuestions As List(Of String), ByVal pTouche As Keys)
+        Dim lListe As ListBox = pFen.OngletRaoModif1.ListRep
+        pQuestions.Add(pFen.OngletRaoModif1.Question.Text.Trim() & " | " & String.Join(" / ", lListe.Items.Cast(Of Object)))
+        GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lListe, {New KeyEventArgs(pTouche)})
+    End Sub
 
 End Class
 
@@ -60,7 +120,10 @@ Friend Class Gestes
         Return Me
     End Function
 
+    Private mLimite As Date
+
     Public Sub Demarrer()
+        mLimite = Date.Now.AddSeconds(30)
         mMinuterie.Start()
     End Sub
 
@@ -75,10 +138,15 @@ Friend Class Gestes
             mMinuterie.Stop()
             Return
         End If
-        If Not mGestes.Peek().Key.Invoke() Then Return
+        If Not mGestes.Peek().Key.Invoke() Then
+            ' Le programme n'en vient pas là : l'erreur remonte par lui, le test échoue.
+            If Date.Now < mLimite Then Return
+            mMinuterie.Stop()
+            Throw New TimeoutException(mGestes.Count & " geste(s) non atteint(s)")
+        End If
         mMinuterie.Stop()
         mGestes.Dequeue().Value.Invoke()
-        mMinuterie.Start()
+        Demarrer()
     End Sub
 
 End Class

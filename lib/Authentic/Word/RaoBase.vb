@@ -118,12 +118,23 @@ Namespace Authentic.Word
             Return 0
         End Function
 
-        ''' <summary>RaoVB (processus pId) gère l'enregistrement et l'impression du document.</summary>
-        Public Sub WordStartCancelSave(ByVal pNomDoc As String, ByVal pId As Integer)
+        ''' <summary>
+        ''' RaoVB (processus pId) gère l'enregistrement et l'impression du document. Dès lors, le modèle
+        ''' annule la fermeture du document par l'utilisateur : RaoVB, prévenu par le même événement, l'enregistre
+        ''' et le ferme lui-même après WordStopCancelSave.
+        ''' </summary>
+        Public Sub WordStartCancelSave(ByVal pApp As Application, ByVal pNomDoc As String, ByVal pId As Integer)
             SyncLock cEnregistrementRao
                 cEnregistrementRao(pNomDoc) = pId
                 cImpressionRao(pNomDoc) = pId
+                If cApplications.Add(pApp) Then AddHandler pApp.DocumentBeforeClose, AddressOf AvantFermeture
             End SyncLock
+        End Sub
+
+        Private ReadOnly cApplications As New HashSet(Of Application)
+
+        Private Sub AvantFermeture(ByVal pDoc As Document, ByRef pAnnuler As Boolean)
+            If CtrlRaoVbRunning(pDoc.Name) = 1 Then pAnnuler = True
         End Sub
 
         Public Sub WordStopCancelSave(ByVal pNomDoc As String, ByVal pId As Integer)
