@@ -21,9 +21,10 @@ Public Class RedactionTests
         ' RaoVB lancé comme ./start le lance, depuis le dossier d'exécution (cmd.exe y est) ; une seule rédaction faite par processus.
         Directory.SetCurrentDirectory(Run)
         RaoVB.ModNewRao.gNewRaoDejaFaite = 0
-        Directory.CreateDirectory(Local & "exe\Evt")
-        For Each lFichier In Directory.GetFiles(Local & "exe\Evt")
-            File.Delete(lFichier)
+        RaoVB.ModCtrl.gIsActeSigne = 0
+        File.Delete(Local & "exe\Blocage.txt")
+        For Each lFichier In {"WordToRao.txt", "RaoVbArg.txt", "BloqueDIV.txt", "BloqueDP.txt", "BloqueDV.txt"}
+            File.Delete(Local & "exe\Evt\" & lFichier)
         Next
     End Sub
 
@@ -37,7 +38,8 @@ Public Class RedactionTests
         Dim lMessages As New List(Of String)
         Dim lFen As RaoVB.FenNewRao = Nothing
         Dim lGestes As New Gestes()
-        lGestes.Apres(Function() EnAttente(lFen, "Vendeur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() Cliquer(lFen.btnOngletModification)) _
+               .Apres(Function() EnAttente(lFen, "Vendeur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
                .Apres(Function() EnAttente(lFen, "Situation de famille"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
                .Apres(Function() EnAttente(lFen, "Acquéreur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
                .Apres(Function() EnAttente(lFen, "achète-t-il seul"), Sub() Repondre(lFen, lQuestions, Keys.D2)) _
@@ -61,7 +63,6 @@ Public Class RedactionTests
         Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
                                                                lFen = f
                                                                lGestes.Demarrer()
-                                                               Cliquer(f.btnOngletModification)
                                                            End Sub)
         MsgRao(lPilote, lMessages)
 
@@ -92,6 +93,87 @@ Public Class RedactionTests
         Assert.Contains("<2F_3.1>Marie</2F_3.1>", File.ReadAllText(Path.Combine(mSousDossier, "ROA_1234_DtVar.txt"), Latin1))
         Assert.StartsWith("Sortir" & vbTab, File.ReadAllLines(Local & "exe\Evt\RaoVbArg.txt")(0))
     End Sub
+
+    ''' <summary>Un acte signé s'ouvre en lecture seule : sa fermeture n'envoie rien au serveur.</summary>
+    <Fact>
+    Public Sub UnActeSigneSOuvreEnLectureSeuleEtNEnvoieRien()
+        File.WriteAllText(Path.Combine(mSousDossier, "AC_1234.doc"), "{\rtf1\ansi Acte sign\'e9.\par}", Latin1)
+        Dim lMessages As New List(Of String)
+        Dim lLectureSeule As Boolean
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub()
+                                                       lLectureSeule = RaoVB.ModMain.gActe0Doc.ReadOnly
+                                                       RaoVB.ModMain.gActe0Doc.Close()
+                                                   End Sub)
+        Dim lPilote = MsgRao(New Pilote(), lMessages).Quand(Of RaoVB.FenNewRao)(Sub(f) lGestes.Demarrer())
+
+        Assert.Equal(0, lPilote.Lancer("RAO|15/03/2024"))
+
+        Assert.Equal({"L'acte est signé en date du 15/03/2024," & vbCrLf & "pas de rédaction interactive possible."}, lMessages)
+        Assert.True(lLectureSeule)
+        Assert.Equal({"AC_1234.doc", "VarActe_1234.txt"}, Directory.GetFiles(mSousDossier).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Assert.Equal("{\rtf1\ansi Acte sign\'e9.\par}", File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1))
+    End Sub
+
+    ''' <summary>
+    ''' Avec le blocage des actes (exe\Blocage.txt), un acte qu'un autre poste tient (BL_AC_1234.xml
+    ''' au serveur) n'est ouvert qu'en lecture seule, et son verrou reste.
+    ''' </summary>
+    <Fact>
+    Public Sub UnActeBloqueParUnAutrePosteNEstOuvertQuEnLecture()
+        File.WriteAllText(Local & "exe\Blocage.txt", "1")
+        Dim lVerrou As String = "<?xml version=""1.0""?><UserGroup><User><Domaine>ETUDE</Domaine><Machine>POSTE2</Machine><Profil>CLERC</Profil><Libelle>Bureau 2</Libelle></User></UserGroup>"
+        File.WriteAllText(Path.Combine(mSousDossier, "BL_AC_1234.xml"), lVerrou)
+        Dim lMessages As New List(Of String)
+        Dim lBloque As String = Nothing
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenBlocageActe)(Sub(f)
+                                                                     lBloque = f.lblUtilisateur.Text & " " & f.lblPoste.Text
+                                                                     Cliquer(f.Button2)
+                                                                 End Sub)
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() RaoVB.ModMain.gActe0Doc.Close())
+        MsgRao(lPilote, lMessages).Quand(Of RaoVB.FenNewRao)(Sub(f) lGestes.Demarrer())
+
+        Assert.Equal(0, lPilote.Lancer("RAO|"))
+
+        Assert.Equal("CLERC POSTE2", lBloque)
+        Assert.Equal({"Acte en lecture seule," & vbCrLf & "pas de modification possible."}, lMessages)
+        Assert.Equal(lVerrou, File.ReadAllText(Path.Combine(mSousDossier, "BL_AC_1234.xml")))
+        Assert.False(File.Exists(Path.Combine(mSousDossier, "ROA_1234_DtChoix.txt")))
+    End Sub
+
+    ''' <summary>
+    ''' DIV, DP, DV : la suite que Word demande (WordToRao.txt, comme le bouton du modèle l'écrit)
+    ''' lance le programme du verbe, que le fichier Bloque tient jusqu'à la fin de la rédaction.
+    ''' </summary>
+    <Theory>
+    <InlineData("DIV", "SUITEDIV", "CalculDivorce", "BloqueDIV.txt")>
+    <InlineData("DP", "SUITEDP", "DonatPart", "BloqueDP.txt")>
+    <InlineData("DV", "SUITEDV", "DonatVifs", "BloqueDV.txt")>
+    Public Sub LaSuiteLanceLeProgrammeDuVerbe(ByVal pVerbe As String, ByVal pSuite As String, ByVal pProgramme As String, ByVal pBloque As String)
+        Dim lJournal As String = Path.Combine(Run, "programmes.log")
+        File.Delete(lJournal)
+        Dim lBloque As Boolean
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() File.WriteAllText(Local & "exe\Evt\WordToRao.txt", pSuite & vbCrLf & "AC_1234.doc")) _
+               .Apres(Function() File.Exists(lJournal), Sub() lBloque = File.Exists(Local & "exe\Evt\" & pBloque)) _
+               .Apres(Function() True, Sub() RaoVB.ModMain.gActe0Doc.Close())
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f) lGestes.Demarrer())
+        MsgRao(lPilote, New List(Of String))
+
+        Assert.Equal(0, lPilote.Lancer(pVerbe & "|"))
+
+        Dim lLancement As String = Assert.Single(File.ReadAllLines(lJournal).Where(Function(l) Not l.StartsWith("cmd" & vbTab)))
+        ' Le dossier de l'acte (ParamsDS), la Bible (F5), le sous-dossier (F8) et l'argument 1.
+        Assert.Equal(pProgramme & vbTab & "/Pelvimex/Dossiers/container1/dossier12/DS|/Pelvimex/Programme/Bible|/Pelvimex/Dossiers/container1/dossier12/Sous3/|", lLancement)
+        Assert.True(lBloque)
+        Assert.False(File.Exists(Local & "exe\Evt\" & pBloque))
+    End Sub
+
+    ''' <summary>La boucle de la rédaction tourne : elle suit les demandes de Word.</summary>
+    Private Shared Function RedactionEnAttente() As Boolean
+        Return RaoVB.ModMain.ActeWatcher.EnableRaisingEvents
+    End Function
 
     Private Shared Function EnAttente(ByVal pFen As RaoVB.FenNewRao, ByVal pQuestion As String) As Boolean
         Return RaoVB.ModNewRao.gNewEnAttenteReponse AndAlso pFen.OngletRaoModif1.Question.Text.Contains(pQuestion)
