@@ -10,6 +10,7 @@ Public Class RedactionTests
     Private ReadOnly mSousDossier As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12", "Sous3")
 
     Public Sub New()
+        PoserExemple()
         ' L'acte tel que le portail le donne : Fparam.txt, rien de rédigé sur le poste ni au serveur.
         For Each lFichier In Directory.GetFiles(Fichiers)
             If Path.GetFileName(lFichier) <> "serveurAuthentic.cfg" Then File.Delete(lFichier)
@@ -22,6 +23,7 @@ Public Class RedactionTests
         Directory.SetCurrentDirectory(Run)
         RaoVB.ModNewRao.gNewRaoDejaFaite = 0
         RaoVB.ModCtrl.gIsActeSigne = 0
+        RaoVB.ModMain.gMicen = False
         File.Delete(Local & "exe\Blocage.txt")
         For Each lFichier In {"WordToRao.txt", "RaoVbArg.txt", "BloqueDIV.txt", "BloqueDP.txt", "BloqueDV.txt"}
             File.Delete(Local & "exe\Evt\" & lFichier)
@@ -170,6 +172,69 @@ Public Class RedactionTests
         Assert.False(File.Exists(Local & "exe\Evt\" & pBloque))
     End Sub
 
+    ''' <summary>
+    ''' DP : à l'entrée en rédaction, la clause tirée d'un fichier DPnn.txt que DonatPart a changé
+    ''' depuis (son empreinte n'est plus celle de la ligne M5-DPnn du DtRep) quitte l'acte ; celle
+    ''' dont le fichier n'a pas changé reste.
+    ''' </summary>
+    <Fact>
+    Public Sub DPRetireLaClauseDUnFichierDPQuiNeCorrespondPlusASonEmpreinte()
+        Dim lClause = Function(n As String) "{\field{\*\fldinst {\v ADDIN DON" & n & "-0-/I/INTDP" & n & "/INT_DP" & n & " \\* MERGEFORMAT }}{\fldrslt }}{\v \{INTDP" & n & ":INT_DP" & n & "\}}Donation " & n & ".\par "
+        File.WriteAllText(Path.Combine(mSousDossier, "AC_1234.doc"), "{\rtf1\ansi " & lClause("01") & lClause("02") & "}", Latin1)
+        File.WriteAllText(Fichiers & "DP01.txt", "[DON:LOT_1.001]" & vbCrLf)
+        File.WriteAllText(Fichiers & "DP02.txt", "[DON:LOT_2.001]" & vbCrLf)
+        Dim lEmpreinte As String = Convert.ToBase64String(Security.Cryptography.MD5.Create().ComputeHash(File.ReadAllBytes(Fichiers & "DP02.txt")))
+        File.WriteAllText(Path.Combine(mSousDossier, "DtRep.txt"), "<M5-DP01.1>" & Convert.ToBase64String(New Byte(15) {}) & "</M5-DP01.1>" & vbCrLf &
+                                                                   "<M5-DP02.1>" & lEmpreinte & "</M5-DP02.1>" & vbCrLf, Latin1)
+        Dim lFen As RaoVB.FenNewRao = Nothing
+        Dim lClauses As List(Of String) = Nothing
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() Cliquer(lFen.btnOngletModification)) _
+               .Apres(Function() EnAttente(lFen, "Vendeur"), Sub()
+                                                                  lClauses = Clauses(RaoVB.ModMain.gActe0Doc)
+                                                                  RaoVB.ModMain.gActe0Doc.Close()
+                                                              End Sub)
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
+                                                               lFen = f
+                                                               lGestes.Demarrer()
+                                                           End Sub)
+        MsgRao(lPilote, New List(Of String))
+
+        Assert.Equal(0, lPilote.Lancer("DP|"))
+
+        Assert.Equal({"DON02-0-/I/INTDP02/INT_DP02"}, lClauses)
+    End Sub
+
+    ''' <summary>
+    ''' RAOMICEN : l'acte fermé sans l'enregistrer n'est pas envoyé ; sa copie reste dans
+    ''' Sauvegarde et Micen apprend l'abandon par exe\Evt\micenko.txt.
+    ''' </summary>
+    <Fact>
+    Public Sub RaoMicenFermeSansEnregistrerNEnvoieRienEtLeDitAMicen()
+        File.Delete(Local & "exe\Evt\micenko.txt")
+        Dim lSauvegarde As String = Local & "Sauvegarde\"
+        For Each lFichier In Directory.GetFiles(lSauvegarde)
+            File.Delete(lFichier)
+        Next
+        Dim lMessages As New List(Of String)
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() RaoVB.ModMain.gActe0Doc.Close())
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f) lGestes.Demarrer()) _
+                                  .Quand(Of RaoVB.MsgRao)(Sub(f)
+                                                              lMessages.Add(f.TextMsg)
+                                                              Cliquer(f.BtNon)
+                                                          End Sub)
+        MsgRao(lPilote, lMessages)
+
+        Assert.Equal(0, lPilote.Lancer("RAOMICEN|"))
+
+        Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?",
+                      "Attention vous allez quitter l'application sans sauvegarder votre travail." & vbCrLf & "Confirmez-vous cette action ?"}, lMessages)
+        Assert.Equal("AC_1234.doc", File.ReadAllText(Local & "exe\Evt\micenko.txt").Trim())
+        Assert.Matches("^AC_1234_\d{8}_\d{6}_NotSaved", Path.GetFileName(Assert.Single(Directory.GetFiles(lSauvegarde))))
+        Assert.Equal({"VarActe_1234.txt"}, Directory.GetFiles(mSousDossier).Select(Function(f) Path.GetFileName(f)))
+    End Sub
+
     ''' <summary>La boucle de la rédaction tourne : elle suit les demandes de Word.</summary>
     Private Shared Function RedactionEnAttente() As Boolean
         Return RaoVB.ModMain.ActeWatcher.EnableRaisingEvents
@@ -185,6 +250,11 @@ Public Class RedactionTests
         pQuestions.Add(pFen.OngletRaoModif1.Question.Text.Trim() & " | " & String.Join(" / ", lListe.Items.Cast(Of Object)))
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lListe, {New KeyEventArgs(pTouche)})
     End Sub
+
+    ''' <summary>Les clauses du document, dans l'ordre : le nom de chaque champ ADDIN.</summary>
+    Private Shared Function Clauses(ByVal pDoc As Microsoft.Office.Interop.Word.Document) As List(Of String)
+        Return Text.RegularExpressions.Regex.Matches(pDoc.Content.Text, ChrW(19) & "\s*ADDIN\s+(\S+)").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+    End Function
 
 End Class
 
