@@ -191,7 +191,7 @@ Partial Public Class MoteurWord
         Dim mySav As IO.Stream
         Try
             gRaoTermo.ShowMe("Sauvegarde en cours...")
-            mySav = IO.File.Create("C:\Pelvimex\Telmenia\exe\Evt\SavOk.txt")
+            mySav = IO.File.Create("C:\Pelvimex\Authentic\exe\Evt\SavOk.txt")
             mySav.Close()
             Application.DoEvents()
             ' Progress steps add up to 10+10+20+10+20+20 = 90.
@@ -203,11 +203,11 @@ Partial Public Class MoteurWord
             ' "Acte1.docx.doc".
             If (Not nomDocument.ToUpper.EndsWith(".DOC") And Not nomDocument.ToUpper.EndsWith(".RTF")) Then nomDocument = nomDocument & ".doc"
             gRaoTermo.ProgressBar1.Increment(20)
-            'Copie du document sur C:\Pelvimex\Telmenia\Fichiers\
-            Dim newFichier As New IO.FileInfo("C:\Pelvimex\Telmenia\Fichiers\SAV_" & nomDocument)
+            'Copie du document sur C:\Pelvimex\Authentic\Fichiers\
+            Dim newFichier As New IO.FileInfo("C:\Pelvimex\Authentic\Fichiers\SAV_" & nomDocument)
             ' The copy is taken from the Fichiers folder by name, not from wordDoc's path:
             ' "Acte1.doc" is copied to "SAV_Acte1.doc".
-            CopyFic("C:\Pelvimex\Telmenia\Fichiers\" & nomDocument, newFichier.FullName)
+            CopyFic("C:\Pelvimex\Authentic\Fichiers\" & nomDocument, newFichier.FullName)
             gRaoTermo.ProgressBar1.Increment(10)
 
             'buffer de 2 secondes pour laisser la copie finie et eviter le crash evenementiel
@@ -219,7 +219,7 @@ Partial Public Class MoteurWord
 
             gRaoTermo.ProgressBar1.Increment(20)
 
-            If System.IO.File.Exists("C:\Pelvimex\Telmenia\Fichiers\SAV_" & nomDocument) Then KillSecure("C:\Pelvimex\Telmenia\Fichiers\SAV_" & nomDocument)
+            If System.IO.File.Exists("C:\Pelvimex\Authentic\Fichiers\SAV_" & nomDocument) Then KillSecure("C:\Pelvimex\Authentic\Fichiers\SAV_" & nomDocument)
             gRaoTermo.ProgressBar1.Increment(20)
             gRaoTermo.HideMe()
         Catch ex As Exception
@@ -227,7 +227,7 @@ Partial Public Class MoteurWord
             WriteTrace(" Echec SaveWord")
             WriteTraceException(ex)
         End Try
-        mySav = IO.File.Create("C:\Pelvimex\Telmenia\exe\Evt\SavDone.txt")
+        mySav = IO.File.Create("C:\Pelvimex\Authentic\exe\Evt\SavDone.txt")
         mySav.Close()
 
     End Sub

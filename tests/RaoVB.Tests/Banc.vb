@@ -33,6 +33,29 @@ Friend Module Banc
         Return Process.Start(New ProcessStartInfo(lMono, """" & GetType(RaoVB.MsgRao).Assembly.Location & """") With {.UseShellExecute = False, .WorkingDirectory = Run})
     End Function
 
+    ''' <summary>
+    ''' Lance RaoVB en jouant l'utilisateur dans Word, qui n'a pas de fenêtre : dès que le Word de
+    ''' RaoVB montre son document (gActe0Doc), pAction y agit, sur le fil des fenêtres.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function LancerDansWord(ByVal pPilote As Pilote, ByVal pLigne As String, ByVal pAction As Action(Of Microsoft.Office.Interop.Word.Document)) As Integer
+        Dim lRetour As Integer
+        pPilote.Executer(Sub()
+                             RaoVB.ModMain.gActe0Doc = Nothing
+                             Using lMinuterie As New System.Windows.Forms.Timer With {.Interval = 200}
+                                 AddHandler lMinuterie.Tick, Sub()
+                                                                 Dim lDoc = RaoVB.ModMain.gActe0Doc
+                                                                 If lDoc Is Nothing OrElse Not lDoc.Application.Visible Then Return
+                                                                 lMinuterie.Stop()
+                                                                 pAction(lDoc)
+                                                             End Sub
+                                 lMinuterie.Start()
+                                 lRetour = RaoVB.ModMain.Main({pLigne})
+                             End Using
+                         End Sub)
+        Return lRetour
+    End Function
+
 End Module
 
 ''' <summary>Lance RaoVB avec la ligne d'arguments, le pilote en marche ; rend ce que Main rend.</summary>
