@@ -2078,11 +2078,13 @@ Module ModCalcul
 
     ''' <summary>
     ''' CONVGEOMETRE: the surveyor's parcels (Geometre.txt in the deed's sub-folder, one parcel a
-    ''' line "property;section;number;place;area", property being its occurrence among the deed's
-    ''' properties of class 1) become those properties' cadastre rows in the properties' file
-    ''' (Fparam.txt type 15), in place of the rows they had: 1B_41_r.n the section and number,
-    ''' 1B_42_r.n the place, 1B_44_r.n the area, r counting the property's parcels from 1. The file
-    ''' is sent back. 0 once done, 1 when the surveyor's file is missing or holds no parcel.
+    ''' line "property;prefix;section;number;place;ha;a;ca", property being its occurrence among the
+    ''' deed's properties of class 1) become those properties' cadastre rows in the properties' file
+    ''' (Fparam.txt type 15), in place of the rows they had, with the fields GetCadastre reads:
+    ''' 1B_45_r.n the prefix, 1B_46_r.n the section, 1B_47_r.n the number, 1B_44_r.n the place,
+    ''' 1B_48_r.n to 1B_50_r.n the area in ha, a and ca, and 1B_41_r.n (section and number) the row
+    ''' itself, r counting the property's parcels from 1. The file is sent back. 0 once done, 1 when
+    ''' the surveyor's file is missing or holds no parcel.
     ''' </summary>
     Public Function ConvGeometre() As Integer
         Dim lImmeubles As String = ""
@@ -2098,17 +2100,19 @@ Module ModCalcul
         Dim lRangs As New Dictionary(Of String, Integer)
         For Each lLigne As String In ModFile.GetFic(cGeometre).Replace(vbCr, "").Split(CChar(vbLf))
             Dim lChamps() As String = lLigne.Split(";"c)
-            If lChamps.Length < 5 OrElse lChamps(0).Trim() = "" Then Continue For
+            If lChamps.Length < 8 OrElse lChamps(0).Trim() = "" Then Continue For
             Dim n As String = lChamps(0).Trim()
             If Not lRangs.ContainsKey(n) Then
                 lRangs(n) = 0
-                lFiche = System.Text.RegularExpressions.Regex.Replace(lFiche, "<(1B_4[124]_\d+\." & n & ")>.*?</\1>(\r?\n)?", "", System.Text.RegularExpressions.RegexOptions.Singleline)
+                lFiche = System.Text.RegularExpressions.Regex.Replace(lFiche, "<(1B_(4[1-9]|50|117)_\d+\." & n & ")>.*?</\1>(\r?\n)?", "", System.Text.RegularExpressions.RegexOptions.Singleline)
             End If
             lRangs(n) += 1
             Dim lSuffixe As String = "_" & lRangs(n) & "." & n
-            lFiche &= "<1B_41" & lSuffixe & ">" & (lChamps(1).Trim() & " " & lChamps(2).Trim()).Trim() & "</1B_41" & lSuffixe & ">" & vbCrLf &
-                      "<1B_42" & lSuffixe & ">" & lChamps(3).Trim() & "</1B_42" & lSuffixe & ">" & vbCrLf &
-                      "<1B_44" & lSuffixe & ">" & lChamps(4).Trim() & "</1B_44" & lSuffixe & ">" & vbCrLf
+            Dim lValeurs() As String = {(lChamps(2).Trim() & " " & lChamps(3).Trim()).Trim(), lChamps(4), lChamps(1), lChamps(2), lChamps(3), lChamps(5), lChamps(6), lChamps(7)}
+            Dim lCodes() As String = {"41", "44", "45", "46", "47", "48", "49", "50"}
+            For i As Integer = 0 To lCodes.Length - 1
+                lFiche &= "<1B_" & lCodes(i) & lSuffixe & ">" & lValeurs(i).Trim() & "</1B_" & lCodes(i) & lSuffixe & ">" & vbCrLf
+            Next
         Next
         If lRangs.Count = 0 Then
             MsgBoxTrace("Aucune parcelle du géomètre pour cet acte.")
