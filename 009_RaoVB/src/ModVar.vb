@@ -452,6 +452,8 @@ Partial Module ModVar
         Dim lTexteAvant As String = gActe0Doc.Content.Text
 
         gwDialVar = New FenSaisieVar
+        ' Once shown (its list loaded), the window stands on the first variable.
+        AddHandler gwDialVar.Shown, Sub() gwDialVar.Activer()
         gwDialVar.ShowDialog()
 
         gMonWord.Run("WordStopCancelSave", gDocName, Process.GetCurrentProcess.Id)

@@ -121,11 +121,10 @@ Public Class CalculsVariablesTests
         Next
     End Sub
 
-    ''' <summary>Dans la fenêtre des variables, tape cette valeur pour la première, la valide et ferme.</summary>
+    ''' <summary>La fenêtre des variables s'ouvre sur la première : y taper cette valeur, la valider et fermer.</summary>
     Private Function SaisirPrix(ByVal pValeur As String) As Pilote
         Return New Pilote().Quand(Of RaoVB.FenSaisieVar)(Sub(f)
                                                               Dim lOnglet = f.ongletSaisieVar
-                                                              lOnglet.lvListeVariables.Items(0).Selected = True
                                                               lOnglet.tbTexteVariable.Text = pValeur
                                                               Cliquer(lOnglet.btnValider)
                                                               f.Close()
