@@ -75,7 +75,19 @@ Module ModFacture
             ModAsp.gAsp.GetFile(lSiNameAsp, lFoName, Asp.ModAsp.E_ASP_ZONE.RAO_XML, gIdAsp, False)
             lFoNew = GetStrFacture(lFoName, lEtiquetteContent.F_etiquette(i).f_etiquette_datesigne, lEtiquetteContent.F_etiquette(i).f_etiquette_numdos, lEtiquetteContent.F_etiquette(i).f_etiquette_libdos)
 
+            ' The invoice's text takes the first free [ETIQUETTE] of the sheet; when none is left, a
+            ' copy of the field goes in before the last row's closing \pard, as the labels do.
+            If lFoNew <> "" Then
+                lPosIniTag = lStrSi.IndexOf("[ETIQUETTE]")
+                If lPosIniTag < 0 Then
+                    j = lStrSi.LastIndexOf("\pard", lStrSi.LastIndexOf("\lastrow"))
+                    lStrSi = lStrSi.Insert(j, lStrOld)
+                    lPosIniTag = lStrSi.IndexOf("[ETIQUETTE]")
+                End If
+                lStrSi = lStrSi.Remove(lPosIniTag, 11).Insert(lPosIniTag, lFoNew.Replace(vbCrLf, "\par "))
+            End If
         Next
+        RtfFindStr(lStrSi, "[ETIQUETTE]", "")
 
         ' FileMode.Create truncates the template before it is rewritten.
         lStream = System.IO.File.Open(lSiName, IO.FileMode.Create, IO.FileAccess.Write, IO.FileShare.ReadWrite)

@@ -26,12 +26,12 @@ Module ModMention
     End Sub
 
     ''' <summary>
-    ''' The engine fills a table of string pointers 16 bytes apart, each "NNN label"; the label from
+    ''' The engine fills a table of variables (four pointers each), whose names are "NNN label"; the label from
     ''' character 4 goes into the list and every string and the table are freed.
     ''' </summary>
     Private Sub AjouterLibelles(ByVal pTabVar As XVBCTABVARIABLE, ByVal pListe As ComboBox)
         For i As Integer = 0 To pTabVar.VbNbVar - 1
-            Dim lPtr As IntPtr = Marshal.ReadIntPtr(pTabVar.VbTabVar, i * 16)
+            Dim lPtr As IntPtr = Marshal.ReadIntPtr(pTabVar.VbTabVar, i * 4 * IntPtr.Size)
             Dim lLib As String = Marshal.PtrToStringAnsi(lPtr)
             pListe.Items.Add(If(lLib.Length > 4, lLib.Substring(4), lLib))
             If Not lPtr.Equals(IntPtr.Zero) Then Marshal.FreeCoTaskMem(lPtr)

@@ -59,6 +59,7 @@ I32 VBCVarDp(XVBCGlo *g);                                                       
 I32 VBCVarDiv(XVBCGlo *g);                                                             /* _VBCVarDIV@4 */
 I32 VBCGenCadastre(char **out, XVBCGlo *g, I32 classe, I32 index);                     /* _VBCGenCadastre@16 */
 I32 GetTabBienOfClasse(XVBCTABVARIABLE *t, XVBCGlo *g, I32 classe);                    /* _GetTabBienOfClasse@12 */
+I32 GetTabIntervenantOfClasse(XVBCTABVARIABLE *t, XVBCGlo *g, I32 classe);             /* _GetTabIntervenantOfClasse@12 */
 /* walk.c */
 I32 VBCGetDtChoix(XVBCGlo *g, XVBC *r);                                                /* _VBCGetDtChoix@8 */
 I32 VBCGetDtIndexa(XVBCGlo *g, XVBC *r);                                               /* _VBCGetDtIndexa@8 */

@@ -496,17 +496,31 @@ void labelsOut(XVBCTABVARIABLE *t, char **labels, int n)
     t->VbNbVar = n;
 }
 
-/* Explorer le tableau des variables de Bien: the buildings of a class, "NNN label". */
-I32 GetTabBienOfClasse(XVBCTABVARIABLE *t, XVBCGlo *g, I32 classe)
+/* The clients or buildings of a class, "NNN label". */
+static I32 tabOfClasse(XVBCTABVARIABLE *t, int type, I32 classe)
 {
-    LOCKED;
-    (void)g;
     Entity *e;
-    int n = entities(T_BIEN, classe, &e);
+    int n = entities(type, classe, &e);
     char **labels = malloc(sizeof *labels * (n + 1));
     for (int k = 0; k < n; k++) labels[k] = xprintf("%03d %s", e[k].num, e[k].label);
     labelsOut(t, labels, n);
     free(labels);
     entitiesFree(e, n);
     return n;
+}
+
+/* Explorer le tableau des variables de Bien: the buildings of a class. */
+I32 GetTabBienOfClasse(XVBCTABVARIABLE *t, XVBCGlo *g, I32 classe)
+{
+    LOCKED;
+    (void)g;
+    return tabOfClasse(t, T_BIEN, classe);
+}
+
+/* The clients (intervenants) of a class. */
+I32 GetTabIntervenantOfClasse(XVBCTABVARIABLE *t, XVBCGlo *g, I32 classe)
+{
+    LOCKED;
+    (void)g;
+    return tabOfClasse(t, T_INTERV, classe);
 }
