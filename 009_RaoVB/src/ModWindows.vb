@@ -122,29 +122,32 @@ Module ModWindows
     Declare Auto Function GetWindowText Lib "user32" Alias "GetWindowText" (ByVal hWnd As IntPtr, ByVal lpClassName As StringBuilder, ByVal nMaxCount As Int32) As Int32
 
     Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Long
+    Declare Function GetWindowThreadProcessId Lib "user32" (ByVal hWnd As IntPtr, ByRef lpdwProcessId As Integer) As Integer
     ''' <summary>
     ''' FILTREDOC: when a window whose title holds pTitre is open (a RaoVB or its Word left
-    ''' blocked), asks what to do with the other RaoVB processes of the session: Oui ends them at
-    ''' once, Non asks them to close their window (a forced close, not advised). 0 when no such
-    ''' window is open, 1 otherwise.
+    ''' blocked), asks what to do with the process that shows it: Oui ends it at once, Non asks it to
+    ''' close its window (a forced close, not advised). 0 when no other process shows such a window,
+    ''' 1 otherwise.
     ''' </summary>
     Public Function FiltreDoc(ByVal pTitre As String) As Integer
-        Dim lFenetres As ArrayList = Nothing
-        If pTitre = "" OrElse Not getWindowList(lFenetres) OrElse Not lFenetres.Cast(Of String)().Any(Function(t) t.Contains(pTitre)) Then Return 0
+        Dim lProcessus As New List(Of Integer)
+        EnumWindows(Function(hwnd, lParam)
+                        Dim lTitre As New StringBuilder(255)
+                        Dim lPid As Integer
+                        GetWindowText(hwnd, lTitre, 255)
+                        If pTitre <> "" AndAlso lTitre.ToString().Contains(pTitre) AndAlso GetWindowThreadProcessId(hwnd, lPid) <> 0 AndAlso lPid <> Process.GetCurrentProcess().Id Then lProcessus.Add(lPid)
+                        Return True
+                    End Function, 0)
+        If lProcessus.Count = 0 Then Return 0
 
         Dim lReponse As MsgBoxResult = MsgBox("Cliquer sur le bouton ""Oui"" pour tuer immédiatement le processus," & vbCrLf &
                                               "ou sur le bouton ""Non"" pour tenter tout de même de forcer la fermeture (non conseillé).",
                                               MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation, "RaoVB V1.0 est ouvert")
-        ' A RaoVB process is known by its RaoVB.exe module, which is also how it shows under a runtime
-        ' that names the process after itself.
-        For Each lProcessus As Process In Process.GetProcesses()
+        For Each lPid As Integer In lProcessus.Distinct()
             Try
-                If lProcessus.Id <> Process.GetCurrentProcess().Id AndAlso
-                   lProcessus.Modules.Cast(Of ProcessModule)().Any(Function(m) String.Equals(m.ModuleName, "RaoVB.exe", StringComparison.OrdinalIgnoreCase)) Then
-                    If lReponse = MsgBoxResult.Yes Then lProcessus.Kill() Else lProcessus.CloseMainWindow()
-                End If
+                If lReponse = MsgBoxResult.Yes Then Process.GetProcessById(lPid).Kill() Else Process.GetProcessById(lPid).CloseMainWindow()
             Catch ex As Exception
-                ' A process this user may not look into is not a RaoVB of his.
+                ' The process has ended meanwhile.
             End Try
         Next
         Return 1

@@ -8,6 +8,7 @@
 //   displayed.txt              what Display showed, one a line: the folder or the item's folder
 //   <Box>/<EntryID>/appointment.txt, task.txt   an appointment, a task: "Key: value" lines (a user
 //                              property as "User.Name: value"), a blank line, the body
+//   <Box>/form.txt             the folder's form: the lines a new item of the folder starts with
 //   <Mailbox>/<Box>/...        the default folders of another mailbox shared with this one
 // Boxes: Inbox (received), Outbox, Calendar, Tasks, Sent (what Send writes), Deleted (where Delete
 // moves a mail), Drafts (what Save writes). Display writes the item shown into its folder.
@@ -140,8 +141,11 @@ namespace Microsoft.Office.Interop.Outlook
             this.boite = boite;
             this.dossier = dossier;
             this.fichier = fichier;
-            if (dossier == null) return;
-            string[] lignes = File.ReadAllLines(Path.Combine(dossier, fichier), Encoding.UTF8);
+            // A new item starts from the form of its folder (form.txt, the same lines): the fields
+            // that the folder gives its items.
+            string source = dossier == null ? Path.Combine(boite, "form.txt") : Path.Combine(dossier, fichier);
+            if (!File.Exists(source)) return;
+            string[] lignes = File.ReadAllLines(source, Encoding.UTF8);
             int i = 0;
             for (; i < lignes.Length && lignes[i] != ""; i++)
             {

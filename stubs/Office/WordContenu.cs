@@ -400,6 +400,10 @@ namespace Microsoft.Office.Interop.Word
         internal static string Ecrire(Contenu contenu, string entete, string cadre, IEnumerable<KeyValuePair<string, string>> variables, IEnumerable<KeyValuePair<string, string>> proprietes)
         {
             var sb = new StringBuilder("{\\rtf1\\ansi\\ansicpg1252\\deff0");
+            // As Word, the tables first, then the page layout, and the headers and footers last, on their own line.
+            var pages = System.Text.RegularExpressions.Regex.Match(entete ?? "", @"\{\\(header|footer)");
+            string enPages = pages.Success ? entete.Substring(pages.Index) : "";
+            if (pages.Success) entete = entete.Substring(0, pages.Index);
             sb.Append(string.IsNullOrEmpty(entete) ? "{\\fonttbl{\\f0\\froman Times New Roman;}}" : entete);
             sb.Append(cadre);
             foreach (var v in variables) sb.Append("{\\*\\docvar {" + Echapper(v.Key) + "}{" + Echapper(v.Value) + "}}");
@@ -409,7 +413,7 @@ namespace Microsoft.Office.Interop.Word
                 foreach (var p in proprietes) sb.Append("{\\propname " + Echapper(p.Key) + "}\\proptype30{\\staticval " + Echapper(p.Value) + "}");
                 sb.Append("}");
             }
-            sb.Append("\n");
+            sb.Append("\n" + enPages);
             EcrireCorps(sb, contenu);
             sb.Append("}");
             return sb.ToString();
@@ -428,8 +432,8 @@ namespace Microsoft.Office.Interop.Word
             for (int i = 0; i <= c.Longueur; i++)
             {
                 List<string> noms;
-                if (fins.TryGetValue(i, out noms)) foreach (var n in noms) if (c.Signets[n][0] < i) { fermer(); sb.Append("{\\*\\bkmkend " + n + "}"); }
-                if (debuts.TryGetValue(i, out noms)) foreach (var n in noms) { fermer(); sb.Append("{\\*\\bkmkstart " + n + "}"); if (c.Signets[n][1] == i) sb.Append("{\\*\\bkmkend " + n + "}"); }
+                if (fins.TryGetValue(i, out noms)) foreach (var n in noms) if (c.Signets[n][0] < i) sb.Append("{\\*\\bkmkend " + n + "}");
+                if (debuts.TryGetValue(i, out noms)) foreach (var n in noms) { sb.Append("{\\*\\bkmkstart " + n + "}"); if (c.Signets[n][1] == i) sb.Append("{\\*\\bkmkend " + n + "}"); }
                 if (i == c.Longueur) break;
                 char ch = c.Texte[i];
                 Format f = c.Formats[i];

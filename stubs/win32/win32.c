@@ -9,8 +9,11 @@
  * libX11 is opened at run time, as Mono's WinForms does, so that the library links with no flag. */
 #include <X11/Xlib.h>
 #include <X11/Xutil.h>
+#include <xcb/xcb.h>
+#include <xcb/xcbext.h>
 #include <dlfcn.h>
 #include <stdint.h>
+#include <stdlib.h>
 #include <string.h>
 
 static struct {
@@ -116,6 +119,40 @@ intptr_t GetFocus(void)
     int revert;
     if (display()) x.GetInputFocus(dpy, &w, &revert);
     return w == None || w == PointerRoot ? 0 : (intptr_t)w;
+}
+
+/* GetWindowThreadProcessId: the process that made the window, as the X server knows it (its
+ * X-Resource extension, QueryClientIds with the PID mask, asked through libxcb); 0 for none. */
+int GetWindowThreadProcessId(intptr_t hwnd, int *pid)
+{
+    static void *lib;
+    if (!lib && !(lib = dlopen("libxcb.so.1", RTLD_LAZY))) return 0;
+    xcb_connection_t *(*connect)(const char *, int *) = dlsym(lib, "xcb_connect");
+    const xcb_query_extension_reply_t *(*extension)(xcb_connection_t *, xcb_extension_t *) = dlsym(lib, "xcb_get_extension_data");
+    unsigned int (*send)(xcb_connection_t *, int, struct iovec *, const xcb_protocol_request_t *) = dlsym(lib, "xcb_send_request");
+    void *(*wait)(xcb_connection_t *, unsigned int, xcb_generic_error_t **) = dlsym(lib, "xcb_wait_for_reply");
+    void (*disconnect)(xcb_connection_t *) = dlsym(lib, "xcb_disconnect");
+    static xcb_extension_t res = { "X-Resource", 0 };
+    int found = 0;
+    if (!topLevel((Window)hwnd) || !connect || !extension || !send || !wait || !disconnect) return 0;
+    xcb_connection_t *c = connect(NULL, NULL);
+    const xcb_query_extension_reply_t *ext = extension(c, &res);
+    if (ext && ext->present) {
+        /* Request 4, one spec: the client owning the window, its PID (mask 2). */
+        struct { uint8_t major, minor; uint16_t length; uint32_t count; } head = { 0, 4, 0, 1 };
+        uint32_t spec[2] = { (uint32_t)hwnd, 2 };
+        struct iovec parts[4] = { { 0 }, { 0 }, { &head, sizeof head }, { spec, sizeof spec } };
+        xcb_protocol_request_t req = { 2, &res, 4, 0 };
+        xcb_generic_error_t *err = NULL;
+        uint32_t *reply = wait(c, send(c, XCB_REQUEST_CHECKED, parts + 2, &req), &err);
+        /* The reply: 32 bytes with the number of values at byte 8, then each value's client, mask,
+         * length in bytes and data. */
+        if (reply && reply[2] >= 1 && reply[9] == 2 && reply[10] == 4) found = *pid = (int)reply[11];
+        free(reply);
+        free(err);
+    }
+    disconnect(c);
+    return found ? 1 : 0;
 }
 
 intptr_t SetForegroundWindow(intptr_t hwnd) { return 1; }
