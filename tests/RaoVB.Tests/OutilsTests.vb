@@ -271,11 +271,25 @@ Public Class OutilsTests
         Assert.Equal({lAttendu}, lPilote.Messages)
     End Sub
 
+    ''' <summary>L'acte de l'exemple, ses variables tenues sur le serveur dans VarActe_2121.txt : pVariables.</summary>
+    Private Sub ActeAvecVariables(ByVal pVariables As String)
+        Dim lParam As String = File.ReadAllText(Path.Combine(Run, "..", "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt"), Latin1)
+        File.WriteAllText(Fichiers & "Fparam.txt", lParam.Replace("VarActe_1234.txt", "VarActe_2121.txt"), Latin1)
+        File.WriteAllText(Path.Combine(SousDossier, "VarActe_2121.txt"), pVariables, Latin1)
+    End Sub
+
     <Fact>
     Public Sub TestExporteEtRelitLActe()
-        File.Copy(Path.Combine(Run, "..", "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt"), Fichiers & "Fparam.txt")
+        ' Ni partie ni bien : les nombres que l'export lit, V_11 à V_29, à zéro.
+        ActeAvecVariables(String.Concat(Enumerable.Range(11, 19).Select(Function(n) "<V_" & n & ".1>0</V_" & n & ".1>" & vbLf)))
         Assert.Equal(0, New Pilote().Lancer("TEST"))
         Assert.True(File.Exists(Fichiers & "Acte+.xml"))
+    End Sub
+
+    <Fact>
+    Public Sub TestRendUnQuandLActeNeSExportePas()
+        ActeAvecVariables("")
+        Assert.Equal(1, New Pilote().Lancer("TEST"))
     End Sub
 
     <Fact>
