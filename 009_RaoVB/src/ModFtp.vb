@@ -337,11 +337,11 @@ Module ModFtp
 
     Private Function EstDansRepertoire(ByVal aChemin As String, ByVal aBase As String) As Boolean
         Try
-            Dim lsBase As String = Path.GetFullPath(aBase)
+            Dim lsBase As String = Path.GetFullPath(aBase.Replace("\"c, Path.DirectorySeparatorChar))
             If Not lsBase.EndsWith(Path.DirectorySeparatorChar.ToString()) Then
                 lsBase = lsBase & Path.DirectorySeparatorChar.ToString()
             End If
-            Dim lsChemin As String = Path.GetFullPath(aChemin)
+            Dim lsChemin As String = Path.GetFullPath(aChemin.Replace("\"c, Path.DirectorySeparatorChar))
             Return lsChemin.Length > lsBase.Length AndAlso lsChemin.StartsWith(lsBase, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
             Return False

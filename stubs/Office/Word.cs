@@ -21,6 +21,7 @@
 //   write a PDF of the visible text into $RUN_FOLDER/imprimante; ExportAsFixedFormat writes that PDF
 //   (Helvetica, one line of text a line of the PDF, 60 lines a page) where it is asked.
 // - Dialogs answer as their default button does (OK); the user closing a document is Close.
+// - A visible document of a visible Word shows on the desktop under its title (WordBureau.cs).
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -86,7 +87,8 @@ namespace Microsoft.Office.Interop.Word
             return !annuler;
         }
 
-        public bool Visible { get; set; }
+        public bool Visible { get { return visible; } set { visible = value; Bureau.Montrer(this); } }
+        bool visible;
         public bool ScreenUpdating { get; set; } = true;
         public string Version { get { return "16.0"; } }
         public object DefaultSaveFormat { get; set; } = "";
@@ -144,6 +146,7 @@ namespace Microsoft.Office.Interop.Word
             ListeFenetres.RemoveAll(w => w.Document == d);
             documents.Liste.Remove(d);
             if (Active != null && Active.Document == d) Active = ListeFenetres.LastOrDefault();
+            Bureau.Montrer(this);
         }
     }
 
@@ -273,6 +276,7 @@ namespace Microsoft.Office.Interop.Word
             doc.ListeFenetres.Add(w);
             app.ListeFenetres.Add(w);
             app.Activer(w);
+            Bureau.Montrer(app);
         }
 
         internal static bool Vrai(object o) { return o != null && !(o is Missing) && Convert.ToBoolean(o); }
@@ -438,6 +442,7 @@ namespace Microsoft.Office.Interop.Word
             Format = format;
             ReadOnly = false;
             Saved = true;
+            Bureau.Montrer(app);
         }
 
         void Ecrire(string fichier, WdSaveFormat format)
@@ -517,7 +522,8 @@ namespace Microsoft.Office.Interop.Word
         public View View { get; }
         public Pane ActivePane { get; }
         public Panes Panes { get { return new Panes(ActivePane); } }
-        public bool Visible { get; set; } = true;
+        public bool Visible { get { return visible; } set { visible = value; Bureau.Montrer(app); } }
+        bool visible = true;
         public WdWindowState WindowState { get; set; }
         public string Caption { get { return doc.Name; } }
         public void Activate() { app.Activer(this); }
@@ -528,6 +534,7 @@ namespace Microsoft.Office.Interop.Word
             w.Selection.Placer(Selection.Start, Selection.End);
             doc.ListeFenetres.Add(w);
             app.ListeFenetres.Add(w);
+            Bureau.Montrer(app);
             return w;
         }
         public void Close(object SaveChanges = null, object RouteDocument = null)
@@ -536,6 +543,7 @@ namespace Microsoft.Office.Interop.Word
             doc.ListeFenetres.Remove(this);
             app.ListeFenetres.Remove(this);
             if (app.Active == this) app.Activer(doc.ListeFenetres[0]);
+            Bureau.Montrer(app);
         }
     }
 

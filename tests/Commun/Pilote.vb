@@ -72,6 +72,12 @@ Friend Class Pilote
         Return Me
     End Function
 
+    ''' <summary>Attend une boîte de dialogue commune (le choix d'un fichier) et agit dessus.</summary>
+    Public Function Dialogue(ByVal pAction As Action(Of Form)) As Pilote
+        mEtapes.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(Function(f) f.GetType().Name = "DialogForm", pAction))
+        Return Me
+    End Function
+
     Private Shared Function Texte(ByVal pBoite As Form) As String
         Return CStr(pBoite.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(pBoite))
     End Function
@@ -104,6 +110,8 @@ Friend Class Pilote
         If lForme Is Nothing Then Return
         Dim lAction As Action(Of Form) = mEtapes.Dequeue().Value
         mVues.Add(lForme)
+        ' Une fenêtre fermée puis rouverte (une boîte de dialogue resservie) est une fenêtre nouvelle.
+        AddHandler lForme.VisibleChanged, Sub() If Not lForme.Visible Then mVues.Remove(lForme)
         lForme.BeginInvoke(Sub()
                                Try
                                    lAction(lForme)

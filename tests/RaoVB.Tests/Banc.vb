@@ -34,27 +34,70 @@ Friend Module Banc
     End Function
 
     ''' <summary>
-    ''' Lance RaoVB en jouant l'utilisateur dans Word, qui n'a pas de fenêtre : dès que le Word de
-    ''' RaoVB montre son document (gActe0Doc), pAction y agit, sur le fil des fenêtres.
+    ''' Lance RaoVB et joue l'utilisateur dans Word ou Excel, qui n'ont pas de fenêtre : pendant que
+    ''' Main tourne, la première étape est essayée toutes les 100 ms sur le fil des fenêtres et passe
+    ''' son tour tant qu'elle rend faux ; quand elle rend vrai, la suivante vient. Toutes doivent avoir
+    ''' eu lieu ; passé une minute, ou sur une erreur, Word et Excel sont quittés pour que Main finisse.
     ''' </summary>
-    <System.Runtime.CompilerServices.Extension()>
-    Public Function LancerDansWord(ByVal pPilote As Pilote, ByVal pLigne As String, ByVal pAction As Action(Of Microsoft.Office.Interop.Word.Document)) As Integer
+    Public Function LancerBureautique(ByVal pPilote As Pilote, ByVal pLigne As String, ByVal ParamArray pEtapes() As Func(Of Boolean)) As Integer
+        Dim lEtapes As New Queue(Of Func(Of Boolean))(pEtapes)
+        Dim lEchec As String = Nothing
         Dim lRetour As Integer
         pPilote.Executer(Sub()
-                             RaoVB.ModMain.gActe0Doc = Nothing
-                             Using lMinuterie As New System.Windows.Forms.Timer With {.Interval = 200}
+                             ' La file des messages de ce fil d'abord : Mono n'arme pas une minuterie créée sans elle.
+                             Application.DoEvents()
+                             RaoVB.ModMain.gDocName = ""
+                             Dim lLimite As Date = Date.Now.AddSeconds(60)
+                             Dim lOccupe As Boolean
+                             Using lMinuterie As New System.Windows.Forms.Timer With {.Interval = 100}
                                  AddHandler lMinuterie.Tick, Sub()
-                                                                 Dim lDoc = RaoVB.ModMain.gActe0Doc
-                                                                 If lDoc Is Nothing OrElse Not lDoc.Application.Visible Then Return
-                                                                 lMinuterie.Stop()
-                                                                 pAction(lDoc)
+                                                                 If lOccupe OrElse lEtapes.Count = 0 Then Return
+                                                                 lOccupe = True
+                                                                 Try
+                                                                     If Date.Now > lLimite Then Throw New TimeoutException(lEtapes.Count & " étape(s) de Word ou d'Excel non atteinte(s)")
+                                                                     If lEtapes.Peek()() Then lEtapes.Dequeue()
+                                                                 Catch ex As Exception
+                                                                     lEchec = ex.ToString()
+                                                                     lMinuterie.Stop()
+                                                                     RaoVB.ModMain.gMonWord?.Quit(False)
+                                                                     RaoVB.ModMain.gMonExcel?.Quit()
+                                                                 Finally
+                                                                     lOccupe = False
+                                                                 End Try
                                                              End Sub
                                  lMinuterie.Start()
                                  lRetour = RaoVB.ModMain.Main({pLigne})
                              End Using
                          End Sub)
+        Assert.True(lEchec Is Nothing, lEchec)
+        Assert.True(lEtapes.Count = 0, lEtapes.Count & " étape(s) de Word ou d'Excel non atteinte(s)")
         Return lRetour
     End Function
+
+    ''' <summary>
+    ''' Le document de ce nom dans le Word de RaoVB, une fois que RaoVB l'a pris pour le sien
+    ''' (gDocName) ; Nothing avant.
+    ''' </summary>
+    Public Function DocWord(ByVal pNom As String, Optional ByVal pDernier As String = Nothing) As Microsoft.Office.Interop.Word.Document
+        If RaoVB.ModMain.gMonWord Is Nothing OrElse RaoVB.ModMain.gDocName <> If(pDernier, pNom) Then Return Nothing
+        Return RaoVB.ModMain.gMonWord.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().FirstOrDefault(Function(d) d.Name = pNom)
+    End Function
+
+    ''' <summary>
+    ''' Joue l'utilisateur dans un programme que RaoVB lance par son nom (winword.exe, excel.exe), du
+    ''' dossier d'exécution : le temps de pTravail, ce programme est le script shell pScript, qui
+    ''' reçoit les arguments de RaoVB ($1, $2...) ; le programme remplaçant revient ensuite.
+    ''' </summary>
+    Public Sub AvecProgramme(ByVal pNom As String, ByVal pScript As String, ByVal pTravail As Action)
+        Dim lProgramme As String = Path.Combine(Run, pNom)
+        Dim lRemplacant As Byte() = File.ReadAllBytes(lProgramme)
+        File.WriteAllText(lProgramme, "#!/bin/sh" & vbLf & pScript & vbLf)
+        Try
+            pTravail()
+        Finally
+            File.WriteAllBytes(lProgramme, lRemplacant)
+        End Try
+    End Sub
 
 End Module
 
