@@ -2,7 +2,8 @@
 // programs call. There is no Excel: a workbook is the file it is opened from, kept in memory and
 // written back by Save. Its sheet is that file's text, a row a line and its cells separated by
 // tabs; a file whose cells nobody changed is written back byte for byte. Close raises the
-// BeforeClose events, and a handler that cancels keeps the workbook open, as in Excel.
+// workbook's BeforeClose, then the application's WorkbookBeforeClose, both sharing one Cancel; a
+// handler that cancels keeps the workbook open, as in Excel.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -35,11 +36,9 @@ namespace Microsoft.Office.Interop.Excel
             foreach (Workbook classeur in workbooks.Liste.ToList()) classeur.Close(false);
         }
 
-        internal bool AvantFermeture(Workbook classeur)
+        internal void AvantFermeture(Workbook classeur, ref bool annuler)
         {
-            bool annuler = false;
             WorkbookBeforeClose?.Invoke(classeur, ref annuler);
-            return annuler;
         }
     }
 
@@ -117,7 +116,8 @@ namespace Microsoft.Office.Interop.Excel
         {
             bool annuler = false;
             BeforeClose?.Invoke(ref annuler);
-            if (annuler || application.AvantFermeture(this)) return;
+            application.AvantFermeture(this, ref annuler);
+            if (annuler) return;
             if (SaveChanges != null && Convert.ToBoolean(SaveChanges))
             {
                 if (Filename != null) SaveAs(Filename); else Save();

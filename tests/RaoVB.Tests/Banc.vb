@@ -33,6 +33,56 @@ Friend Module Banc
         Return Process.Start(New ProcessStartInfo(lMono, """" & GetType(RaoVB.MsgRao).Assembly.Location & """") With {.UseShellExecute = False, .WorkingDirectory = Run})
     End Function
 
+    ''' <summary>
+    ''' Lance RaoVB et joue l'utilisateur dans Word ou Excel, qui n'ont pas de fenêtre : pendant que
+    ''' Main tourne, la première étape est essayée toutes les 100 ms sur le fil des fenêtres et passe
+    ''' son tour tant qu'elle rend faux ; quand elle rend vrai, la suivante vient. Toutes doivent avoir
+    ''' eu lieu ; passé une minute, ou sur une erreur, Word et Excel sont quittés pour que Main finisse.
+    ''' </summary>
+    Public Function LancerBureautique(ByVal pPilote As Pilote, ByVal pLigne As String, ByVal ParamArray pEtapes() As Func(Of Boolean)) As Integer
+        Dim lEtapes As New Queue(Of Func(Of Boolean))(pEtapes)
+        Dim lEchec As String = Nothing
+        Dim lRetour As Integer
+        pPilote.Executer(Sub()
+                             ' La file des messages de ce fil d'abord : Mono n'arme pas une minuterie créée sans elle.
+                             Application.DoEvents()
+                             RaoVB.ModMain.gDocName = ""
+                             Dim lLimite As Date = Date.Now.AddSeconds(60)
+                             Dim lOccupe As Boolean
+                             Using lMinuterie As New System.Windows.Forms.Timer With {.Interval = 100}
+                                 AddHandler lMinuterie.Tick, Sub()
+                                                                 If lOccupe OrElse lEtapes.Count = 0 Then Return
+                                                                 lOccupe = True
+                                                                 Try
+                                                                     If Date.Now > lLimite Then Throw New TimeoutException(lEtapes.Count & " étape(s) de Word ou d'Excel non atteinte(s)")
+                                                                     If lEtapes.Peek()() Then lEtapes.Dequeue()
+                                                                 Catch ex As Exception
+                                                                     lEchec = ex.ToString()
+                                                                     lMinuterie.Stop()
+                                                                     RaoVB.ModMain.gMonWord?.Quit(False)
+                                                                     RaoVB.ModMain.gMonExcel?.Quit()
+                                                                 Finally
+                                                                     lOccupe = False
+                                                                 End Try
+                                                             End Sub
+                                 lMinuterie.Start()
+                                 lRetour = RaoVB.ModMain.Main({pLigne})
+                             End Using
+                         End Sub)
+        Assert.True(lEchec Is Nothing, lEchec)
+        Assert.True(lEtapes.Count = 0, lEtapes.Count & " étape(s) de Word ou d'Excel non atteinte(s)")
+        Return lRetour
+    End Function
+
+    ''' <summary>
+    ''' Le document de ce nom dans le Word de RaoVB, une fois que RaoVB l'a pris pour le sien
+    ''' (gDocName) ; Nothing avant.
+    ''' </summary>
+    Public Function DocWord(ByVal pNom As String, Optional ByVal pDernier As String = Nothing) As Microsoft.Office.Interop.Word.Document
+        If RaoVB.ModMain.gMonWord Is Nothing OrElse RaoVB.ModMain.gDocName <> If(pDernier, pNom) Then Return Nothing
+        Return RaoVB.ModMain.gMonWord.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().FirstOrDefault(Function(d) d.Name = pNom)
+    End Function
+
 End Module
 
 ''' <summary>Lance RaoVB avec la ligne d'arguments, le pilote en marche ; rend ce que Main rend.</summary>
