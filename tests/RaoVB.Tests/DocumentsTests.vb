@@ -42,6 +42,40 @@ Public Class DocumentsTests
                End Function
     End Function
 
+    ''' <summary>
+    ''' Le Fparam.txt de l'acte d'exemple, avec le modèle de courrier (type 11) et le courrier
+    ''' CO_1234.doc comme document (type 25) ; le modèle, sur le serveur, porte deux variables.
+    ''' </summary>
+    Private Shared Sub Courrier()
+        Dim lExemple As String = Path.Combine(Run, "..", "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt")
+        Dim lLignes = File.ReadAllLines(lExemple, Latin1).Where(Function(l) Not l.StartsWith("<F25>")).ToList()
+        lLignes.Add("<F11>|||\Pelvimex\Programme\Modeles\Courrier.doc|</F11>")
+        lLignes.Add("<F25>|||\Pelvimex\Dossiers\container1\dossier12\Sous3\CO_1234.doc|</F25>")
+        File.WriteAllLines(Fichiers & "Fparam.txt", lLignes, Latin1)
+        SurServeur("fichiers\ZONE_PROGRAMME\Pelvimex\Programme\Modeles\Courrier.doc", "{\rtf1\ansi Cher Monsieur [1H_4.1],\par Dossier [D_8.1] [X_1.1]\par}")
+        File.Delete(Path.Combine(Serveur, "fichiers\CONTAINER\container1\dossier12\Sous3\CO_1234.doc"))
+    End Sub
+
+    <Fact>
+    Public Sub VisuActeUIOuvreLActeDuPortailSansRienRenvoyer()
+        Dim lServeur As String = SurServeur("rest_acte\document\1234\2", Rtf)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "VISUACTEUI|1234|2", Lire("AC_1234_2.doc")))
+
+        Assert.Equal(Rtf, File.ReadAllText(lServeur, Latin1))
+        Assert.False(File.Exists(Fichiers & "AC_1234_2.doc"))
+    End Sub
+
+    <Fact>
+    Public Sub VisuActeOuvreLActeDeLaZoneTemporaire()
+        Dim lServeur As String = SurServeur("fichiers\TEMP\Visu\AC_77.doc", Rtf)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "VISUACTE||||Visu/|AC_77.doc", Lire("AC_77.doc")))
+
+        Assert.Equal(Rtf, File.ReadAllText(lServeur, Latin1))
+        Assert.False(File.Exists(Fichiers & "AC_77.doc"))
+    End Sub
+
     <Fact>
     Public Sub WordRenvoieLeDocumentModifie()
         Dim lServeur As String = SurServeur("fichiers\E_ASP_ZONE_AUTRES\Notes\Note.rtf", Rtf)
@@ -76,6 +110,73 @@ Public Class DocumentsTests
                                           End Function))
 
         Assert.Equal("Frais" & vbTab & "25", File.ReadAllText(lServeur, Latin1))
+    End Sub
+
+    <Fact>
+    Public Sub EtatsRenvoieLEtatModifie()
+        Dim lServeur As String = SurServeur("fichiers\E_ASP_ZONE_ETATS\Etats\Repertoire.rtf", Rtf)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "ETATS|||Etats/|Repertoire.rtf", Modifier("Repertoire.rtf")))
+
+        Assert.Contains("Ajout de l'utilisateur", File.ReadAllText(lServeur, Latin1))
+    End Sub
+
+    <Fact>
+    Public Sub EtatsCloseNeRenvoieRien()
+        Dim lServeur As String = SurServeur("fichiers\E_ASP_ZONE_ETATS\Etats\Balance.rtf", Rtf)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "ETATSCLOSE|||Etats/|Balance.rtf", Lire("Balance.rtf")))
+
+        Assert.Equal(Rtf, File.ReadAllText(lServeur, Latin1))
+    End Sub
+
+    <Fact>
+    Public Sub UnEtatAbsentDuServeurFinitSurLeMessage()
+        File.Delete(Path.Combine(Serveur, "fichiers\E_ASP_ZONE_ETATS\Etats\Absent.rtf"))
+        Dim lMessages As New List(Of String)
+
+        Assert.Equal(0, MsgRao(New Pilote(), lMessages).Lancer("ETATS|||Etats/|Absent.rtf"))
+
+        Assert.Equal({"Le document Absent.rtf est introuvable sur le serveur."}, lMessages)
+    End Sub
+
+    <Fact>
+    Public Sub CorresConstruitLeCourrierAvecLesValeursDuDossier()
+        Courrier()
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "CORRES", Modifier("CO_1234.doc")))
+
+        Dim lTexte As String = File.ReadAllText(Path.Combine(Serveur, "fichiers\CONTAINER\container1\dossier12\Sous3\CO_1234.doc"), Latin1)
+        Assert.Contains("Cher Monsieur DUPONT,", lTexte)
+        Assert.Contains("Dossier 2024-0042 [X_1.1]", lTexte)
+        Assert.Contains("Ajout de l'utilisateur", lTexte)
+    End Sub
+
+    <Fact>
+    Public Sub MultiCorresOuvreChaqueCourrierEtFinitAuDernier()
+        Courrier()
+        Dim lExistant As String = SurServeur("fichiers\CONTAINER\container1\dossier12\Sous3\CO_A.doc", Rtf)
+        Dim lNouveau As String = Path.Combine(Serveur, "fichiers\CONTAINER\container1\dossier12\Sous3\CO_B.doc")
+        File.Delete(lNouveau)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "MULTICORRES||||||||CO_A.doc|CO_B.doc",
+                                          Modifier("CO_A.doc", "CO_B.doc"),
+                                          Function()
+                                              If Not File.ReadAllText(lExistant, Latin1).Contains("Ajout de l'utilisateur") Then Return False
+                                              RaoVB.ModMain.gMonWord.Documents("CO_B.doc").Close()
+                                              Return True
+                                          End Function))
+
+        Assert.Contains("Cher Monsieur DUPONT,", File.ReadAllText(lNouveau, Latin1))
+    End Sub
+
+    <Fact>
+    Public Sub OuvreCorresRenvoieLeCourrierModifie()
+        Dim lServeur As String = SurServeur("fichiers\CONTAINER\container1\dossier12\Sous3\Lettre.doc", Rtf)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "OUVRE_CORRES|Lettre.doc|\Pelvimex\Dossiers\container1\dossier12\Sous3\|CONTAINER", Modifier("Lettre.doc")))
+
+        Assert.Contains("Ajout de l'utilisateur", File.ReadAllText(lServeur, Latin1))
     End Sub
 
 End Class
