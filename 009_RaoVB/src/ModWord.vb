@@ -192,7 +192,7 @@ Partial Module ModWord
         gMonWord.Activate()
         ''Cas des fichier textes
         If nomfich.IndexOf(".txt") >= 0 Then
-            gAsp.DeleteFile(AspFormatCheminContainers(FichDoc), E_ASP_ZONE.E_ASP_ZONE_AUTRES, gIdAsp, False)
+            gAsp.DeleteFile(AspFormatCheminContainers(DocName), E_ASP_ZONE.E_ASP_ZONE_AUTRES, gIdAsp, False)
             Try
                 KillSecure(nomfich)
             Catch ex As Exception

@@ -96,6 +96,19 @@ Public Class DocumentsTests
     End Sub
 
     <Fact>
+    Public Sub WordMetUnTexteDansLeModeleActeEtRenvoieLeRtf()
+        Dim lTexte As String = SurServeur("fichiers\E_ASP_ZONE_AUTRES\Notes\Releve.txt", "Relevé de compte")
+        SurServeur("fichiers\E_ASP_ZONE_ETATS\Pelvimex\Etats\Acte.rtf", "{\rtf1\ansi\par}")
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "WORD|||Notes/|Releve.txt", Modifier("Releve.rtf")))
+
+        Dim lRtf As String = File.ReadAllText(Path.ChangeExtension(lTexte, ".rtf"), Latin1)
+        Assert.Contains("Relev\'e9 de compte", lRtf)
+        Assert.Contains("Ajout de l'utilisateur", lRtf)
+        Assert.False(File.Exists(lTexte))
+    End Sub
+
+    <Fact>
     Public Sub ExcelRenvoieLeClasseurModifie()
         Dim lServeur As String = SurServeur("fichiers\DATA\Tableaux\Frais.xls", "Frais" & vbTab & "10")
 
