@@ -60,7 +60,12 @@ Public Class DocumentsTests
     Public Sub VisuActeUIOuvreLActeDuPortailSansRienRenvoyer()
         Dim lServeur As String = SurServeur("rest_acte\document\1234\2", Rtf)
 
-        Assert.Equal(0, LancerBureautique(New Pilote(), "VISUACTEUI|1234|2", Lire("AC_1234_2.doc")))
+        Assert.Equal(0, LancerBureautique(New Pilote(), "VISUACTEUI|1234|2",
+                                          Function()
+                                              If DocWord("AC_1234_2.doc") Is Nothing Then Return False
+                                              RaoVB.ModMain.gMonWord.Quit()
+                                              Return True
+                                          End Function))
 
         Assert.Equal(Rtf, File.ReadAllText(lServeur, Latin1))
         Assert.False(File.Exists(Fichiers & "AC_1234_2.doc"))
@@ -96,6 +101,18 @@ Public Class DocumentsTests
     End Sub
 
     <Fact>
+    Public Sub WordPrendLeDocumentDUnAutreCheminEtLeRenvoieSousSonNom()
+        SurServeur("fichiers\E_ASP_ZONE_AUTRES\Modeles\Base.rtf", Rtf)
+        Dim lServeur As String = Path.Combine(Serveur, "fichiers\E_ASP_ZONE_AUTRES\Notes\Copie.rtf")
+        File.Delete(lServeur)
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "WORD|||Notes/|Copie.rtf|||Modeles/|Base.rtf", Modifier("Copie.rtf")))
+
+        Assert.Contains("Premier paragraphe", File.ReadAllText(lServeur, Latin1))
+        Assert.Contains("Ajout de l'utilisateur", File.ReadAllText(lServeur, Latin1))
+    End Sub
+
+    <Fact>
     Public Sub WordMetUnTexteDansLeModeleActeEtRenvoieLeRtf()
         Dim lTexte As String = SurServeur("fichiers\E_ASP_ZONE_AUTRES\Notes\Releve.txt", "Relevé de compte")
         SurServeur("fichiers\E_ASP_ZONE_ETATS\Pelvimex\Etats\Acte.rtf", "{\rtf1\ansi\par}")
@@ -123,6 +140,23 @@ Public Class DocumentsTests
                                           End Function))
 
         Assert.Equal("Frais" & vbTab & "25", File.ReadAllText(lServeur, Latin1))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelEnLectureSeuleNeRenvoieRien()
+        Dim lServeur As String = SurServeur("fichiers\DATA\Tableaux\Taux.xls", "Taux" & vbTab & "3")
+
+        Assert.Equal(0, LancerBureautique(New Pilote(), "EXCEL|1||Tableaux/|Taux.xls",
+                                          Function()
+                                              Dim lClasseur As Excel.Workbook = RaoVB.ModMain.gMonDocExcel
+                                              If lClasseur Is Nothing OrElse RaoVB.ModMain.gDocName <> "Taux.xls" Then Return False
+                                              lClasseur.ActiveSheet.Cells(1, 2).Value = "4"
+                                              Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() lClasseur.Save())
+                                              lClasseur.Close()
+                                              Return True
+                                          End Function))
+
+        Assert.Equal("Taux" & vbTab & "3", File.ReadAllText(lServeur, Latin1))
     End Sub
 
     <Fact>
