@@ -44,7 +44,8 @@ Public Class DocumentsTests
 
     ''' <summary>
     ''' Le Fparam.txt de l'acte d'exemple, avec le modèle de courrier (type 11) et le courrier
-    ''' CO_1234.doc comme document (type 25) ; le modèle, sur le serveur, porte deux variables.
+    ''' CO_1234.doc comme document (type 25) ; le modèle, sur le serveur, porte deux variables du
+    ''' dossier et une que le moteur ne connaît pas.
     ''' </summary>
     Private Shared Sub Courrier()
         Dim lExemple As String = Path.Combine(Run, "..", "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt")
