@@ -13,6 +13,19 @@ Friend Module Banc
     Public Const Local As String = "C:\Pelvimex\Authentic\"
     Public ReadOnly Latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591)
 
+    ''' <summary>
+    ''' Remet sur le serveur les fichiers de l'acte d'exemple (009_RaoVB/server), comme ./start les pose :
+    ''' les tests d'AppMail vident le serveur de fichiers.
+    ''' </summary>
+    Public Sub PoserExemple()
+        Dim lSource As String = Path.Combine(Path.GetDirectoryName(Run), "009_RaoVB", "server")
+        For Each lFichier In Directory.GetFiles(lSource, "*", SearchOption.AllDirectories)
+            Dim lCible As String = Path.Combine(Serveur, lFichier.Substring(lSource.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(lCible))
+            File.Copy(lFichier, lCible, True)
+        Next
+    End Sub
+
     ''' <summary>Le texte de chaque fenêtre MsgRao (les messages de RaoVB), dans l'ordre.</summary>
     Public Function MsgRao(ByVal pPilote As Pilote, ByVal pTextes As List(Of String)) As Pilote
         Return pPilote.Quand(Of RaoVB.MsgRao)(Sub(f)

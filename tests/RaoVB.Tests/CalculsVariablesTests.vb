@@ -17,6 +17,7 @@ Public Class CalculsVariablesTests
     Private ReadOnly mExemple As New Dictionary(Of String, Byte())
 
     Public Sub New()
+        PoserExemple()
         ' Le dossier d'exécution comme ./start le donne : RaoVB y trouve les programmes qu'il lance par leur seul nom (cmd.exe).
         Directory.SetCurrentDirectory(Run)
         Directory.CreateDirectory(Local & "exe\Evt")

@@ -7,6 +7,10 @@ Imports Microsoft.Office.Interop
 ''' </summary>
 Public Class DocumentsTests
 
+    Public Sub New()
+        PoserExemple()
+    End Sub
+
     Private Const Fichiers As String = Local & "Fichiers\"
     Private Const Rtf As String = "{\rtf1\ansi Premier paragraphe\par}"
 

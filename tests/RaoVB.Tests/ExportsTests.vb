@@ -7,6 +7,10 @@ Imports System.Xml.Linq
 ''' </summary>
 Public Class ExportsTests
 
+    Public Sub New()
+        PoserExemple()
+    End Sub
+
     Private Const Fichiers As String = Local & "Fichiers\"
     Private ReadOnly Dossier As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier19")
     Private ReadOnly Sous9 As String = Path.Combine(Dossier, "Sous9")

@@ -14,6 +14,7 @@ Public Class OutilsTests
     Private ReadOnly SousDossier As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12", "Sous3")
 
     Public Sub New()
+        PoserExemple()
         ' RaoVB tourne depuis le dossier d'exécution, comme ./start le lance : les programmes qu'il appelle par leur seul nom y sont.
         Directory.SetCurrentDirectory(Run)
         If Directory.Exists(Outlook) Then Directory.Delete(Outlook, True)

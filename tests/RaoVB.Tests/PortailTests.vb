@@ -16,6 +16,7 @@ Public Class PortailTests
     Private ReadOnly Programmes As String = Path.Combine(Run, "programmes.log")
 
     Public Sub New()
+        PoserExemple()
         Directory.SetCurrentDirectory(Run)
         For Each lDossier In {Fichiers, Dossier, StockIn, Path.Combine(Acte, "piecejointe"), Path.Combine(Acte, "note"), Path.Combine(Serveur, "rest_dossier")}
             Directory.CreateDirectory(lDossier)
