@@ -36,7 +36,8 @@ Namespace Authentic.FtpRedact.Asp
         End Function
 
         Public Function GetCalcul(ByVal binaryVersion As String, ByVal vFinal As Boolean) As AutoRefreshFileInfo Implements IEtudeFileProvider.GetCalcul
-            Return Juridique("Calcul/Calcul.txt", binaryVersion, vFinal)
+            ' RaoVB reads the calculations of that version as Fichiers\CALCUL<version> (ChargeFicCalcul).
+            Return Juridique("Calcul/Calcul.txt", binaryVersion, vFinal, "CALCUL" & binaryVersion)
         End Function
 
         Public Function GetFisc(ByVal binaryVersion As String, ByVal vFinal As Boolean) As AutoRefreshFileInfo Implements IEtudeFileProvider.GetFisc
@@ -114,8 +115,8 @@ Namespace Authentic.FtpRedact.Asp
         End Function
 
         ''' <summary>Un fichier de la matière juridique, dans la version donnée ("" : la courante).</summary>
-        Private Function Juridique(ByVal pDistant As String, ByVal pVersion As String, ByVal vFinal As Boolean) As AutoRefreshFileInfo
-            Dim lLocal As AutoRefreshFileInfo = mFtpRedact.GetFichier(Path.GetFileName(pDistant))
+        Private Function Juridique(ByVal pDistant As String, ByVal pVersion As String, ByVal vFinal As Boolean, Optional ByVal pLocal As String = Nothing) As AutoRefreshFileInfo
+            Dim lLocal As AutoRefreshFileInfo = mFtpRedact.GetFichier(If(pLocal, Path.GetFileName(pDistant)))
             If vFinal Then mFtpRedact.Asp.GetFileHisto(pDistant, lLocal.FullName, Zone.ZONE_PROGRAMME, Session(), pVersion)
             Return lLocal
         End Function
