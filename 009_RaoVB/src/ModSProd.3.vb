@@ -15,6 +15,8 @@ Partial Module ModSProd
             ' EndsWith is case-sensitive here; ".RTF" goes to the Word path.
             If aSModel.EndsWith(".rtf") Then
                 vRTBox = New RichTextBox()
+                ' Mono writes text set through Text at the box's own size: 8.5 pt is the \fs17 sought below.
+                vRTBox.Font = New Font(vRTBox.Font.FontFamily, 8.5F)
                 gRaoTermo.ShowMe("Constitution en cours...")
                 ' 07/04/2005
                 vRTBox.Rtf = "{\rtf1\ansi\ansicpg1252\deff0\deflang1036{\fonttbl{\f0\fnil\fcharset0 Microsoft Sans Serif;}}\viewkind4\uc1\pard\f0\fs17 B 2005 00766 /  - TEST FISC 2006\par }"
