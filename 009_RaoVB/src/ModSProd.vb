@@ -629,7 +629,12 @@ Partial Friend Module ModSProd
             For Each lLigne As LigneProduit In ListeRaoProd.ListeProduits.Cast(Of LigneProduit)().ToList()
                 If lLigne.NomDoc = lNom Then ListeRaoProd.ListeProduits.Remove(lLigne)
             Next
-            ListeRaoProd.RafficherProduits()
+            ' As the window's own close: the last product closed closes the window (an empty list cannot be shown).
+            If ListeRaoProd.ListeProduits.Count = 0 Then
+                gwNewRao.Close()
+            Else
+                ListeRaoProd.RafficherProduits()
+            End If
         End If
         RemoveProdFromTab(lNom)
     End Sub
