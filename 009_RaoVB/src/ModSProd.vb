@@ -520,6 +520,8 @@ Partial Friend Module ModSProd
             If gGenerePdf AndAlso gNbDoc > lNbDocAvant Then ExporterPdfSProd(gTabDoc(gNbDoc - 1), aTabSProd(i))
             System.Windows.Forms.Application.DoEvents()
         Next
+        ' The list drawn again highlights and shows its first product.
+        If ModNewRao.gNewInterfaceProd AndAlso Not gGenerePdf AndAlso ListeRaoProd.ListeProduits.Count > 0 Then ListeRaoProd.RafficherProduits()
     End Sub
 
     ''' <summary>
@@ -560,8 +562,7 @@ Partial Friend Module ModSProd
         lWordFS.NotifyFilter = NotifyFilters.LastWrite
         AddHandler lWordFS.Changed, AddressOf OnChanged
         lWordFS.EnableRaisingEvents = True
-        gWordEvt = 0
-        gMonteFicEvt = 0
+        ' The flags are kept: a product closed, or a fiche changed, while the products were built is handled here.
         Try
             While gTabDocName IsNot Nothing AndAlso gTabDocName.Any(Function(n) Not String.IsNullOrEmpty(n))
                 System.Windows.Forms.Application.DoEvents()

@@ -10,6 +10,7 @@ Public Class ProduitsTests
     Private Const Entete As String = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\froman Times New Roman;}}\f0\fs24 "
     Private ReadOnly mSous3 As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12", "Sous3")
     Private ReadOnly mModeles As String = Path.Combine(Serveur, "fichiers", "_1_modele", "Model", "SModel")
+    Private ReadOnly mImprimante As String = Path.Combine(Run, "imprimante")
 
     Public Sub New()
         ' RaoVB copies through cmd.exe, found in the run folder where ./start runs it.
@@ -22,11 +23,13 @@ Public Class ProduitsTests
             File.Delete(lFichier)
         Next
         File.WriteAllText(Path.Combine(mSous3, "AC_1234.doc"), Entete & "ACTE DE VENTE\par}", Latin1)
+        If Directory.Exists(mImprimante) Then Directory.Delete(mImprimante, True)
         ' Chaque lancement est un RaoVB neuf : sa fenêtre des produits, aucun produit lu, ni PDF ni Word caché.
         SurLeFilUI(Sub()
                        RaoVB.ModMain.gwNewRao.Dispose()
                        RaoVB.ModMain.gwNewRao = New RaoVB.FenNewRao
                    End Sub)
+        RaoVB.ModMain.gWordEvt = 0
         For Each lChamp In GetType(RaoVB.ModSProd).GetFields(BindingFlags.NonPublic Or BindingFlags.Static)
             If lChamp.FieldType Is GetType(String()) Then lChamp.SetValue(Nothing, Nothing)
             If lChamp.Name.StartsWith("gGenerePdf") Then lChamp.SetValue(Nothing, False)
@@ -46,7 +49,7 @@ Public Class ProduitsTests
     End Function
 
     ''' <summary>
-    ''' Quand la fenêtre des produits montre les pNombre produits construits, pAction y joue
+    ''' Quand la fenêtre des produits montre les pNombre produits construits, le premier en surbrillance, pAction y joue
     ''' l'utilisateur (ou dans Word).
     ''' </summary>
     Private Shared Function QuandProduitsPrets(ByVal pPilote As Pilote, ByVal pNombre As Integer, ByVal pAction As Action(Of RaoVB.OngletProd)) As Pilote
@@ -55,7 +58,8 @@ Public Class ProduitsTests
                 Dim lMinuterie As New System.Windows.Forms.Timer With {.Interval = 200}
                 AddHandler lMinuterie.Tick, Sub()
                                                 Dim lProduits = f.OngletProd1.laraoprod.ListeProduits.Cast(Of RaoVB.LigneProduit)().ToList()
-                                                If RaoVB.ModSProd.gNbDoc < pNombre OrElse lProduits.Count < pNombre OrElse lProduits.Any(Function(p) p.Generation) Then Return
+                                                If RaoVB.ModSProd.gNbDoc < pNombre OrElse lProduits.Count < pNombre OrElse lProduits.Any(Function(p) p.Generation) OrElse
+                                                   f.OngletProd1.laraoprod.ProduitSelection Is Nothing Then Return
                                                 lMinuterie.Stop()
                                                 lMinuterie.Dispose()
                                                 pAction(f.OngletProd1)
@@ -71,15 +75,25 @@ Public Class ProduitsTests
     End Sub
 
     <Fact>
-    Public Sub SProdConstruitChaqueProduitAvecLesValeursDeLActeEtLesEnvoieAuServeur()
+    Public Sub SProdConstruitChaqueProduitAvecLesValeursDeLActeLImprimeEtLEnvoieAuServeur()
         Avsp("<SP_1>R|CREE|Attest.doc||Attestation|</SP_1>", "<SP_2>R|CREE|Lettre.doc||Lettre|</SP_2>")
         Modele("Attest.doc", "ATTESTATION\par Vendeur : [:1H_4]\par Prix : [:V_1]\par [ACTE]\par}")
         Modele("Lettre.doc", "LETTRE\par Monsieur [:2H_4]\par [ACTE]\par}")
         Dim lMessages As New List(Of String)
 
-        Assert.Equal(2, MsgRao(QuandProduitsPrets(New Pilote(), 2, AddressOf ToutFermer), lMessages).Lancer("SPROD||"))
+        Dim lPilote = QuandProduitsPrets(New Pilote(), 2, Sub(o)
+                                                              o.cbToutSelectionner.Checked = True
+                                                              Cliquer(o.btnImprimer)
+                                                              Cliquer(o.btnFermer)
+                                                          End Sub)
 
-        Assert.Equal({"Voulez vous enregistrer les documents?"}, lMessages)
+        Assert.Equal(2, MsgRao(MsgRao(lPilote, lMessages), lMessages).Lancer("SPROD||"))
+
+        Assert.Equal({"2 documents imprimés.", "Voulez vous enregistrer les documents?"}, lMessages)
+        Dim lImprimes = Directory.GetFiles(mImprimante).Select(Function(f) File.ReadAllText(f, Latin1)).ToList()
+        Assert.Equal(2, lImprimes.Count)
+        Assert.Single(lImprimes, Function(t) t.Contains("(Vendeur : DUPONT)"))
+        Assert.Single(lImprimes, Function(t) t.Contains("(Monsieur MARTIN)"))
         Dim lAttestation As String = SurLeServeur("SP_1.doc")
         Assert.Contains("Vendeur : DUPONT", lAttestation)
         Assert.Contains("Prix : 250 000,00 EUR", lAttestation)
@@ -139,15 +153,12 @@ Public Class ProduitsTests
     Public Sub EdiFormRemplitLeFormulaireAvecLesValeursDeLActeEtLImprime()
         Dim lChamp = Function(n As String) "{\field{\*\fldinst {FORMTEXT {\*\formfield{\*\ffname " & n & "}}}}{\fldrslt {\f0 XXXX}}}"
         Modele("VID_P.rtf", "FORMULAIRE\par Vendeur : " & lChamp("1H_4") & "\par Prix : " & lChamp("V_1") & "\par}")
-        Dim lImprimante As String = Path.Combine(Run, "imprimante")
-        If Directory.Exists(lImprimante) Then Directory.Delete(lImprimante, True)
-
         ' Une fois le formulaire imprimé, l'utilisateur le ferme dans Word.
         Call New Pilote().Executer(
             Sub()
                 Using lMinuterie As New System.Windows.Forms.Timer With {.Interval = 200}
                     AddHandler lMinuterie.Tick, Sub()
-                                                    If RaoVB.ModMain.gDocName <> "FORM_VID_P.doc" OrElse Not Directory.Exists(lImprimante) Then Return
+                                                    If RaoVB.ModMain.gDocName <> "FORM_VID_P.doc" OrElse Not Directory.Exists(mImprimante) Then Return
                                                     lMinuterie.Stop()
                                                     RaoVB.ModMain.gMonWord.Documents("FORM_VID_P.doc").Close()
                                                 End Sub
@@ -157,7 +168,7 @@ Public Class ProduitsTests
                 End Using
             End Sub)
 
-        Dim lImprime As String = File.ReadAllText(Assert.Single(Directory.GetFiles(lImprimante)), Latin1)
+        Dim lImprime As String = File.ReadAllText(Assert.Single(Directory.GetFiles(mImprimante)), Latin1)
         Assert.Contains("(Vendeur : DUPONT)", lImprime)
         Assert.Contains("(Prix : 250 000,00 EUR)", lImprime)
     End Sub
