@@ -83,6 +83,7 @@ Public Class FenNewRao
 
     Private Sub mnuModelesProd_Click(sender As Object, e As EventArgs) Handles mnuModelesProd.Click
         AfficherOnglet(OngletModeleProd1)
+        OngletModeleProd1.ChargerListeModele()
     End Sub
 #End Region
 

@@ -623,6 +623,12 @@ Partial Friend Module ModSProd
         End Try
         Dim i As Integer = Array.IndexOf(gTabDocName, lNom)
         If i < 0 Then Exit Sub
+        ' Open again under its name (a model applied from the products window): the product goes on in it.
+        Dim lRouvert = gMonWord.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().FirstOrDefault(Function(d) d.Name = lNom)
+        If lRouvert IsNot Nothing AndAlso lRouvert IsNot gCurrentDoc Then
+            gTabDoc(i) = lRouvert
+            Exit Sub
+        End If
         gMonWord.Run("WordStopCancelSave", lNom, Process.GetCurrentProcess.Id)
         gTabSSave(i) = 1
         FermerDocSProd(gTabDoc(i))

@@ -132,6 +132,36 @@ Public Class ProduitsTests
     End Sub
 
     <Fact>
+    Public Sub UnModeleDeLEtudeChoisiDansLaFenetreRemplaceLeProduit()
+        Avsp("<SP_1>R|CREE|Attest.doc||Attestation|</SP_1>")
+        Modele("Attest.doc", "ATTESTATION\par [ACTE]\par}")
+        Dim lModeles As String = Path.Combine(Serveur, "rest_fichierClient", "Modele")
+        Directory.CreateDirectory(lModeles)
+        File.WriteAllText(Path.Combine(lModeles, "Notoriete.doc"), Entete & "ACTE DE NOTORIETE\par}", Latin1)
+        Dim lPilote = QuandProduitsPrets(New Pilote(), 1, Sub(o)
+                                                              Dim lFen = RaoVB.ModMain.gwNewRao
+                                                              lFen.mnuModelesProd.PerformClick()
+                                                              lFen.OngletModeleProd1.lbModelesEtude.SelectedItem = "Notoriete.doc"
+                                                              Cliquer(lFen.OngletModeleProd1.btnUtiliserModele)
+                                                              ' Puis, revenu aux produits, il les ferme.
+                                                              Dim lPuis As New System.Windows.Forms.Timer With {.Interval = 500}
+                                                              AddHandler lPuis.Tick, Sub()
+                                                                                         lPuis.Dispose()
+                                                                                         lFen.mnuProduits.PerformClick()
+                                                                                         ToutFermer(o)
+                                                                                     End Sub
+                                                              lPuis.Start()
+                                                          End Sub)
+
+        Assert.Equal(1, MsgRao(lPilote.Message(DialogResult.Yes), New List(Of String)).Lancer("SPROD||"))
+
+        Assert.Equal({"L'import écrasera le document en cours. Etes-vous sûr de vouloir poursuivre ?"}, lPilote.Messages)
+        Dim lProduit As String = SurLeServeur("SP_1.doc")
+        Assert.Contains("ACTE DE NOTORIETE", lProduit)
+        Assert.DoesNotContain("ATTESTATION", lProduit)
+    End Sub
+
+    <Fact>
     Public Sub TProdFaitPointerLesLiensDesBiensVersLeCalcul()
         Avsp("<SP_3>D|CREE|||Clauses|</SP_3>")
         File.WriteAllText(Path.Combine(mSous3, "SP_3"), "VID:LIEN.1" & vbCrLf, Latin1)
