@@ -636,12 +636,7 @@ Partial Friend Module ModSProd
             For Each lLigne As LigneProduit In ListeRaoProd.ListeProduits.Cast(Of LigneProduit)().ToList()
                 If lLigne.NomDoc = lNom Then ListeRaoProd.ListeProduits.Remove(lLigne)
             Next
-            ' As the window's own close: the last product closed closes the window (an empty list cannot be shown).
-            If ListeRaoProd.ListeProduits.Count = 0 Then
-                gwNewRao.Close()
-            Else
-                ListeRaoProd.RafficherProduits()
-            End If
+            ListeRaoProd.RafficherProduits()
         End If
         RemoveProdFromTab(lNom)
     End Sub
