@@ -6,6 +6,7 @@ Imports System.Reflection
 ''' le formulaire d'un type d'acte et de client (EDIFORM), rempli et imprimé.
 ''' </summary>
 Public Class ProduitsTests
+    Implements IDisposable
 
     Private Const Entete As String = "{\rtf1\ansi\ansicpg1252\deff0{\fonttbl{\f0\froman Times New Roman;}}\f0\fs24 "
     Private ReadOnly mSous3 As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12", "Sous3")
@@ -25,15 +26,24 @@ Public Class ProduitsTests
         File.WriteAllText(Path.Combine(mSous3, "AC_1234.doc"), Entete & "ACTE DE VENTE\par}", Latin1)
         If Directory.Exists(mImprimante) Then Directory.Delete(mImprimante, True)
         ' Chaque lancement est un RaoVB neuf : sa fenêtre des produits, aucun produit lu, ni PDF ni Word caché.
-        SurLeFilUI(Sub()
-                       RaoVB.ModMain.gwNewRao.Dispose()
-                       RaoVB.ModMain.gwNewRao = New RaoVB.FenNewRao
-                   End Sub)
+        NouvelleFenetre()
         RaoVB.ModMain.gWordEvt = 0
         For Each lChamp In GetType(RaoVB.ModSProd).GetFields(BindingFlags.NonPublic Or BindingFlags.Static)
             If lChamp.FieldType Is GetType(String()) Then lChamp.SetValue(Nothing, Nothing)
             If lChamp.Name.StartsWith("gGenerePdf") Then lChamp.SetValue(Nothing, False)
         Next
+    End Sub
+
+    ''' <summary>La fenêtre des produits que RaoVB laisse en finissant (son processus s'arrêterait) est fermée.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        NouvelleFenetre()
+    End Sub
+
+    Private Shared Sub NouvelleFenetre()
+        SurLeFilUI(Sub()
+                       RaoVB.ModMain.gwNewRao.Dispose()
+                       RaoVB.ModMain.gwNewRao = New RaoVB.FenNewRao
+                   End Sub)
     End Sub
 
     Private Sub Avsp(ByVal ParamArray pLignes() As String)
