@@ -83,6 +83,22 @@ Friend Module Banc
         Return RaoVB.ModMain.gMonWord.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().FirstOrDefault(Function(d) d.Name = pNom)
     End Function
 
+    ''' <summary>
+    ''' Joue l'utilisateur dans un programme que RaoVB lance par son nom (winword.exe, excel.exe), du
+    ''' dossier d'exécution : le temps de pTravail, ce programme est le script shell pScript, qui
+    ''' reçoit les arguments de RaoVB ($1, $2...) ; le programme remplaçant revient ensuite.
+    ''' </summary>
+    Public Sub AvecProgramme(ByVal pNom As String, ByVal pScript As String, ByVal pTravail As Action)
+        Dim lProgramme As String = Path.Combine(Run, pNom)
+        Dim lRemplacant As Byte() = File.ReadAllBytes(lProgramme)
+        File.WriteAllText(lProgramme, "#!/bin/sh" & vbLf & pScript & vbLf)
+        Try
+            pTravail()
+        Finally
+            File.WriteAllBytes(lProgramme, lRemplacant)
+        End Try
+    End Sub
+
 End Module
 
 ''' <summary>Lance RaoVB avec la ligne d'arguments, le pilote en marche ; rend ce que Main rend.</summary>
