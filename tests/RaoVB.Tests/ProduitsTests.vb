@@ -14,6 +14,7 @@ Public Class ProduitsTests
     Private ReadOnly mImprimante As String = Path.Combine(Run, "imprimante")
 
     Public Sub New()
+        PoserExemple()
         ' RaoVB copies through cmd.exe, found in the run folder where ./start runs it.
         Directory.SetCurrentDirectory(Run)
         Directory.CreateDirectory(Local & "exe\Evt")
