@@ -520,6 +520,8 @@ Partial Friend Module ModSProd
             If gGenerePdf AndAlso gNbDoc > lNbDocAvant Then ExporterPdfSProd(gTabDoc(gNbDoc - 1), aTabSProd(i))
             System.Windows.Forms.Application.DoEvents()
         Next
+        ' The list drawn again highlights and shows its first product.
+        If ModNewRao.gNewInterfaceProd AndAlso Not gGenerePdf AndAlso ListeRaoProd.ListeProduits.Count > 0 Then ListeRaoProd.RafficherProduits()
     End Sub
 
     ''' <summary>
@@ -560,8 +562,7 @@ Partial Friend Module ModSProd
         lWordFS.NotifyFilter = NotifyFilters.LastWrite
         AddHandler lWordFS.Changed, AddressOf OnChanged
         lWordFS.EnableRaisingEvents = True
-        gWordEvt = 0
-        gMonteFicEvt = 0
+        ' The flags are kept: a product closed, or a fiche changed, while the products were built is handled here.
         Try
             While gTabDocName IsNot Nothing AndAlso gTabDocName.Any(Function(n) Not String.IsNullOrEmpty(n))
                 System.Windows.Forms.Application.DoEvents()
@@ -622,6 +623,12 @@ Partial Friend Module ModSProd
         End Try
         Dim i As Integer = Array.IndexOf(gTabDocName, lNom)
         If i < 0 Then Exit Sub
+        ' Open again under its name (a model applied from the products window): the product goes on in it.
+        Dim lRouvert = gMonWord.Documents.Cast(Of Microsoft.Office.Interop.Word.Document)().FirstOrDefault(Function(d) d.Name = lNom)
+        If lRouvert IsNot Nothing AndAlso lRouvert IsNot gCurrentDoc Then
+            gTabDoc(i) = lRouvert
+            Exit Sub
+        End If
         gMonWord.Run("WordStopCancelSave", lNom, Process.GetCurrentProcess.Id)
         gTabSSave(i) = 1
         FermerDocSProd(gTabDoc(i))
