@@ -86,6 +86,8 @@ Friend Class Pilote
     Public Sub Executer(ByVal pTravail As Action)
         SurLeFilUI(Sub()
                        mLimite = Date.Now.AddSeconds(90)
+                       ' La file des messages de ce fil d'abord : Mono n'arme pas une minuterie créée sans elle.
+                       Application.DoEvents()
                        mMinuterie = New System.Windows.Forms.Timer With {.Interval = 100}
                        mMinuterie.Start()
                        Try
