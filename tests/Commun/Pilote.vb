@@ -15,6 +15,8 @@ Friend Module FilUI
 
     Private Function DemarrerFil() As Thread
         Dim lFil As New Thread(Sub()
+                                   ' La file des messages du fil d'abord : Mono n'arme pas une minuterie créée sans elle.
+                                   Application.DoEvents()
                                    For Each lTravail As Action In mTravaux.GetConsumingEnumerable()
                                        lTravail()
                                    Next
@@ -86,8 +88,6 @@ Friend Class Pilote
     Public Sub Executer(ByVal pTravail As Action)
         SurLeFilUI(Sub()
                        mLimite = Date.Now.AddSeconds(90)
-                       ' La file des messages de ce fil d'abord : Mono n'arme pas une minuterie créée sans elle.
-                       Application.DoEvents()
                        mMinuterie = New System.Windows.Forms.Timer With {.Interval = 100}
                        mMinuterie.Start()
                        Try

@@ -159,6 +159,8 @@ Public Class PortailTests
         Next
         Dim lListe As String = Path.Combine(Dossier, "ListeFichiers.txt")
         File.Delete(lListe)
+        ' Le bureau de l'utilisateur, où la boîte de dialogue de Mono commence.
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         Dim lPilote As New Pilote()
         For Each lFichier In lChoix
             lPilote.Dialogue(Sub(f)

@@ -120,8 +120,9 @@ Namespace Authentic.Word
 
         ''' <summary>
         ''' RaoVB (processus pId) gère l'enregistrement et l'impression du document. Dès lors, le modèle
-        ''' annule la fermeture du document par l'utilisateur : RaoVB, prévenu par le même événement, l'enregistre
-        ''' et le ferme lui-même après WordStopCancelSave.
+        ''' annule la fermeture par l'utilisateur de l'acte (AC_) ou du produit (SP_, AV_) modifiables : RaoVB,
+        ''' prévenu par le même événement, les enregistre et les ferme lui-même après WordStopCancelSave.
+        ''' Les autres documents se ferment, RaoVB attend leur fermeture.
         ''' </summary>
         Public Sub WordStartCancelSave(ByVal pApp As Application, ByVal pNomDoc As String, ByVal pId As Integer)
             SyncLock cEnregistrementRao
@@ -134,7 +135,7 @@ Namespace Authentic.Word
         Private ReadOnly cApplications As New HashSet(Of Application)
 
         Private Sub AvantFermeture(ByVal pDoc As Document, ByRef pAnnuler As Boolean)
-            If CtrlRaoVbRunning(pDoc.Name) = 1 Then pAnnuler = True
+            If CtrlRaoVbRunning(pDoc.Name) = 1 AndAlso Not pDoc.ReadOnly AndAlso {"AC_", "SP_", "AV_"}.Any(Function(p) pDoc.Name.StartsWith(p)) Then pAnnuler = True
         End Sub
 
         Public Sub WordStopCancelSave(ByVal pNomDoc As String, ByVal pId As Integer)
