@@ -9,6 +9,8 @@ Public Class DocumentsTests
 
     Public Sub New()
         PoserExemple()
+        ' Un processus RaoVB par verbe : les données qu'il met au presse-papiers partent vides.
+        RaoVB.ModMain.gDataObjOut = New System.Windows.Forms.DataObject()
     End Sub
 
     Private Const Fichiers As String = Local & "Fichiers\"
