@@ -24,6 +24,11 @@ Public Class RedactionTests
         RaoVB.ModNewRao.gNewRaoDejaFaite = 0
         RaoVB.ModCtrl.gIsActeSigne = 0
         RaoVB.ModMain.gMicen = False
+        ' La fenêtre de rédaction de chaque processus RaoVB : son chargement choisit l'onglet de départ.
+        SurLeFilUI(Sub()
+                       RaoVB.ModMain.gwNewRao.Dispose()
+                       RaoVB.ModMain.gwNewRao = New RaoVB.FenNewRao()
+                   End Sub)
         File.Delete(Local & "exe\Blocage.txt")
         For Each lFichier In {"WordToRao.txt", "RaoVbArg.txt", "BloqueDIV.txt", "BloqueDP.txt", "BloqueDV.txt"}
             File.Delete(Local & "exe\Evt\" & lFichier)
@@ -173,6 +178,39 @@ Public Class RedactionTests
     End Sub
 
     ''' <summary>
+    ''' DP : à l'entrée en rédaction, la clause tirée d'un fichier DPnn.txt que DonatPart a changé
+    ''' depuis (son empreinte n'est plus celle de la ligne M5-DPnn du DtRep) quitte l'acte ; celle
+    ''' dont le fichier n'a pas changé reste.
+    ''' </summary>
+    <Fact>
+    Public Sub DPRetireLaClauseDUnFichierDPQuiNeCorrespondPlusASonEmpreinte()
+        Dim lClause = Function(n As String) "{\field{\*\fldinst {\v ADDIN DON" & n & "-0-/I/INTDP" & n & "/INT_DP" & n & " \\* MERGEFORMAT }}{\fldrslt }}{\v \{INTDP" & n & ":INT_DP" & n & "\}}Donation " & n & ".\par "
+        File.WriteAllText(Path.Combine(mSousDossier, "AC_1234.doc"), "{\rtf1\ansi " & lClause("01") & lClause("02") & "}", Latin1)
+        File.WriteAllText(Fichiers & "DP01.txt", "[DON:LOT_1.001]" & vbCrLf)
+        File.WriteAllText(Fichiers & "DP02.txt", "[DON:LOT_2.001]" & vbCrLf)
+        Dim lEmpreinte As String = Convert.ToBase64String(Security.Cryptography.MD5.Create().ComputeHash(File.ReadAllBytes(Fichiers & "DP02.txt")))
+        File.WriteAllText(Path.Combine(mSousDossier, "DtRep.txt"), "<M5-DP01.1>" & Convert.ToBase64String(New Byte(15) {}) & "</M5-DP01.1>" & vbCrLf &
+                                                                   "<M5-DP02.1>" & lEmpreinte & "</M5-DP02.1>" & vbCrLf, Latin1)
+        Dim lFen As RaoVB.FenNewRao = Nothing
+        Dim lClauses As List(Of String) = Nothing
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() Cliquer(lFen.btnOngletModification)) _
+               .Apres(Function() EnAttente(lFen, "Vendeur"), Sub()
+                                                                  lClauses = Clauses(RaoVB.ModMain.gActe0Doc)
+                                                                  RaoVB.ModMain.gActe0Doc.Close()
+                                                              End Sub)
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
+                                                               lFen = f
+                                                               lGestes.Demarrer()
+                                                           End Sub)
+        MsgRao(lPilote, New List(Of String))
+
+        Assert.Equal(0, lPilote.Lancer("DP|"))
+
+        Assert.Equal({"DON02-0-/I/INTDP02/INT_DP02"}, lClauses)
+    End Sub
+
+    ''' <summary>
     ''' RAOMICEN : l'acte fermé sans l'enregistrer n'est pas envoyé ; sa copie reste dans
     ''' Sauvegarde et Micen apprend l'abandon par exe\Evt\micenko.txt.
     ''' </summary>
@@ -217,6 +255,11 @@ Public Class RedactionTests
         pQuestions.Add(pFen.OngletRaoModif1.Question.Text.Trim() & " | " & String.Join(" / ", lListe.Items.Cast(Of Object)))
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lListe, {New KeyEventArgs(pTouche)})
     End Sub
+
+    ''' <summary>Les clauses du document, dans l'ordre : le nom de chaque champ ADDIN.</summary>
+    Private Shared Function Clauses(ByVal pDoc As Microsoft.Office.Interop.Word.Document) As List(Of String)
+        Return Text.RegularExpressions.Regex.Matches(pDoc.Content.Text, ChrW(19) & "\s*ADDIN\s+(\S+)").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).ToList()
+    End Function
 
 End Class
 
