@@ -2,7 +2,10 @@
  * Preloaded (LD_PRELOAD) by ./start and .ci/run: a path holding a backslash, such as
  * "C:\Pelvimex\Authentic\exe\Debug.txt", is read with "\" as the separator and its folder and
  * file names matched without regard to letter case, as Windows does; any other path is untouched.
- * The drive "C:" is the folder WINPATH_DRIVE, the C: of the run folder (.run/C:) that ./start lays out. */
+ * The drive "C:" is the folder WINPATH_DRIVE, the C: of the run folder (.run/C:) that ./start lays out.
+ * It also stands in for the Windows shell's opening of a document: a file of the drive that is no
+ * program, started as one (Process.Start of a .pdf, which Mono's shell-execute hands to no opener
+ * on Linux), is opened by the run folder's explorer.exe (stubs/Programs), run by the same mono. */
 #define _GNU_SOURCE
 #include <dirent.h>
 #include <dlfcn.h>
@@ -102,7 +105,37 @@ static const char *map(const char *p, char *buf)
         from = map(from, b1); to = map(to, b2); return real args;          \
     }
 
-ONE(int, access, (const char *path, int mode), (path, mode))
+/* The shell's opener of the run folder for a document of the drive (mapped, a plain file with no
+ * execute bit) in opener, or 0. */
+static int document(const char *mapped, const char *path, char *opener)
+{
+    struct stat st;
+    const char *run = getenv("RUN_FOLDER");
+    if (mapped == path || !run || syscall(SYS_newfstatat, AT_FDCWD, mapped, &st, 0) != 0 || !S_ISREG(st.st_mode) || (st.st_mode & 0111)) return 0;
+    snprintf(opener, PATH_MAX, "%s/explorer.exe", run);
+    return syscall(SYS_newfstatat, AT_FDCWD, opener, &st, 0) == 0;
+}
+
+int access(const char *path, int mode)
+{
+    REAL(access); char b1[PATH_MAX], opener[PATH_MAX];
+    const char *mapped = map(path, b1);
+    if ((mode & X_OK) && document(mapped, path, opener)) mode &= ~X_OK;
+    return real(mapped, mode);
+}
+
+int execve(const char *path, char *const argv[], char *const envp[])
+{
+    REAL(execve); char b1[PATH_MAX], opener[PATH_MAX], self[PATH_MAX];
+    const char *mapped = map(path, b1);
+    ssize_t n = readlink("/proc/self/exe", self, PATH_MAX - 1);
+    if (n > 0 && document(mapped, path, opener)) {
+        self[n] = 0;
+        char *const shell[] = { self, opener, (char *)mapped, NULL };
+        return real(self, shell, envp);
+    }
+    return real(mapped, argv, envp);
+}
 ONE(int, chdir, (const char *path), (path))
 ONE(int, chmod, (const char *path, mode_t mode), (path, mode))
 ONE(int, stat, (const char *path, struct stat *st), (path, st))
@@ -132,7 +165,6 @@ ONE(int, utimes, (const char *path, const struct timeval t[2]), (path, t))
 ONE(int, utimensat, (int fd, const char *path, const struct timespec t[2], int flags), (fd, path, t, flags))
 ONE(int, inotify_add_watch, (int fd, const char *path, uint32_t mask), (fd, path, mask))
 ONE(int, execv, (const char *path, char *const argv[]), (path, argv))
-ONE(int, execve, (const char *path, char *const argv[], char *const envp[]), (path, argv, envp))
 ONE(int, execvp, (const char *path, char *const argv[]), (path, argv))
 TWO(int, rename, (const char *from, const char *to), (from, to))
 TWO(int, link, (const char *from, const char *to), (from, to))

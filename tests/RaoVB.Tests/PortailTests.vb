@@ -61,6 +61,16 @@ Public Class PortailTests
         Assert.False(File.Exists(Fichiers & "Courrier.doc"))
     End Sub
 
+    ''' <summary>Une pièce jointe qui n'est ni un document ni un classeur s'ouvre par le shell, avec son programme.</summary>
+    <Fact>
+    Public Sub UnePieceJointeDUnAutreGenreSOuvreParLeShell()
+        File.WriteAllText(Path.Combine(Acte, "piecejointe", "53"), "%PDF-1.4")
+
+        Assert.Equal(0, New Pilote().Lancer("OUVREPIECEJOINTE|53|Plan.pdf|1"))
+
+        Assert.Equal({"explorer" & vbTab & Path.Combine(Run, "C:", "Pelvimex", "Authentic", "Fichiers", "Plan.pdf")}, File.ReadAllLines(Programmes))
+    End Sub
+
     <Fact>
     Public Sub UnePieceOuUnActeInconnusDuPortailFinissentSurLeMessageDuCode()
         Dim lPilote = New Pilote().Message()

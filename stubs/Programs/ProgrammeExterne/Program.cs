@@ -1,4 +1,5 @@
-// Stand-in for the outside programs the suite launches (SynchroMail.exe, MICENWait.exe, ...): the
+// Stand-in for the outside programs the suite launches (SynchroMail.exe, MICENWait.exe, ..., and
+// explorer.exe, the Windows shell opening a document with its program): the
 // same program copied under each name. It appends "name<TAB>arguments" to $RUN_FOLDER/programmes.log
 // (beside itself when RUN_FOLDER is not set) and exits 0. As cmd.exe it also does the one command the
 // code gives it, "/C COPY source destination": the file is copied.
