@@ -3,7 +3,8 @@
 // written back by Save. Its sheet is that file's text, a row a line and its cells separated by
 // tabs; a file whose cells nobody changed is written back byte for byte. Close raises the
 // workbook's BeforeClose, then the application's WorkbookBeforeClose, both sharing one Cancel; a
-// handler that cancels keeps the workbook open, as in Excel.
+// handler that cancels keeps the workbook open, as in Excel. A workbook of a visible Excel shows
+// in a window of the desktop (ExcelBureau.cs).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -22,9 +23,11 @@ namespace Microsoft.Office.Interop.Excel
     public class Application
     {
         readonly Workbooks workbooks;
+        internal readonly System.Threading.Thread Fil = System.Threading.Thread.CurrentThread;   // where its windows run
         public Application() { workbooks = new Workbooks(this); }
 
-        public bool Visible { get; set; }
+        public bool Visible { get { return visible; } set { visible = value; Bureau.Montrer(this); } }
+        bool visible;
         public XlWindowState WindowState { get; set; } = XlWindowState.xlNormal;
         public Workbooks Workbooks { get { return workbooks; } }
         /// <summary>The active workbook (the callers name it ActiveDocument).</summary>
@@ -66,7 +69,9 @@ namespace Microsoft.Office.Interop.Excel
         Workbook Ajouter(Workbook classeur)
         {
             Liste.Add(classeur);
-            return Active = classeur;
+            Active = classeur;
+            Bureau.Montrer(application);
+            return classeur;
         }
     }
 
@@ -112,18 +117,29 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         /// <summary>Closes the workbook unless a BeforeClose handler cancels; SaveChanges true saves it first.</summary>
-        public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null)
+        public void Close(object SaveChanges = null, object Filename = null, object RouteWorkbook = null) { Fermer(SaveChanges, Filename, false); }
+
+        /// <summary>Close; closed by the person in its window (parLaPersonne), a changed workbook asks
+        /// whether to save it (Yes, No, Cancel), as Excel asks.</summary>
+        internal void Fermer(object SaveChanges, object Filename, bool parLaPersonne)
         {
             bool annuler = false;
             BeforeClose?.Invoke(ref annuler);
             application.AvantFermeture(this, ref annuler);
             if (annuler) return;
-            if (SaveChanges != null && Convert.ToBoolean(SaveChanges))
+            if (parLaPersonne && !Saved && !ReadOnly)
+            {
+                var reponse = System.Windows.Forms.MessageBox.Show("Do you want to save the changes you made to '" + Name + "'?", "Microsoft Excel", System.Windows.Forms.MessageBoxButtons.YesNoCancel, System.Windows.Forms.MessageBoxIcon.Warning);
+                if (reponse == System.Windows.Forms.DialogResult.Cancel) return;
+                if (reponse == System.Windows.Forms.DialogResult.Yes) Save();
+            }
+            else if (SaveChanges != null && Convert.ToBoolean(SaveChanges))
             {
                 if (Filename != null) SaveAs(Filename); else Save();
             }
             application.Workbooks.Liste.Remove(this);
             if (application.Workbooks.Active == this) application.Workbooks.Active = application.Workbooks.Liste.LastOrDefault();
+            Bureau.Montrer(application);
         }
 
         /// <summary>The cells, read from the file's text when first used.</summary>
@@ -131,11 +147,18 @@ namespace Microsoft.Office.Interop.Excel
         {
             get
             {
-                if (lignes == null)
-                    lignes = Encoding.GetEncoding(1252).GetString(contenu).Split(new[] { "\r\n", "\n" }, StringSplitOptions.None)
-                        .Select(l => l.Split('\t').ToList()).ToList();
+                if (lignes == null) lignes = Lire(Encoding.GetEncoding(1252).GetString(contenu));
                 return lignes;
             }
+        }
+
+        static List<List<string>> Lire(string texte) { return texte.Split(new[] { "\r\n", "\n" }, StringSplitOptions.None).Select(l => l.Split('\t').ToList()).ToList(); }
+
+        /// <summary>The sheet as its window shows it: a row a line, its cells separated by tabs.</summary>
+        internal string Texte
+        {
+            get { return lignes == null ? Encoding.GetEncoding(1252).GetString(contenu) : string.Join("\r\n", lignes.Select(l => string.Join("\t", l))); }
+            set { lignes = Lire(value); Saved = false; }
         }
     }
 

@@ -20,8 +20,9 @@
 // - Copy/Paste go through the Windows Forms clipboard as RTF and text. PrintOut and the print dialog
 //   write a PDF of the visible text into $RUN_FOLDER/imprimante; ExportAsFixedFormat writes that PDF
 //   (Helvetica, one line of text a line of the PDF, 60 lines a page) where it is asked.
-// - Dialogs answer as their default button does (OK); the user closing a document is Close.
-// - A visible document of a visible Word shows on the desktop under its title (WordBureau.cs).
+// - Dialogs answer as their default button does (OK).
+// - A visible document of a visible Word is a window of the desktop under its title, where a person
+//   reads, types, saves and closes it (WordBureau.cs).
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -74,6 +75,7 @@ namespace Microsoft.Office.Interop.Word
         internal readonly List<Window> ListeFenetres = new List<Window>();
         internal Window Active;
         internal int Numero;   // for the names of new documents: Document1, Document2, ...
+        internal readonly System.Threading.Thread Fil = System.Threading.Thread.CurrentThread;   // where its windows run
 
         public Application() { documents = new Documents(this); Options = new Options(); Dialogs = new Dialogs(this); }
 
@@ -116,8 +118,8 @@ namespace Microsoft.Office.Interop.Word
 
         public void Activate() { }
         public void ScreenRefresh() { }
-        public void Move(int Left, int Top) { this.Left = Left; this.Top = Top; }
-        public void Resize(int Width, int Height) { this.Width = Width; this.Height = Height; }
+        public void Move(int Left, int Top) { this.Left = Left; this.Top = Top; Bureau.Montrer(this, true); }
+        public void Resize(int Width, int Height) { this.Width = Width; this.Height = Height; Bureau.Montrer(this, true); }
         public float CentimetersToPoints(float Centimeters) { return Centimeters * 72f / 2.54f; }
 
         public override void Quit(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null)
@@ -296,6 +298,7 @@ namespace Microsoft.Office.Interop.Word
         internal WdSaveFormat Format = WdSaveFormat.wdFormatRTF;
         readonly string nomNouveau;
         int impressions;
+        internal int Version;   // counts the changes of the text, for the windows that show it
 
         internal Document(Application app, string chemin)
         {
@@ -378,6 +381,7 @@ namespace Microsoft.Office.Interop.Word
             annulations.Add(Contenu.Copie());
             if (annulations.Count > 50) annulations.RemoveAt(0);
             Contenu.Remplacer(debut, fin, insere);
+            Version++;
             int delta = insere.Longueur - (fin - debut);
             Plages.RemoveAll(w => !w.IsAlive);
             foreach (var p in Plages.Select(w => w.Target).OfType<Range>().Concat<IPlage>(ListeFenetres.Select(w => w.Selection)))
@@ -408,6 +412,7 @@ namespace Microsoft.Office.Interop.Word
                 Contenu = annulations[annulations.Count - 1];
                 annulations.RemoveAt(annulations.Count - 1);
             }
+            Version++;
             foreach (var w in ListeFenetres) w.Selection.Placer(Math.Min(w.Selection.Start, Contenu.Longueur), Math.Min(w.Selection.End, Contenu.Longueur));
             Saved = false;
             return true;
@@ -482,13 +487,23 @@ namespace Microsoft.Office.Interop.Word
 
         internal int Pages { get { return Pdf.Pages(Contenu.TexteVisible()); } }
 
-        public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null)
+        public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { Fermer(SaveChanges, false); }
+
+        /// <summary>Close; closed by the person in its window (parLaPersonne), a changed document
+        /// asks whether to save it (Yes, No, Cancel), as Word asks; for the program the prompt's
+        /// default button saves it.</summary>
+        internal void Fermer(object SaveChanges, bool parLaPersonne)
         {
             if (!app.AvantFermeture(this)) return;
             int choix = SaveChanges == null || SaveChanges is Missing ? (int)WdSaveOptions.wdPromptToSaveChanges
                       : SaveChanges is bool ? ((bool)SaveChanges ? -1 : 0) : Convert.ToInt32(SaveChanges);
-            // the prompt's default button saves a changed document that has a file
-            if (choix == (int)WdSaveOptions.wdSaveChanges || (choix == (int)WdSaveOptions.wdPromptToSaveChanges && !Saved && chemin != null && !ReadOnly)) Save();
+            if (choix == (int)WdSaveOptions.wdPromptToSaveChanges && !Saved && chemin != null && !ReadOnly)
+            {
+                var reponse = parLaPersonne ? Bureau.Demander("Do you want to save the changes you made to " + Name + "?", "Microsoft Word") : System.Windows.Forms.DialogResult.Yes;
+                if (reponse == System.Windows.Forms.DialogResult.Cancel) return;
+                if (reponse == System.Windows.Forms.DialogResult.Yes) Save();
+            }
+            else if (choix == (int)WdSaveOptions.wdSaveChanges) Save();
             app.Retirer(this);
         }
     }

@@ -87,8 +87,9 @@ namespace Microsoft.Office.Interop.Word
             return p;
         }
 
-        /// <summary>The visible text: no hidden text, a field shows its result, objects are left out.</summary>
-        internal string TexteVisible()
+        /// <summary>The visible text: no hidden text, a field shows its result, objects are left out;
+        /// positions, when given, receives the position in the story of each character shown.</summary>
+        internal string TexteVisible(List<int> positions = null)
         {
             var sb = new StringBuilder();
             var pile = new Stack<bool>();
@@ -100,6 +101,7 @@ namespace Microsoft.Office.Interop.Word
                 if (c == '\u0015') { if (pile.Count > 0) pile.Pop(); continue; }
                 if (pile.Count > 0 && !pile.Peek()) continue;
                 if (Formats[i].Masque || EstObjet(c)) continue;
+                positions?.Add(i);
                 sb.Append(c == '\a' ? (Formats[i].Special != null ? '\r' : '\t') : c == '\v' || c == '\f' ? '\r' : c);
             }
             return sb.ToString();
