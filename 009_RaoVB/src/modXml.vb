@@ -473,8 +473,8 @@ Partial Module ModXml
     ''' read: "&lt;$P$&gt;" opens each page; a paragraph starts with its alignment (&lt;$L$&gt;,
     ''' &lt;$C$&gt;, &lt;$R$&gt;, &lt;$J$&gt;) and ends with a line break; &lt;$B$&gt;/&lt;$A$&gt; put bold
     ''' on and off, &lt;$I$&gt;/&lt;$H$&gt; italics, &lt;$U$&gt;/&lt;$T$&gt; underlining, &lt;$Sn$&gt; a size
-    ''' of n points and &lt;$W$&gt; the body size again; a clause's ADDIN field gives &lt;$Xn$&gt; (its
-    ''' occurrence n) and its hidden tag {FOLDER:NAME} &lt;$DFOLDER:NAME$&gt;; a table row is
+    ''' of n points and &lt;$W$&gt; the body size again; a clause's ADDIN field gives &lt;$X n$&gt; (its
+    ''' occurrence n, one blank after the X) and its hidden tag {FOLDER:NAME} &lt;$DFOLDER:NAME$&gt;; a table row is
     ''' &lt;$FDEBTABn;x1;...;xn$&gt; (its n cells' right edges) cell &lt;$FCELL$&gt; cell ...
     ''' &lt;$FTAB$&gt;, &lt;$FTABLAST$&gt; for a table's last row. Field codes, other hidden text,
     ''' pictures and header groups are left out. The page margins (twips) come back in Margl..Margb.
@@ -801,7 +801,7 @@ Partial Module ModXml
             Dim m As Match = Regex.Match(lCode, "^ADDIN\s+\S*?-(\d+)-", RegexOptions.IgnoreCase)
             If m.Success Then
                 ViderMasque()
-                mSortie.Append("<$X" & m.Groups(1).Value & "$>")
+                mSortie.Append("<$X " & m.Groups(1).Value & "$>")
             End If
         End Sub
     End Class

@@ -50,23 +50,27 @@ Public Class ExportsTests
         Return "\pard\qj " & pTexte & "\par" & vbCrLf
     End Function
 
-    ''' <summary>Une clause de la rédaction : son champ ADDIN, son repère masqué {DOSSIER:NOM}, son texte.</summary>
-    Private Shared Function Clause(ByVal pMenu As Integer, ByVal pDossier As String, ByVal pNom As String, ByVal pTexte As String) As String
-        Return "\pard\qj {\field{\*\fldinst ADDIN MENU-" & pMenu & "-\\S\\" & pDossier & "\\" & pNom & " \\* MERGEFORMAT}{\fldrslt }}{\v \{" & pDossier & ":" & pNom & "\}}" &
+    ''' <summary>
+    ''' Une clause de la rédaction : son champ ADDIN (MENU-occurrence-..., l'occurrence de son index : le
+    ''' vendeur, l'immeuble...), son repère masqué {DOSSIER:NOM}, son texte.
+    ''' </summary>
+    Private Shared Function Clause(ByVal pOccurrence As Integer, ByVal pDossier As String, ByVal pNom As String, ByVal pTexte As String) As String
+        Return "\pard\qj {\field{\*\fldinst ADDIN MENU-" & pOccurrence & "-\\S\\" & pDossier & "\\" & pNom & " \\* MERGEFORMAT}{\fldrslt }}{\v \{" & pDossier & ":" & pNom & "\}}" &
                pTexte & "\par" & vbCrLf
     End Function
 
-    ''' <summary>La vente de l'exemple telle que la rédaction l'écrit.</summary>
-    Private Shared Function ActeVente() As String
+    ''' <summary>La vente de l'exemple telle que la rédaction l'écrit ; pSecondVendeur : les clauses d'un second vendeur.</summary>
+    Private Shared Function ActeVente(Optional ByVal pSecondVendeur As String = "") As String
         Return Rtf(Par("{\b VENTE}"),
                    Clause(1, "VID", "VEND_CELIB", "Monsieur Jean DUPONT, celibataire, vendeur."),
-                   Clause(2, "VID", "ACQ_COUPLE", "Monsieur Paul MARTIN et Madame Marie MARTIN, acquereurs."),
-                   Clause(3, "VID", "DESIG_MAISON", "Une maison d'habitation a Lyon, 8 rue des Lilas."),
-                   Clause(4, "VID", "PRIX_PRET", "Prix : 250 000,00 EUR paye au moyen d'un pret."),
-                   Clause(5, "VID", "PLUSVALUE", "Exoneration de plus-value : residence principale du vendeur."),
-                   Clause(6, "VID", "FINPN", "FIN DE LA PARTIE NORMALISEE"),
-                   Clause(7, "VID", "CERTIFICAT", "Le notaire certifie l'identite des parties."),
-                   Clause(8, "VID", "CLOTURE", "Dont acte sur deux pages."))
+                   Clause(1, "VID", "ACQ_COUPLE", "Monsieur Paul MARTIN et Madame Marie MARTIN, acquereurs."),
+                   Clause(1, "VID", "DESIG_MAISON", "Une maison d'habitation a Lyon, 8 rue des Lilas."),
+                   Clause(1, "VID", "PRIX_PRET", "Prix : 250 000,00 EUR paye au moyen d'un pret."),
+                   Clause(1, "VID", "PLUSVALUE", "Exoneration de plus-value : residence principale du vendeur."),
+                   pSecondVendeur,
+                   Clause(1, "VID", "FINPN", "FIN DE LA PARTIE NORMALISEE"),
+                   Clause(1, "VID", "CERTIFICAT", "Le notaire certifie l'identite des parties."),
+                   Clause(1, "VID", "CLOTURE", "Dont acte sur deux pages."))
     End Function
 
     ''' <summary>Ce que le serveur a reçu dans le sous-dossier de l'acte.</summary>
@@ -111,6 +115,17 @@ Public Class ExportsTests
         Assert.Contains("Dont acte", lSection("par1"))
         ' La clause d'exonération est la mention du premier vendeur.
         Assert.Equal("<PVI.1>Exoneration de plus-value : residence principale du vendeur.</PVI.1>", Recu("AC_1919_Mentions.txt").Trim())
+    End Sub
+
+    <Fact>
+    Public Sub EnvoiTeleDonneSaMentionAChaqueVendeur()
+        PoserActe("VID", ActeVente(Clause(2, "VID", "PLUSVALUE", "Exoneration de plus-value : premiere cession du second vendeur.")))
+
+        Assert.Equal(0, New Pilote().Lancer("ENVOITELE|1919|PERVAL"))
+
+        Assert.Equal({"<PVI.1>Exoneration de plus-value : residence principale du vendeur.</PVI.1>",
+                      "<PVI.2>Exoneration de plus-value : premiere cession du second vendeur.</PVI.2>"},
+                     Recu("AC_1919_Mentions.txt").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
     <Fact>
