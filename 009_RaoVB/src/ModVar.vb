@@ -474,7 +474,7 @@ Partial Module ModVar
 
     ''' <summary>
     ''' VARACTE: exports the deed's own variables (V_) as its last drafting left them, valued by the
-    ''' engine (DtRep, then the fiches, then DtVar), into the deed-variables fiche (type 26,
+    ''' engine (DtRep, then the other fiches, then DtVar), into the deed-variables fiche (type 26,
     ''' VarActe_n.txt), which is sent back to the deed's folder.
     ''' </summary>
     Public Sub VarActe()
@@ -487,14 +487,17 @@ Partial Module ModVar
         DtRepRecupFtp()
         VBCGetDtRep(gpxGlo)
 
-        Dim lNom(0), lEtat(0), lVal(0), lId(0) As String
-        VBGetTabVarFromStartRao(lNom, lEtat, lVal, lId)
-        If lNom.Length > 0 Then VBGetTabVarFromC(lNom, lEtat, lVal, lId, 1, 1)
-
+        ' The previous export is one of the engine's fiches: read, then left out of the engine (which
+        ' loads its fiches again), so that it hides no value of the last drafting (DtVar).
         Dim lFichier As String = ""
         VBGetNameLocal(lFichier, gpxGlo, A0PT_VARACTE)
         Dim lEntrees As List(Of KeyValuePair(Of String, String)) = Nothing
         LireRep(lFichier, lEntrees)
+        KillSecure(lFichier)
+
+        Dim lNom(0), lEtat(0), lVal(0), lId(0) As String
+        VBGetTabVarFromStartRao(lNom, lEtat, lVal, lId)
+        If lNom.Length > 0 Then VBGetTabVarFromC(lNom, lEtat, lVal, lId, 1, 1)
         For i As Integer = 0 To lNom.Length - 1
             Dim lNomVar As String = If(lNom(i), "").TrimStart(":"c)
             If Not lNomVar.StartsWith("V_") OrElse String.IsNullOrEmpty(lVal(i)) Then Continue For

@@ -156,16 +156,17 @@ Public Class CalculsVariablesTests
 
     <Fact>
     Public Sub VarActeExporteLesVariablesDeLActeAvecLesValeursSaisies()
-        ' La dernière rédaction connaissait le prix, la banque et le notaire (DtVar) ; le prix a été
-        ' retapé dans l'acte (DtRep).
-        File.WriteAllText(Path.Combine(Sous3, "ROA_1234_DtVar.txt"), "<V_1.1>200 000,00 EUR</V_1.1>" & vbCrLf & "<V_2.1>Crédit Lyonnais</V_2.1>" & vbCrLf &
+        ' La dernière rédaction connaissait le prix, une autre banque que l'export précédent et le
+        ' notaire (DtVar) ; le prix a été retapé dans l'acte (DtRep).
+        File.WriteAllText(Path.Combine(Sous3, "ROA_1234_DtVar.txt"), "<V_1.1>200 000,00 EUR</V_1.1>" & vbCrLf & "<V_2.1>BNP</V_2.1>" & vbCrLf &
                           "<V_3.1>Maître Durand</V_3.1>" & vbCrLf & "<1H_4.1>DUPONT</1H_4.1>" & vbCrLf, Latin1)
         File.WriteAllText(Path.Combine(Sous3, "DtRep.txt"), "<V_1.1>275 000,00 EUR</V_1.1>" & vbCrLf, Latin1)
+        Dim lAttendu = File.ReadAllLines(VarActe, Latin1).Select(Function(l) l.Replace("250 000,00 EUR", "275 000,00 EUR").Replace("Crédit Lyonnais", "BNP")).
+                       Concat({"<V_3.1>Maître Durand</V_3.1>"}).ToArray()
 
         Assert.Equal(0, New Pilote().Lancer("VARACTE"))
 
-        Assert.Equal({"<V_1.1>275 000,00 EUR</V_1.1>", "<V_2.1>Crédit Lyonnais</V_2.1>", "<V_21.1>1</V_21.1>", "<V_3.1>Maître Durand</V_3.1>"},
-                     File.ReadAllLines(VarActe, Latin1))
+        Assert.Equal(lAttendu, File.ReadAllLines(VarActe, Latin1))
     End Sub
 
     <Fact>
