@@ -17,9 +17,9 @@ Public Class ExportsTests
 
     ''' <summary>
     ''' Fparam.txt de l'acte 1919 (celui de l'exemple, déplacé), de nature pNature, et ses fichiers sur
-    ''' le serveur : les fiches de l'exemple, pFiches en plus, et le document pRtf (aucun : Nothing).
+    ''' le serveur : les fiches de l'exemple et le document pRtf (aucun : Nothing).
     ''' </summary>
-    Private Sub PoserActe(ByVal pNature As String, ByVal pRtf As String, Optional ByVal pFiches As String = "")
+    Private Sub PoserActe(ByVal pNature As String, ByVal pRtf As String)
         Dim lExemple As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12")
         Dim lParam As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Run), "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt"), Latin1)
         File.WriteAllText(Fichiers & "Fparam.txt", lParam.Replace("dossier12", "dossier19").Replace("Sous3", "Sous9").Replace("1234", "1919") _
@@ -28,7 +28,7 @@ Public Class ExportsTests
         For Each lFiche In {"Clients.txt", "Immeubles.txt", "Contacts.txt", "Dossier.txt"}
             File.Copy(Path.Combine(lExemple, lFiche), Path.Combine(Dossier, lFiche), True)
         Next
-        File.WriteAllText(Path.Combine(Sous9, "VarActe_1919.txt"), File.ReadAllText(Path.Combine(lExemple, "Sous3", "VarActe_1234.txt"), Latin1) & pFiches, Latin1)
+        File.WriteAllText(Path.Combine(Sous9, "VarActe_1919.txt"), File.ReadAllText(Path.Combine(lExemple, "Sous3", "VarActe_1234.txt"), Latin1), Latin1)
         For Each lFichier In Directory.GetFiles(Sous9, "AC_1919*").Concat(Directory.GetFiles(Fichiers, "AC_1919*"))
             File.Delete(lFichier)
         Next
@@ -80,11 +80,8 @@ Public Class ExportsTests
 
     <Fact>
     Public Sub ActePervalXmlEcritLesValeursDeLActe()
-        ' Un vendeur, un acquéreur, un immeuble bâti de deux parcelles : les nombres que l'export lit.
-        PoserActe("VID", Nothing, "<V_11.1>1</V_11.1><V_12.1>1</V_12.1>" &
-                  String.Concat({13, 14, 15, 16, 17, 18, 19, 22, 23, 24, 25, 26, 27, 28, 29}.Select(Function(n) "<V_" & n & ".1>0</V_" & n & ".1>")) &
-                  "<1B_1.1>1</1B_1.1><1B_2.1>Les Lilas</1B_2.1><1B_39.1>2</1B_39.1><1B_46_1.1>AB</1B_46_1.1><1B_47_1.1>123</1B_47_1.1>" &
-                  "<1B_46_2.1>AB</1B_46_2.1><1B_47_2.1>124</1B_47_2.1>")
+        ' Les valeurs de l'exemple : un vendeur, un couple d'acquéreurs, un immeuble de deux parcelles.
+        PoserActe("VID", Nothing)
         File.Delete(Fichiers & "Acte+.xml")
 
         Assert.Equal(0, New Pilote().Lancer("ACTEPERVALXML"))
