@@ -238,8 +238,11 @@ Public Class ExportsTests
         End Using
     End Sub
 
+    ''' <summary>Le dossier des reçus de l'installation (./start le pose) vidé, puis un dossier 2024.</summary>
     Private Shared Sub ViderAspiration()
-        If Directory.Exists(Aspiration) Then Directory.Delete(Aspiration, True)
+        For Each lDossier In Directory.GetDirectories(Aspiration)
+            Directory.Delete(lDossier, True)
+        Next
         Directory.CreateDirectory(Aspiration & "2024")
     End Sub
 
