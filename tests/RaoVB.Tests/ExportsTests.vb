@@ -17,9 +17,9 @@ Public Class ExportsTests
 
     ''' <summary>
     ''' Fparam.txt de l'acte 1919 (celui de l'exemple, déplacé), de nature pNature, et ses fichiers sur
-    ''' le serveur : les fiches de l'exemple, pFiches en plus, et le document pRtf (aucun : Nothing).
+    ''' le serveur : les fiches de l'exemple et le document pRtf (aucun : Nothing).
     ''' </summary>
-    Private Sub PoserActe(ByVal pNature As String, ByVal pRtf As String, Optional ByVal pFiches As String = "")
+    Private Sub PoserActe(ByVal pNature As String, ByVal pRtf As String)
         Dim lExemple As String = Path.Combine(Serveur, "fichiers", "CONTAINER", "container1", "dossier12")
         Dim lParam As String = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Run), "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt"), Latin1)
         File.WriteAllText(Fichiers & "Fparam.txt", lParam.Replace("dossier12", "dossier19").Replace("Sous3", "Sous9").Replace("1234", "1919") _
@@ -28,7 +28,7 @@ Public Class ExportsTests
         For Each lFiche In {"Clients.txt", "Immeubles.txt", "Contacts.txt", "Dossier.txt"}
             File.Copy(Path.Combine(lExemple, lFiche), Path.Combine(Dossier, lFiche), True)
         Next
-        File.WriteAllText(Path.Combine(Sous9, "VarActe_1919.txt"), File.ReadAllText(Path.Combine(lExemple, "Sous3", "VarActe_1234.txt"), Latin1) & pFiches, Latin1)
+        File.WriteAllText(Path.Combine(Sous9, "VarActe_1919.txt"), File.ReadAllText(Path.Combine(lExemple, "Sous3", "VarActe_1234.txt"), Latin1), Latin1)
         For Each lFichier In Directory.GetFiles(Sous9, "AC_1919*").Concat(Directory.GetFiles(Fichiers, "AC_1919*"))
             File.Delete(lFichier)
         Next
@@ -50,23 +50,27 @@ Public Class ExportsTests
         Return "\pard\qj " & pTexte & "\par" & vbCrLf
     End Function
 
-    ''' <summary>Une clause de la rédaction : son champ ADDIN, son repère masqué {DOSSIER:NOM}, son texte.</summary>
-    Private Shared Function Clause(ByVal pMenu As Integer, ByVal pDossier As String, ByVal pNom As String, ByVal pTexte As String) As String
-        Return "\pard\qj {\field{\*\fldinst ADDIN MENU-" & pMenu & "-\\S\\" & pDossier & "\\" & pNom & " \\* MERGEFORMAT}{\fldrslt }}{\v \{" & pDossier & ":" & pNom & "\}}" &
+    ''' <summary>
+    ''' Une clause de la rédaction : son champ ADDIN (MENU-occurrence-..., l'occurrence de son index : le
+    ''' vendeur, l'immeuble...), son repère masqué {DOSSIER:NOM}, son texte.
+    ''' </summary>
+    Private Shared Function Clause(ByVal pOccurrence As Integer, ByVal pDossier As String, ByVal pNom As String, ByVal pTexte As String) As String
+        Return "\pard\qj {\field{\*\fldinst ADDIN MENU-" & pOccurrence & "-\\S\\" & pDossier & "\\" & pNom & " \\* MERGEFORMAT}{\fldrslt }}{\v \{" & pDossier & ":" & pNom & "\}}" &
                pTexte & "\par" & vbCrLf
     End Function
 
-    ''' <summary>La vente de l'exemple telle que la rédaction l'écrit.</summary>
-    Private Shared Function ActeVente() As String
+    ''' <summary>La vente de l'exemple telle que la rédaction l'écrit ; pSecondVendeur : les clauses d'un second vendeur.</summary>
+    Private Shared Function ActeVente(Optional ByVal pSecondVendeur As String = "") As String
         Return Rtf(Par("{\b VENTE}"),
                    Clause(1, "VID", "VEND_CELIB", "Monsieur Jean DUPONT, celibataire, vendeur."),
-                   Clause(2, "VID", "ACQ_COUPLE", "Monsieur Paul MARTIN et Madame Marie MARTIN, acquereurs."),
-                   Clause(3, "VID", "DESIG_MAISON", "Une maison d'habitation a Lyon, 8 rue des Lilas."),
-                   Clause(4, "VID", "PRIX_PRET", "Prix : 250 000,00 EUR paye au moyen d'un pret."),
-                   Clause(5, "VID", "PLUSVALUE", "Exoneration de plus-value : residence principale du vendeur."),
-                   Clause(6, "VID", "FINPN", "FIN DE LA PARTIE NORMALISEE"),
-                   Clause(7, "VID", "CERTIFICAT", "Le notaire certifie l'identite des parties."),
-                   Clause(8, "VID", "CLOTURE", "Dont acte sur deux pages."))
+                   Clause(1, "VID", "ACQ_COUPLE", "Monsieur Paul MARTIN et Madame Marie MARTIN, acquereurs."),
+                   Clause(1, "VID", "DESIG_MAISON", "Une maison d'habitation a Lyon, 8 rue des Lilas."),
+                   Clause(1, "VID", "PRIX_PRET", "Prix : 250 000,00 EUR paye au moyen d'un pret."),
+                   Clause(1, "VID", "PLUSVALUE", "Exoneration de plus-value : residence principale du vendeur."),
+                   pSecondVendeur,
+                   Clause(1, "VID", "FINPN", "FIN DE LA PARTIE NORMALISEE"),
+                   Clause(1, "VID", "CERTIFICAT", "Le notaire certifie l'identite des parties."),
+                   Clause(1, "VID", "CLOTURE", "Dont acte sur deux pages."))
     End Function
 
     ''' <summary>Ce que le serveur a reçu dans le sous-dossier de l'acte.</summary>
@@ -76,11 +80,8 @@ Public Class ExportsTests
 
     <Fact>
     Public Sub ActePervalXmlEcritLesValeursDeLActe()
-        ' Un vendeur, un acquéreur, un immeuble bâti de deux parcelles : les nombres que l'export lit.
-        PoserActe("VID", Nothing, "<V_11.1>1</V_11.1><V_12.1>1</V_12.1>" &
-                  String.Concat({13, 14, 15, 16, 17, 18, 19, 22, 23, 24, 25, 26, 27, 28, 29}.Select(Function(n) "<V_" & n & ".1>0</V_" & n & ".1>")) &
-                  "<1B_1.1>1</1B_1.1><1B_2.1>Les Lilas</1B_2.1><1B_39.1>2</1B_39.1><1B_46_1.1>AB</1B_46_1.1><1B_47_1.1>123</1B_47_1.1>" &
-                  "<1B_46_2.1>AB</1B_46_2.1><1B_47_2.1>124</1B_47_2.1>")
+        ' Les valeurs de l'exemple : un vendeur, un couple d'acquéreurs, un immeuble de deux parcelles.
+        PoserActe("VID", Nothing)
         File.Delete(Fichiers & "Acte+.xml")
 
         Assert.Equal(0, New Pilote().Lancer("ACTEPERVALXML"))
@@ -111,6 +112,17 @@ Public Class ExportsTests
         Assert.Contains("Dont acte", lSection("par1"))
         ' La clause d'exonération est la mention du premier vendeur.
         Assert.Equal("<PVI.1>Exoneration de plus-value : residence principale du vendeur.</PVI.1>", Recu("AC_1919_Mentions.txt").Trim())
+    End Sub
+
+    <Fact>
+    Public Sub EnvoiTeleDonneSaMentionAChaqueVendeur()
+        PoserActe("VID", ActeVente(Clause(2, "VID", "PLUSVALUE", "Exoneration de plus-value : premiere cession du second vendeur.")))
+
+        Assert.Equal(0, New Pilote().Lancer("ENVOITELE|1919|PERVAL"))
+
+        Assert.Equal({"<PVI.1>Exoneration de plus-value : residence principale du vendeur.</PVI.1>",
+                      "<PVI.2>Exoneration de plus-value : premiere cession du second vendeur.</PVI.2>"},
+                     Recu("AC_1919_Mentions.txt").Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
     <Fact>
@@ -226,8 +238,11 @@ Public Class ExportsTests
         End Using
     End Sub
 
+    ''' <summary>Le dossier des reçus de l'installation (./start le pose) vidé, puis un dossier 2024.</summary>
     Private Shared Sub ViderAspiration()
-        If Directory.Exists(Aspiration) Then Directory.Delete(Aspiration, True)
+        For Each lDossier In Directory.GetDirectories(Aspiration)
+            Directory.Delete(lDossier, True)
+        Next
         Directory.CreateDirectory(Aspiration & "2024")
     End Sub
 
