@@ -541,6 +541,8 @@ namespace Microsoft.Office.Interop.Word
         bool visible = true;
         public WdWindowState WindowState { get; set; }
         public string Caption { get { return doc.Name; } }
+        /// <summary>The handle of its window on the desktop (WordBureau.cs), 0 when it shows none.</summary>
+        public int Hwnd { get { return Bureau.Handle(this); } }
         public void Activate() { app.Activer(this); }
         public void ScrollIntoView(object obj, object Start = null) { }
         public Window NewWindow()

@@ -54,6 +54,12 @@ namespace Microsoft.Office.Interop.Word
             }
         }
 
+        internal static int Handle(Window w)
+        {
+            FenetreWord f;
+            lock (fenetres) return fenetres.TryGetValue(w, out f) ? (int)f.Handle : 0;
+        }
+
         /// <summary>Word's question before closing a changed document: Yes, No or Cancel.</summary>
         internal static DialogResult Demander(string question, string titre)
         {

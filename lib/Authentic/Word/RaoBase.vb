@@ -113,9 +113,13 @@ Namespace Authentic.Word
 
 #Region "Fenêtre, enregistrement et impression"
 
-        ''' <summary>Le handle de la fenêtre de Word : le remplaçant n'a pas de fenêtre, 0.</summary>
-        Public Function GetHwnd() As Integer
-            Return 0
+        ''' <summary>Le handle de la fenêtre active de Word ; 0 sans document ouvert.</summary>
+        Public Function GetHwnd(ByVal pApp As Application) As Integer
+            Try
+                Return pApp.ActiveWindow.Hwnd
+            Catch ex As Runtime.InteropServices.COMException
+                Return 0
+            End Try
         End Function
 
         ''' <summary>
