@@ -499,7 +499,7 @@ namespace Microsoft.Office.Interop.Word
                       : SaveChanges is bool ? ((bool)SaveChanges ? -1 : 0) : Convert.ToInt32(SaveChanges);
             if (choix == (int)WdSaveOptions.wdPromptToSaveChanges && !Saved && chemin != null && !ReadOnly)
             {
-                var reponse = parLaPersonne ? Bureau.Demander("Do you want to save the changes you made to " + Name + "?", "Microsoft Word") : System.Windows.Forms.DialogResult.Yes;
+                var reponse = parLaPersonne ? System.Windows.Forms.MessageBox.Show("Do you want to save the changes you made to " + Name + "?", "Microsoft Word", System.Windows.Forms.MessageBoxButtons.YesNoCancel, System.Windows.Forms.MessageBoxIcon.Warning) : System.Windows.Forms.DialogResult.Yes;
                 if (reponse == System.Windows.Forms.DialogResult.Cancel) return;
                 if (reponse == System.Windows.Forms.DialogResult.Yes) Save();
             }

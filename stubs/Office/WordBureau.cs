@@ -59,12 +59,6 @@ namespace Microsoft.Office.Interop.Word
             FenetreWord f;
             lock (fenetres) return fenetres.TryGetValue(w, out f) ? (int)f.Handle : 0;
         }
-
-        /// <summary>Word's question before closing a changed document: Yes, No or Cancel.</summary>
-        internal static DialogResult Demander(string question, string titre)
-        {
-            return MessageBox.Show(question, titre, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Warning);
-        }
     }
 
     /// <summary>The text of a window (of Excel's too): a key goes to the window first (Touche), and is
