@@ -2264,11 +2264,11 @@ Module ModNewRao
         pNumIndex = Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabNumIdx, pOffset)
         pPosMenu = Marshal.ReadInt32(gpxRao.VBCMenuRep.VbMenuRepTabPosMenu, pOffset)
 
-        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset \ 4 * IntPtr.Size)
+        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, (pOffset \ 4) * IntPtr.Size)
         pMenuNom = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
-        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, pOffset \ 4 * IntPtr.Size)
+        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenu, (pOffset \ 4) * IntPtr.Size)
         pMenu = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
@@ -2280,7 +2280,7 @@ Module ModNewRao
         End If
 
 
-        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabRep, pOffset \ 4 * IntPtr.Size)
+        lMenuVar = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabRep, (pOffset \ 4) * IntPtr.Size)
         pReponse = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
 
@@ -2326,7 +2326,7 @@ Module ModNewRao
     '----------------------------------------------------------------
 
     Private Function GetVBCMenuNom(pOffset As Integer) As String
-        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, pOffset \ 4 * IntPtr.Size)
+        Dim lMenuVar As IntPtr = Marshal.ReadIntPtr(gpxRao.VBCMenuRep.VbMenuRepTabMenuNom, (pOffset \ 4) * IntPtr.Size)
         GetVBCMenuNom = Marshal.PtrToStringAnsi(lMenuVar)
         Marshal.FreeCoTaskMem(lMenuVar)
         Return GetVBCMenuNom

@@ -449,7 +449,7 @@ namespace Microsoft.Office.Interop.Word
                             if (c.Texte[j] == '\a' && c.Formats[j].Special != null) { sb.Append(c.Formats[j].Special + " "); break; }
                         dansLigne = true;
                     }
-                    sb.Append("\\pard" + f.Par + " ");
+                    sb.Append("\\pard\\plain" + f.Par + " ");
                     par = f.Par;
                 }
                 switch (ch)
