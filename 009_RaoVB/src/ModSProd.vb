@@ -629,6 +629,13 @@ Partial Friend Module ModSProd
             gTabDoc(i) = lRouvert
             Exit Sub
         End If
+        ' Changed since its last save: asked as the products window's Fermer asks (Annuler leaves it open).
+        If Not gCurrentDoc.Saved Then
+            Select Case MsgRao.ShowOuiNonAnnuler("Voulez vous enregistrer les documents?")
+                Case MsgBoxResult.Cancel : Exit Sub
+                Case MsgBoxResult.Yes : SaveSProd(lNom, 0)
+            End Select
+        End If
         gMonWord.Run("WordStopCancelSave", lNom, Process.GetCurrentProcess.Id)
         gTabSSave(i) = 1
         FermerDocSProd(gTabDoc(i))

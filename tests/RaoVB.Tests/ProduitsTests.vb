@@ -142,6 +142,23 @@ Public Class ProduitsTests
         Assert.Contains("MENTION AJOUTEE", lProduit)
     End Sub
 
+    ''' <summary>Un produit changé puis fermé dans Word sans être enregistré : la question de Fermer, Oui l'enregistre.</summary>
+    <Fact>
+    Public Sub UnProduitChangeFermeDansWordSansEnregistrerEstDemande()
+        Avsp("<SP_1>R|VISU|||Attestation|</SP_1>")
+        File.WriteAllText(Path.Combine(mSous3, "SP_1.doc"), Entete & "ATTESTATION DEJA FAITE\par}", Latin1)
+        Dim lMessages As New List(Of String)
+        Dim lPilote = QuandProduitsPrets(New Pilote(), 1, Sub(o)
+                                                              RaoVB.ModSProd.gTabDoc(0).Content.InsertAfter("MENTION AJOUTEE")
+                                                              RaoVB.ModSProd.gTabDoc(0).Close()
+                                                          End Sub)
+
+        Assert.Equal(1, MsgRao(lPilote, lMessages).Lancer("SPROD||"))
+
+        Assert.Equal({"Voulez vous enregistrer les documents?"}, lMessages)
+        Assert.Contains("MENTION AJOUTEE", SurLeServeur("SP_1.doc"))
+    End Sub
+
     <Fact>
     Public Sub UnModeleDeLEtudeChoisiDansLaFenetreRemplaceLeProduit()
         Avsp("<SP_1>R|CREE|Attest.doc||Attestation|</SP_1>")

@@ -12,13 +12,18 @@ Public Class RedactionTests
     Public Sub New()
         PoserExemple()
         ' L'acte tel que le portail le donne : Fparam.txt, rien de rédigé sur le poste ni au serveur.
+        For Each lFichier In Directory.GetFiles(mSousDossier)
+            If Path.GetFileName(lFichier) <> "VarActe_1234.txt" Then File.Delete(lFichier)
+        Next
+        NouveauLancement()
+    End Sub
+
+    ''' <summary>Le poste tel que le portail le laisse à chaque lancement : Fparam.txt seul dans Fichiers.</summary>
+    Private Sub NouveauLancement()
         For Each lFichier In Directory.GetFiles(Fichiers)
             If Path.GetFileName(lFichier) <> "serveurAuthentic.cfg" Then File.Delete(lFichier)
         Next
         File.Copy(Path.Combine(Run, "..", "009_RaoVB", "install", "Pelvimex", "Authentic", "Fichiers", "Fparam.txt"), Fichiers & "Fparam.txt")
-        For Each lFichier In Directory.GetFiles(mSousDossier)
-            If Path.GetFileName(lFichier) <> "VarActe_1234.txt" Then File.Delete(lFichier)
-        Next
         ' RaoVB lancé comme ./start le lance, depuis le dossier d'exécution (cmd.exe y est) ; une seule rédaction faite par processus.
         Directory.SetCurrentDirectory(Run)
         RaoVB.ModNewRao.gNewRaoDejaFaite = 0
@@ -211,6 +216,75 @@ Public Class RedactionTests
     End Sub
 
     ''' <summary>
+    ''' Un acte rédigé en partie puis rouvert : l'onglet Rédaction liste chaque question et sa réponse,
+    ''' et la rédaction reprise (son bouton Rédaction) pose la clause de la question suivante.
+    ''' </summary>
+    <Fact>
+    Public Sub UnActeRouvertListeSesReponsesEtReprendSaRedaction()
+        Dim lFen As RaoVB.FenNewRao = Nothing
+        Dim lQuestions As New List(Of String)
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() Cliquer(lFen.btnOngletModification)) _
+               .Apres(Function() EnAttente(lFen, "Vendeur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Situation de famille"), Sub() Repondre(lFen, lQuestions, Keys.D2)) _
+               .Apres(Function() EnAttente(lFen, "Acquéreur"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "achète-t-il seul"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Nature de l'immeuble"), Sub() RaoVB.ModMain.gActe0Doc.Close())
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
+                                                               lFen = f
+                                                               lGestes.Demarrer()
+                                                           End Sub)
+        Assert.Equal(0, MsgRao(lPilote, New List(Of String)).Lancer("RAO|"))
+
+        NouveauLancement()
+        Dim lListe As List(Of String) = Nothing
+        Dim lMessages As New List(Of String)
+        lGestes = New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub()
+                                                       lListe = Reponses(lFen.OngletRaoVisu1).ToList()
+                                                       Cliquer(lFen.OngletRaoVisu1.btnRedaction)
+                                                   End Sub) _
+               .Apres(Function() EnAttente(lFen, "Nature de l'immeuble"), Sub() Repondre(lFen, lQuestions, Keys.D1)) _
+               .Apres(Function() EnAttente(lFen, "Mode de paiement"), Sub() RaoVB.ModMain.gActe0Doc.Close())
+        lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
+                                                           lFen = f
+                                                           lGestes.Demarrer()
+                                                       End Sub)
+        Assert.Equal(0, MsgRao(lPilote, lMessages).Lancer("RAO|"))
+
+        Assert.Equal({"Situation de famille du vendeur ? | Marié", "L'acquéreur achète-t-il seul ? | Seul"}, lListe)
+        Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?"}, lMessages)
+        Assert.Contains("ADDIN DESIG01-1-/V/VID/DESIG_MAISON", File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1))
+        Assert.Contains("MN=DESIG01;PN=2;IX=1;RN=1;AU=0", File.ReadAllLines(Path.Combine(mSousDossier, "ROA_1234_DtChoix.txt")))
+    End Sub
+
+    ''' <summary>
+    ''' DP : DonatPart fermé sans résultat (pas de DP01.txt), la clause vide de la donation entre
+    ''' dans l'acte sous le champ de son menu, sans message, et l'acte et le DtChoix s'accordent.
+    ''' </summary>
+    <Fact>
+    Public Sub DPSansResultatDeDonatPartPoseLaClauseVideSousSonMenu()
+        File.WriteAllText(Path.Combine(Serveur, "fichiers", "ZONE_PROGRAMME", "Arbor", "VID.txt"),
+                          "PARTIE|Donation" & vbCrLf & "MENU|DON01|Donation-partage ?" & vbCrLf & "  REP|Oui" & vbCrLf & "    CLAUSE|/I/INTDP01/INT_DP01" & vbCrLf, Latin1)
+        Dim lFen As RaoVB.FenNewRao = Nothing
+        Dim lMessages As New List(Of String)
+        Dim lGestes As New Gestes()
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub() Cliquer(lFen.btnOngletModification)) _
+               .Apres(Function() EnAttente(lFen, "Donation-partage"), Sub() Repondre(lFen, New List(Of String), Keys.D1)) _
+               .Apres(Function() Not RaoVB.ModMain.gRedactionEnCours, Sub() RaoVB.ModMain.gActe0Doc.Close())
+        Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f)
+                                                               lFen = f
+                                                               lGestes.Demarrer()
+                                                           End Sub)
+
+        Assert.Equal(0, MsgRao(lPilote, lMessages).Lancer("DP|"))
+
+        Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?"}, lMessages)
+        Assert.Contains("ADDIN DON01-0-/I/INTDP01/INT_DP01", File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1))
+        Assert.Equal({"MN=DON01;PN=1;IX=0;RN=1;AU=0"}, File.ReadAllLines(Path.Combine(mSousDossier, "ROA_1234_DtChoix.txt")))
+    End Sub
+
+    ''' <summary>
     ''' RAOMICEN : l'acte fermé sans l'enregistrer n'est pas envoyé ; sa copie reste dans
     ''' Sauvegarde et Micen apprend l'abandon par exe\Evt\micenko.txt.
     ''' </summary>
@@ -255,6 +329,11 @@ Public Class RedactionTests
         pQuestions.Add(pFen.OngletRaoModif1.Question.Text.Trim() & " | " & String.Join(" / ", lListe.Items.Cast(Of Object)))
         GetType(Control).GetMethod("OnKeyUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lListe, {New KeyEventArgs(pTouche)})
     End Sub
+
+    ''' <summary>Les lignes de l'onglet Rédaction : « question | réponse ».</summary>
+    Private Shared Function Reponses(ByVal pControle As Control) As IEnumerable(Of String)
+        Return pControle.Controls.Cast(Of Control).SelectMany(Function(c) If(TypeOf c Is RaoVB.LigneRao, {CType(c, RaoVB.LigneRao).Question & " | " & CType(c, RaoVB.LigneRao).Reponse}, Reponses(c)))
+    End Function
 
     ''' <summary>Les clauses du document, dans l'ordre : le nom de chaque champ ADDIN.</summary>
     Private Shared Function Clauses(ByVal pDoc As Microsoft.Office.Interop.Word.Document) As List(Of String)
