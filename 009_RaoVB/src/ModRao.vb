@@ -528,7 +528,7 @@ Module ModRao
             NewTraiteEvent()
             Dim lCode As Integer = gpxRao.VBCEvent.iGetEvtCode()
             If lCode = KConst.KQUITTER OrElse lCode = KConst.KUNLOAD Then Exit Do
-            If gpxRao.VBCWhatToDo = KConst.KGETNEXTTACHE Then GetTache(gpxRao, gpxGlo)
+            If gpxRao.VBCWhatToDo = KConst.KGETNEXTTACHE OrElse lCode = KConst.KBALISERIDXF Then GetTache(gpxRao, gpxGlo)
             NewTraiteTache(gpxRao.VBCWhatToDo)
         Loop
         gRaoTermo.HideMe()

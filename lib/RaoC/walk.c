@@ -293,7 +293,12 @@ static int taskBlock(XVBC *r, int b)
         gIdxOcc = gOcc;
         return 12;
     }
-    if (blockClosed(b)) return SKIP;
+    if (blockClosed(b)) {
+        if (gReplay[b]++ != occCount(B->code)) return SKIP;
+        gPos = B->stepF;   /* the end of a closed block, once its occurrences are replayed (task 13) */
+        gOcc = 0;
+        return 13;
+    }
     gOcc = 0;
     return B->type;
 }
@@ -924,7 +929,7 @@ I32 ResetIndex(XVBC *r)
     Occ *last = occLast(gArbor.blocks[b].code);
     if (last) last->fl = 1;
     gClosed[b] = 1;
-    gReplay[b] = occCount(gArbor.blocks[b].code);
+    gReplay[b] = occCount(gArbor.blocks[b].code) + 1;
     gPos = gArbor.blocks[b].stepF;
     gOcc = 0;
     r->VBCWhatToDo = T_GETNEXTTACHE;

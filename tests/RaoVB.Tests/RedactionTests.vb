@@ -254,7 +254,10 @@ Public Class RedactionTests
 
         Assert.Equal({"Situation de famille du vendeur ? | Marié", "L'acquéreur achète-t-il seul ? | Seul"}, lListe)
         Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?"}, lMessages)
-        Assert.Contains("ADDIN DESIG01-1-/V/VID/DESIG_MAISON", File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1))
+        Dim lActe As String = File.ReadAllText(Path.Combine(mSousDossier, "AC_1234.doc"), Latin1)
+        Assert.Contains("ADDIN DESIG01-1-/V/VID/DESIG_MAISON", lActe)
+        Assert.Contains("ADDIN INDEXE1-0-", lActe)
+        Assert.Contains("ADDIN INDEXE2-0-", lActe)
         Assert.Contains("MN=DESIG01;PN=2;IX=1;RN=1;AU=0", File.ReadAllLines(Path.Combine(mSousDossier, "ROA_1234_DtChoix.txt")))
     End Sub
 
