@@ -93,6 +93,10 @@ namespace AuthenticRealIOWindowsForms.Tests
                 Assert.Equal(0, manager.SignerNoeud(1, "sigActe", acte, acteSigne));
                 Assert.DoesNotContain("<table-cell />", File.ReadAllText(acte));
                 Assert.Equal(Lecteur.Dn, Signataire(Signature(XDocument.Load(acteSigne), "sigActe-Ori", "sigActe")));
+                // LF line ends, markup before the tag: only the indentation goes before the close tag.
+                File.WriteAllText(acte, "<Acte>\n  <Corps Id=\"sigActe-Ori\"><table-cell /></Corps>\n</Acte>");
+                Assert.Equal(0, manager.SignerNoeud(1, "sigActe", acte, acteSigne));
+                Assert.Equal("<Acte>\n  <Corps Id=\"sigActe-Ori\"><table-cell>\r\n  </table-cell></Corps>\n</Acte>", File.ReadAllText(acte));
 
                 string texte = manager.Signer("Notaire", "SigREAL_TEACTE_NOTAIRE", "<Demande><Objet Id=\"objet\">Réquisition</Objet></Demande>", "objet", "sigObjet");
                 signature = Signature(XDocument.Parse(texte), "objet", "sigObjet");

@@ -119,6 +119,8 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce
             finally
             {
                 Marshal.FreeCoTaskMem(idSign);
+                Marshal.FreeCoTaskMem(lpBufDoc);
+                Marshal.FreeCoTaskMem(lpBuffSignature);
             }
             return -1;
         }
@@ -366,8 +368,9 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce
             while (nPosTab >= 0)
             {
                 // Recherche des espaces au début du noeud
-                int nPosEspace = vContent.LastIndexOf("\r\n", nPosTab - 1);
-                string vEspace = vContent.Substring(nPosEspace + 2, nPosTab - nPosEspace - 2);
+                int nPosEspace = vContent.LastIndexOf('\n', nPosTab - 1);
+                string vEspace = vContent.Substring(nPosEspace + 1, nPosTab - nPosEspace - 1);
+                vEspace = vEspace.Substring(0, vEspace.Length - vEspace.TrimStart().Length);
                 // Suppression de la ligne '<table-cell />'
                 vContent = vContent.Remove(nPosTab, 14);
                 // On la réinsère en ouvrant et fermant le noeud
