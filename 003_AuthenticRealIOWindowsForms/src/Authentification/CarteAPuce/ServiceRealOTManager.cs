@@ -187,6 +187,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 		{
 			IntPtr lpBufDn = IntPtr.Zero;
 			int isNotaire = -1;
+			bool sessionOuverte = false;
 			try
 			{
 				gHSessionErr = ModOpenTrust.VBInitSignActeOT(0, ref lpBufDn,3, ref isNotaire);
@@ -196,6 +197,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 				}
 				else
 				{
+					sessionOuverte = true;
 					this.isNotaire = (isNotaire == 1) ? true : false;
 				}
 				// Récupération du DN
@@ -237,8 +239,6 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 						img = (Image)tc.ConvertFrom(tSign);
 						vWriter.Close();
 					}
-					// The session is closed here only when the image call succeeded.
-					ModOpenTrust.VBDeInitSignActeOT();
 				}
 				else
 				{
@@ -251,6 +251,10 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 				log.Error("Exception GetSignatureCarte", ex);
 				return 3;
 			}
+			finally
+			{
+				if (sessionOuverte) ModOpenTrust.VBDeInitSignActeOT();
+			}
 		}
 
 
@@ -261,6 +265,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 		{
 			IntPtr lpBufDn = IntPtr.Zero;
 			int isNotaire = -1;
+			bool sessionOuverte = false;
 			try
 			{
 				gHSessionErr = ModOpenTrust.VBInitSignActeOT(0, ref lpBufDn,3, ref isNotaire);
@@ -270,6 +275,7 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 				}
 				else
 				{
+					sessionOuverte = true;
 					this.isNotaire = (isNotaire == 1) ? true : false;
 				}
 				// Récupération du DN
@@ -294,6 +300,10 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce.ServiceRea
 			{
 				log.Error("Exception GetSignatureCarte", ex);
 				return 3;
+			}
+			finally
+			{
+				if (sessionOuverte) ModOpenTrust.VBDeInitSignActeOT();
 			}
 		}
 		/// <summary>
