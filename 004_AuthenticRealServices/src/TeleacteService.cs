@@ -195,8 +195,9 @@ namespace Authentic.Real.Services
 
                 if (response.StatusCode != HttpStatusCode.OK)
                     throw new System.Exception("Erreur d'accès au service (" + response.StatusCode.ToString()  + ") : "+ response.Content);
-                // Writes the raw body as is; the body is not checked for a JSON error before
-                // writing.
+                if (response.Content.Contains("\"code\": 270"))
+                    throw new RestException(270, "Planete en maintenance", response.Content);
+                // Writes the raw body as is once the maintenance error body has been ruled out.
                 Authentic.Utile.FileHelper.SetFicBytes(fichierPieceJointe.FullName, response.RawBytes);
                 return true;
             }

@@ -98,6 +98,9 @@ namespace AuthenticRealServices.Tests
                 RestException enMaintenance = Assert.Throws<RestException>(() => service.GetAttachment(msg, "acte", lcl));
                 Assert.Equal(270, enMaintenance.StatusCode);
                 Assert.Equal("Planete en maintenance", enMaintenance.StatusLib);
+                FileInfo piece = new FileInfo(@"C:\Pelvimex\Authentic\tmp\" + lcl + "_maintenance.pdf");
+                Assert.Throws<RestException>(() => service.GetAttachment(piece, msg, "acte", lcl));
+                Assert.False(File.Exists(piece.FullName));
                 RestException envoi = Assert.Throws<RestException>(() => service.SendMessage(conv, "DEPOT", null, crpcen, lcl, parts));
                 Assert.Equal("270", envoi.RestError.code);
             }
