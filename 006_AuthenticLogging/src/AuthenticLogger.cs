@@ -22,6 +22,7 @@ namespace Authentic.Logging
         public FileStream gFicTraceStream = null;
         public StreamWriter gFicTrace = null;
         public bool gNewFichierTrace = false;
+        private readonly object gTraceLock = new object();
         #endregion TraceProperties
 
         #region Properties
@@ -176,6 +177,8 @@ namespace Authentic.Logging
             int iPass = 1;
             while (iPass <= maxNbPass)
             {
+                lock (gTraceLock)
+                {
                 try
                 {
                     OpenTrace();
@@ -211,6 +214,7 @@ namespace Authentic.Logging
                 {
                     // Runs after success as well as failure, so no handle is kept between entries.
                     this.CloseTrace();
+                }
                 }
                 iPass++;
             }
@@ -442,11 +446,26 @@ namespace Authentic.Logging
 
         public void WriteFileInfo(string pRepertoire, string pPattern)
         {
-            foreach (string filePath in Directory.GetFiles(pRepertoire, pPattern))
+            string[] vFilePaths = Directory.GetFiles(pRepertoire, pPattern);
+            if (vFilePaths.Length == 0)
+                return;
+            lock (gTraceLock)
             {
-                FileInfo fileInfo = new FileInfo(filePath);
-                this.gFicTrace.WriteLine(string.Format("{0} : {1} {2} ", System.IO.Path.GetFileName(filePath).PadRight(30),
-                    fileInfo.Length.ToString().PadRight(10), fileInfo.LastWriteTime.ToString(@"dd/MM/yyyy HH:mm:ss")));
+                try
+                {
+                    OpenTrace();
+                    foreach (string filePath in vFilePaths)
+                    {
+                        FileInfo fileInfo = new FileInfo(filePath);
+                        this.gFicTrace.WriteLine(string.Format("{0} : {1} {2} ", System.IO.Path.GetFileName(filePath).PadRight(30),
+                            fileInfo.Length.ToString().PadRight(10), fileInfo.LastWriteTime.ToString(@"dd/MM/yyyy HH:mm:ss")));
+                    }
+                    this.gFicTrace.Flush();
+                }
+                finally
+                {
+                    this.CloseTrace();
+                }
             }
         }
 
