@@ -246,7 +246,7 @@ namespace FTP
             DateTime dStart = DateTime.Now;
 
             FtpWebRequest ftpRequest = null;
-            int fileLength = 0;
+            long fileLength = 0;
             string sError = "";
 
             // Taille fichier
@@ -263,7 +263,8 @@ namespace FTP
                     ftpRequest.UsePassive = true;
                     ftpRequest.UseBinary = true;
                     ftpRequest.KeepAlive = true;
-                    fileLength = (int)ftpRequest.GetResponse().ContentLength; // récupère la taille du fichier
+                    using (WebResponse sizeResponse = ftpRequest.GetResponse())
+                        fileLength = sizeResponse.ContentLength; // récupère la taille du fichier
                     i = 3;
                 }
                 catch (Exception ex) { sError = ex.Message; }
@@ -280,8 +281,19 @@ namespace FTP
                 ftpRequest.UseBinary = true;
                 ftpRequest.KeepAlive = false;
 
-                FtpWebResponse ftpResponse = ftpRequest.GetResponse() as FtpWebResponse;
-                Stream ftpStream = ftpResponse.GetResponseStream();
+                FtpWebResponse ftpResponse = null;
+                Stream ftpStream = null;
+                try
+                {
+                    ftpResponse = ftpRequest.GetResponse() as FtpWebResponse;
+                    ftpStream = ftpResponse.GetResponseStream();
+                }
+                catch (Exception ex)
+                {
+                    if (ftpResponse != null) ftpResponse.Close();
+                    bEnd = true;
+                    return ex.Message;
+                }
 
                 // Destination
                 if (!sDestPath.EndsWith("\\")) sDestPath += "\\";
@@ -314,6 +326,7 @@ namespace FTP
                         try
                         {
                             int bytesRecv = ftpStream.Read(bArrayRecv, 0, bArrayRecv.Length);
+                            if (bytesRecv == 0) throw new EndOfStreamException();
                             fs.Seek(totalRecv, SeekOrigin.Begin);
                             fs.Write(bArrayRecv, 0, bytesRecv);
                             totalRecv += bytesRecv;
