@@ -95,7 +95,6 @@ namespace Authentic.Real.IO.Windows.Forms.Authentification.CarteAPuce
             int nMaxCountSignature = -1;
             try
             {
-                idSign = Marshal.StringToCoTaskMemAnsi("sigFlux");
                 // The destination is deleted before signing, so a run that throws leaves no older
                 // signed file in its place.
                 if (File.Exists(aDestFile)) File.Delete(aDestFile);
