@@ -356,7 +356,7 @@ Partial Module ModActe
 
         WriteTrace("  WriteAcess")
         Try
-            ' Deleting the local copy first means step 339 sees only what GetFile fetched. If
+            ' Deleting the local copy first means the check after GetFile sees only what it fetched. If
             ' the download fails, the log starts from an empty Acces.
             If File.Exists("C:\Pelvimex\Authentic\Fichiers\Access.xml") Then
                 System.IO.File.Delete("C:\Pelvimex\Authentic\Fichiers\Access.xml")
@@ -421,7 +421,7 @@ Partial Module ModActe
                             For vIndexProc = Acces.Utilisateurs(vIndex).Proc.Length - 1 To 0 Step -1
                                 If Acces.Utilisateurs(vIndex).Proc(vIndexProc).Pid = vPid And Acces.Utilisateurs(vIndex).Proc(vIndexProc).File = aActeName Then
                                     Acces.Utilisateurs(vIndex).Proc(vIndexProc).Sortie = Format(Now, "dd/MM/yyyy HH:mm:ss")
-                                    ' Any value other than -1 stops step 413 from adding a
+                                    ' Any value other than -1 stops the add below from adding a
                                     ' record. With no matching record, an exit still adds a
                                     ' new record that has only Sortie filled.
                                     vProcIndex = 1
