@@ -6,15 +6,14 @@ Module ModHTTP
     Sub importHTTP(ByVal aHttpFile As String, ByVal ficdest As String)
         aHttpFile = aHttpFile.Replace("\", "/")
         Try
-            Dim stream As System.IO.Stream
-            stream = File.Open(ficdest, FileMode.Create)
+            Using stream As System.IO.Stream = File.Open(ficdest, FileMode.Create)
             Dim binWriter As New BinaryWriter(stream)
             Dim st() As Byte
             st = GetHttpFicByte(aHttpFile)
             For Each aL0 As Byte In st
                 binWriter.Write(aL0)
             Next
-            stream.Close()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
@@ -62,11 +61,12 @@ Module ModHTTP
             Dim objRequest As HttpWebRequest = DirectCast(
                 WebRequest.Create(aRefAddr), HttpWebRequest)
             objRequest.Proxy = New System.Net.WebProxy("http://127.0.0.1:80", True)
-            Dim objResponse As HttpWebResponse = DirectCast(
+            Using objResponse As HttpWebResponse = DirectCast(
                 objRequest.GetResponse(), HttpWebResponse)
             Dim binReader As New BinaryReader(objResponse.GetResponseStream())
             GetHttpFicByte = ReadIntByte(binReader, objResponse.ContentLength)
             binReader.Close()
+            End Using
         Catch
         End Try
     End Function
@@ -78,6 +78,7 @@ Module ModHTTP
         Dim c As Integer
         While i <= aLength - 1
             c = aBinFic.Read(lByte, i, aLength - i)
+            If c = 0 Then Throw New EndOfStreamException()
             i = i + c
         End While
         Return lByte
