@@ -47,6 +47,9 @@ Module ModMain
                 gAsp = New Asp.AccesAsp(Asp.AccesAsp.GetServeurAuthenticV2 & "/fichiers/", "RaoVBTrace.txt")
                 gIdAsp = Asp.AccesAsp.GetIdSessionAuthV2()
             Catch ex As Exception
+                ModTrace.WriteTrace("Erreur accès serveur")
+                ModTrace.WriteTraceException(ex)
+                Exit Function
             End Try
 
             Dim token As New AuthenticToken(gAsp.BaseServerUrl, "YOUR_APP_KEY")
@@ -77,7 +80,12 @@ Module ModMain
                     Catch ex As Exception
                         ModTrace.WriteTrace("Erreur ENVOIMAIL")
                         ModTrace.WriteTraceException(ex)
-                        EnvoiMail(gCmdArgs)
+                        Try
+                            EnvoiMail(gCmdArgs)
+                        Catch ex2 As Exception
+                            ModTrace.WriteTrace("Erreur ENVOIMAIL")
+                            ModTrace.WriteTraceException(ex2)
+                        End Try
                     End Try
 
                     desactiveBouboule()
@@ -118,7 +126,7 @@ Module ModMain
                 End If
 
                 If gCmdArgs(0) = "IMPORT" Then
-                    If gCmdNbArgs < 2 OrElse gCmdArgs(1) Is Nothing Or gCmdArgs(1) = "" Then
+                    If gCmdNbArgs < 2 OrElse gCmdArgs(1) Is Nothing OrElse gCmdArgs(1) = "" Then
                         ModTrace.WriteTrace("Pas d'argument dans l'entrée IMPORT")
                     Else
                         Dim fichName As String = gCmdArgs(1).Substring(gCmdArgs(1).Replace("\", "/").LastIndexOf("/") + 1)

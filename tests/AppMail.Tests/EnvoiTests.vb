@@ -38,19 +38,18 @@ Public Class EnvoiTests
         Assert.Contains("(Relevé de compte) '", lEnvoi.Value("releve.pdf"))
     End Sub
 
-    ''' <summary>Un envoi qui échoue est tracé et tenté une seconde fois ; le second échec remonte.</summary>
+    ''' <summary>Un envoi qui échoue est tracé et tenté une seconde fois ; le second échec est tracé aussi.</summary>
     <Fact>
-    Public Sub UnEnvoiEnEchecEstTenteDeuxFoisPuisRemonte()
+    Public Sub UnEnvoiEnEchecEstTenteDeuxFoisPuisTrace()
         File.WriteAllText(Local & "exe\RaoVBTraceActive.txt", "1")
         Try
             Dim lTrace As String = Local & "Journaux\RaoVBTrace.txt"
             Dim lAvant As Integer = If(File.Exists(lTrace), File.ReadAllLines(lTrace).Count(Function(l) l.Contains("Erreur ENVOIMAIL")), 0)
 
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Call New Pilote().Lancer("ENVOI|a@notaires.fr|" & Local & "Fichiers\absent.pdf"))
+            Call New Pilote().Lancer("ENVOI|a@notaires.fr|" & Local & "Fichiers\absent.pdf")
 
-            Assert.IsType(Of Runtime.InteropServices.COMException)(ex.InnerException)
             Assert.Empty(Envoyes())
-            Assert.Equal(lAvant + 1, File.ReadAllLines(lTrace).Count(Function(l) l.Contains("Erreur ENVOIMAIL")))
+            Assert.Equal(lAvant + 2, File.ReadAllLines(lTrace).Count(Function(l) l.Contains("Erreur ENVOIMAIL")))
         Finally
             File.Delete(Local & "exe\RaoVBTraceActive.txt")
         End Try
