@@ -343,12 +343,12 @@ Module ModReceptionMail
                                     pj.vers = pj.vers.Substring(0, 79)
                                 End If
 
-                                ParamURLFinal = ParamURLFinal + "&MAILDEST=" + pj.vers
+                                ParamURLFinal = ParamURLFinal + "&MAILDEST=" + encoderChamp(pj.vers)
                                 If pj.sender.Length > 80 Then
                                     pj.sender = pj.sender.Substring(0, 79)
                                 End If
 
-                                ParamURLFinal = ParamURLFinal + "&MAILEXP=" + pj.sender
+                                ParamURLFinal = ParamURLFinal + "&MAILEXP=" + encoderChamp(pj.sender)
                                 ParamURLFinal = ParamURLFinal + "&MAILMES=" + nomFichier
 
                                 ' A case selected in ListBox2 takes priority, together with the
@@ -371,7 +371,7 @@ Module ModReceptionMail
                                     End If
                                 End If
 
-                                ParamURLFinal = ParamURLFinal + "&MAILOBJ=" + pj.objetModifie
+                                ParamURLFinal = ParamURLFinal + "&MAILOBJ=" + encoderChamp(pj.objetModifie)
                                 ParamURLFinal = ParamURLFinal + "&MAILREP=" + repertoire
                                 ParamURLFinal = ParamURLFinal + "&MAILTYPE=R"
                                 WriteTrace("Parametres : " + ParamURLFinal)
@@ -490,6 +490,7 @@ suivant:
                             ' The attachment directory is asked once, with the first handled
                             ' attachment's name, and reused for all the others.
                             repertoire = getRepertoirePJ(correctName)
+                            If repertoire Is Nothing Then repertoire = ""
 
                             ' A directory containing "cloud-" after its first character is
                             ' switched from http to https.
@@ -653,6 +654,7 @@ suivant:
             xtextrepServeurFinal.XmlResolver = Nothing
             Dim xdocrepServeurFinal As XmlDocument = New XmlDocument
             xdocrepServeurFinal.Load(xtextrepServeurFinal)
+            repServeurFinal.Close()
 
 
             Dim xnodeCourantFinal As XmlNode
@@ -765,6 +767,7 @@ suivant:
             xtextrepServeurFinal.XmlResolver = Nothing
             Dim xdocrepServeurFinal As XmlDocument = New XmlDocument
             xdocrepServeurFinal.Load(xtextrepServeurFinal)
+            repServeurFinal.Close()
 
 
             Dim xnodeCourantFinal As XmlNode
@@ -840,6 +843,7 @@ suivant:
             xtextrepServeurFinal.XmlResolver = Nothing
             Dim xdocrepServeurFinal As XmlDocument = New XmlDocument
             xdocrepServeurFinal.Load(xtextrepServeurFinal)
+            repServeurFinal.Close()
 
 
             Dim xnodeCourantFinal As XmlNode
@@ -935,6 +939,7 @@ suivant:
             xtextrepServeurFinal.XmlResolver = Nothing
             Dim xdocrepServeurFinal As XmlDocument = New XmlDocument
             xdocrepServeurFinal.Load(xtextrepServeurFinal)
+            repServeurFinal.Close()
 
             Dim xnodeCourantFinal As XmlNode
             Dim xnodeCourant2Final As XmlNode
@@ -1141,8 +1146,12 @@ suivant:
                 Try
                     ' The marker is put in front of the subject each time, with no check for an
                     ' earlier one.
-                    item.Subject = messageAAjouterModele1 & item.Subject
-                    item.Save()
+                    If i = 0 Then
+                        item.Subject = messageAAjouterModele1 & item.Subject
+                        item.Save()
+                    Else
+                        MsgBox(CST_ALERT_CREAT_FIC)
+                    End If
                 Catch
                 End Try
 
@@ -1189,8 +1198,12 @@ suivant:
         Next
 
         Try
-            item.Subject = messageAAjouterModele1 & item.Subject
-            item.Save()
+            If i = 0 Then
+                item.Subject = messageAAjouterModele1 & item.Subject
+                item.Save()
+            Else
+                WriteTrace(CST_ALERT_CREAT_FIC)
+            End If
         Catch ex As Exception
             WriteTrace("Erreur lors de la maj du sujet du mail")
             WriteTraceException(ex)
@@ -1216,6 +1229,14 @@ suivant:
             nom = "_"
         End If
         Return nom
+    End Function
+
+    ''' <summary>
+    ''' Escapes the form delimiter characters of a value sent in a form body.
+    ''' </summary>
+    Private Function encoderChamp(ByVal valeur As String) As String
+        If valeur Is Nothing Then Return valeur
+        Return valeur.Replace("%", "%25").Replace("&", "%26").Replace("=", "%3D").Replace("+", "%2B")
     End Function
 
     ''' <summary>

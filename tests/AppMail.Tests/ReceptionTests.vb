@@ -31,7 +31,7 @@ Public Class ReceptionTests
                 Dim lLignes = f.pnlListe.Controls.Cast(Of AppMail.ucMailEtFichierJoint)().ToList()
                 Assert.Equal("MPPMP", New String(lLignes.Select(Function(l) l.type).ToArray()))
                 lLignes(1).cobFichierJoint.Text = "Compromis signé"
-                lLignes(3).lblMail.Text = "CNI des vendeurs"
+                lLignes(3).lblMail.Text = "CNI & livret des vendeurs"
                 f.btnValider.PerformClick()
             End Sub)
         lPilote.Lancer("RECEPTION|JDUPONT")
@@ -43,7 +43,7 @@ Public Class ReceptionTests
         Assert.Equal("PDF compromis", File.ReadAllText(Path.Combine(lActe, "PiecesJointes", "Compromis signé.pdf")))
 
         Dim lMails = Enregistrements("mails.txt")
-        Assert.Equal({"Compromis Dupont", "CNI des vendeurs"}, lMails.Select(Function(m) m("MAILOBJ")))
+        Assert.Equal({"Compromis Dupont", "CNI & livret des vendeurs"}, lMails.Select(Function(m) m("MAILOBJ")))
         Assert.All(lMails, Sub(m)
                                Assert.Equal("502", m("MAILNUMDOS"))
                                Assert.Equal("7002", m("MAILNUMACT"))
