@@ -46,6 +46,8 @@ Module ModUtile
             vStreamW.Close()
         Catch ex As Exception
             WriteTraceException(ex)
+        Finally
+            vStreamW.Close()
         End Try
     End Sub
 
