@@ -67,8 +67,9 @@ Public Class BibleMangusta
 
     Private Sub TraiterFichierMangusta()
         'A / Convertir Rtf
-        Me.cDoc = Me.cWord.Documents.Open(cFileIn)
+        Me.cDoc = Nothing
         Try
+            Me.cDoc = Me.cWord.Documents.Open(cFileIn)
             ' The whole story is selected and copied so its RTF can be read back from the
             ' clipboard. Word is closed and quit in Finally whether or not the copy worked.
             Me.cWord.Selection.HomeKey(Microsoft.Office.Interop.Word.WdUnits.wdStory, False)
@@ -76,9 +77,9 @@ Public Class BibleMangusta
             Me.cWord.Selection.Copy()
             Me.BlocRtf = ModVB.GetClipRtf()
         Catch ex As Exception
-
+            Throw
         Finally
-            Me.cDoc.Close()
+            If Me.cDoc IsNot Nothing Then Me.cDoc.Close()
             Me.cWord.Quit()
         End Try
         'B / Lister les clauses : Entete ou X :
@@ -130,7 +131,7 @@ Public Class BibleMangusta
         Loop
 
         ' For PV.doc the report is PV_rapport.txt, next to the input file.
-        Dim oFileStream As New FileStream(Me.cFileIn.Replace(".doc", "_rapport.txt"), FileMode.Create, FileAccess.ReadWrite)
+        Dim oFileStream As New FileStream(Path.Combine(Path.GetDirectoryName(Me.cFileIn), Path.GetFileNameWithoutExtension(Me.cFileIn) & "_rapport.txt"), FileMode.Create, FileAccess.ReadWrite)
         Dim oStreamWriter As New StreamWriter(oFileStream)
 
 
@@ -163,11 +164,11 @@ Public Class BibleMangusta
         Dim nNumVariable As Integer = 1
         Dim nDebValeur As Integer
 
-        ' Each pass removes one bookmark start/end pair, so searching from the start again finds
-        ' the next remaining one.
+        ' Each pass removes one bookmark start/end pair, or skips a bookmark that could not be
+        ' handled, and the search then goes on from the current position.
         nDebValeur = nRTF.IndexOf("{\*\bkmkstart")
 
-        Dim nFinValeur As Integer, nFinRtf As Integer, nFinRtfFin As Integer
+        Dim nFinValeur As Integer, nFinRtf As Integer, nFinRtfFin As Integer, nDebRecherche As Integer
         Dim nRtfVariable As String
         Dim nRtfVariableFin As String
         Dim nLienVariableTexte As String
@@ -175,6 +176,7 @@ Public Class BibleMangusta
 
 
         Do While nDebValeur >= 0
+            nDebRecherche = nDebValeur + 1
             Try
 
                 nFinRtf = ModRtf.FinSequenceRtf(nRTF, nDebValeur)
@@ -200,6 +202,7 @@ Public Class BibleMangusta
 
                 'On supprime la variable Mangusta [balise d'ouverture ...fin de bkmk start
                 nRTF = nRTF.Remove(nDebValeur, nFinRtfFin - nDebValeur + 1)
+                nDebRecherche = nDebValeur
 
                 'On ajoute la variable Avance
                 'Un hyperliens par variable
@@ -252,7 +255,7 @@ Public Class BibleMangusta
 
             'suivante
             nNumVariable = nNumVariable + 1
-            nDebValeur = nRTF.IndexOf("{\*\bkmkstart")
+            nDebValeur = nRTF.IndexOf("{\*\bkmkstart", nDebRecherche)
         Loop
 
         ' vérifier si le dernier truc n'est pas lié à l'enregistrement
@@ -436,7 +439,9 @@ Public Class BibleMangusta
         Dim o As New OpenFileDialog
         o.InitialDirectory = "C:\Fichorga\"
         o.ShowHelp = True
-        o.ShowDialog(Me)
+        If o.ShowDialog(Me) = DialogResult.OK Then
+            Me.tbFileIn.Text = o.FileName
+        End If
     End Sub
 
 End Class
