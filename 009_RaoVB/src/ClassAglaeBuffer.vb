@@ -222,9 +222,9 @@ Public Class ClassAglaeBuffer
             Next
             '### remplacement du callBack par le nouveau
             Dim tabVarGene() As String = lstVariables_Buffer.Select(Function(vg) vg.Variable.Nom & "." & vg.Index.Valeur.ToString).ToArray()
-            Dim tabVarRepMem(lstReal.Count) As String
-            Dim tabVarRepval(lstReal.Count) As String
-            Dim tabVarRepEntite(lstReal.Count) As String
+            Dim tabVarRepMem(tabVarGene.Length) As String
+            Dim tabVarRepval(tabVarGene.Length) As String
+            Dim tabVarRepEntite(tabVarGene.Length) As String
 
             Dim Ecb As VariableEvaluationCallback(Of BasicTextStyle) = Nothing
             Dim Ucb As VariableUriCallback(Of BasicTextStyle) = Nothing
