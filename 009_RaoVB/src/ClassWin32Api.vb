@@ -1,16 +1,16 @@
 Public Class ClassWin32Api
 
-   Public Declare Auto Function GetWindowText Lib "user32" (ByVal hwnd As Integer, ByVal lpString As System.Text.StringBuilder, ByRef nMaxCount As Integer) As Integer
+   Public Declare Auto Function GetWindowText Lib "user32" (ByVal hwnd As Integer, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Long
    Public Declare Function GetForegroundWindow Lib "user32" () As Integer
    Public Declare Function BringWindowToTop Lib "user32" (ByVal hwnd As Integer) As Long
    Public Declare Function ShowWindow Lib "user32" (ByVal hwnd As IntPtr, ByVal nCmdShow As Integer) As Long
-   Public Declare Function LockSetForegroundWindow Lib "user32" (ByVal uLockCodeas As Long) As Long
-   Public Declare Function OpenClipboard Lib "user32" (ByVal hwnd As Long) As Long
+   Public Declare Function LockSetForegroundWindow Lib "user32" (ByVal uLockCodeas As Integer) As Integer
+   Public Declare Function OpenClipboard Lib "user32" (ByVal hwnd As Integer) As Integer
    Public Declare Function CloseClipboard Lib "user32" () As Long
    Public Declare Function EmptyClipboard Lib "user32" () As Long
-   Public Declare Function GetFocus Lib "user32" () As Long
-   Public Declare Function SetFocus Lib "user32.dll" (ByVal hwnd As Long) As Long
+   Public Declare Function GetFocus Lib "user32" () As Integer
+   Public Declare Function SetFocus Lib "user32.dll" (ByVal hwnd As Integer) As Integer
    Public Declare Function SetClipboardData Lib "user32" (ByVal uFormat As Integer, ByVal hMem As IntPtr) As Integer
    Public Declare Function RegisterClipboardFormatA Lib "user32" (ByVal lpszFormat As System.Text.StringBuilder) As Integer
    Public Declare Auto Function SetWindowText Lib "user32.dll" (ByVal hwnd As IntPtr, ByVal lpString As String) As Boolean
