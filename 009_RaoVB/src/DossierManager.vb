@@ -359,6 +359,7 @@ Public Class DossierManager
 
                     p.Start()
                     p.WaitForExit()
+                    p.Dispose()
 
                     'Si ouverture avec modif...
 
@@ -374,10 +375,13 @@ Public Class DossierManager
                                     retourWS = wsPortailActe.PutPieceJointe(id, fichierTemp)
                                 ElseIf typeDocument = "mail" Then
                                     retourWS = wsPortailActe.PutMail(id, fichierTemp)
-                                ElseIf typeDocument = "mail" Then
+                                ElseIf typeDocument = "note" Then
                                     retourWS = wsPortailActe.PutNoteDossier(id, fichierTemp)
                                 ElseIf typeDocument = "element" Then
                                     retourWS = wsPortailActe.PutElement(id, fichierTemp)
+                                End If
+                                If Not retourWS Then
+                                    MsgBox("L'enregistrement sur le serveur a échoué. Le fichier modifié est conservé : " & fichierComplet)
                                 End If
                             End If
                             fenDecision.Dispose()
@@ -386,7 +390,7 @@ Public Class DossierManager
 
 
                     Try
-                        If Not (fichierComplet.ToLower.EndsWith(".jpg") OrElse fichierComplet.ToLower.EndsWith(".png") OrElse fichierComplet.ToLower.EndsWith(".msg") OrElse fichierComplet.ToLower.EndsWith(".pdf") OrElse fichierComplet.ToLower.EndsWith(".zip")) Then
+                        If retourWS AndAlso Not (fichierComplet.ToLower.EndsWith(".jpg") OrElse fichierComplet.ToLower.EndsWith(".png") OrElse fichierComplet.ToLower.EndsWith(".msg") OrElse fichierComplet.ToLower.EndsWith(".pdf") OrElse fichierComplet.ToLower.EndsWith(".zip")) Then
                             File.Delete(fichierComplet)
                         End If
                     Catch ex As Exception
