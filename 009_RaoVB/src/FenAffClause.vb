@@ -27,6 +27,14 @@ Public Class FenAffClause
 
     End Sub
 
+    Private Sub FenAffClause_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+
+        If _texteClause IsNot Nothing Then
+            _texteClause.Dispose()
+        End If
+
+    End Sub
+
     Private Sub btnFermer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFermer.Click
 
         Me.Close()
