@@ -37,6 +37,7 @@ Partial Public Class FenCalendrier
 
         ' The field is always rewritten on close, even when no date was picked.
         pTextBox.Text = obj.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        obj.Dispose()
 
     End Sub
 
