@@ -175,7 +175,7 @@ Public Class FenClauseDouble
         Mcdt.Dispose()
         ' Closing only on 7 leaves gRetBeforeClose non-zero, so Closing does not reroute to
         ' validation.
-        If gRetBeforeClose = 7 Then Me.Close()
+        If gRetBeforeClose = 7 Then Me.Close() Else gRetBeforeClose = 0
 
     End Sub
 
