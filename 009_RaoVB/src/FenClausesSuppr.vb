@@ -13,7 +13,13 @@ Public Class FenClausesSuppr
     '************************** REINITIALISE LA PANEL AVEC LES CLAUSES ***********************************
 
     Sub ResetClauses()
+        Dim lCtrls(pnlClauses.Controls.Count - 1) As Control
+        pnlClauses.Controls.CopyTo(lCtrls, 0)
         pnlClauses.Controls.Clear()  ' remet à zéro le contenu du Panel
+        For Each lCtrl As Control In lCtrls
+            lCtrl.Dispose()
+        Next
+        cCurentRtb = Nothing
         cPos = 0
     End Sub
 
