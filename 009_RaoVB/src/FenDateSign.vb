@@ -1,4 +1,5 @@
 Imports Word = Microsoft.Office.Interop.Word
+Imports System.Globalization
 Imports Common.Logging
 
 
@@ -129,6 +130,7 @@ Public Class FenDateSign
         If System.IO.File.Exists(gDtRepName) Then
             lFile = FreeFile()
             FileOpen(lFile, gDtRepName, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
+            Try
             Do Until EOF(lFile)
                 lStr = LineInput(lFile)
                 ' A line holding "<VICD" always counts as the VICD, even if it also holds
@@ -148,7 +150,9 @@ Public Class FenDateSign
                     gVicd = lStr
                 End If
             Loop
+            Finally
             FileClose(lFile)
+            End Try
         End If
 
         '...Si pas de date de report et qu'on a quand meme
@@ -171,7 +175,7 @@ Public Class FenDateSign
                 ' Scanning from 31 down finds compound names before the shorter words they
                 ' contain, so "vingt-deux" gives 22 rather than 20 or 2.
                 For x = 31 To 1 Step -1
-                    If InStr(UCase(gVicd), UCase(gJour(x))) > 0 Then
+                    If InStr(UCase(gVicd).Replace("SEPTEMBRE", ""), UCase(gJour(x))) > 0 Then
                         lIntNumJour = x
                         Exit For
                     End If
@@ -182,7 +186,7 @@ Public Class FenDateSign
             '   contient un nom de mois
             For x = 1 To 12
                 ' The first month name found, in order from January to December, wins.
-                If InStr(UCase(gVicd), UCase(gMois(x))) > 0 Then
+                If CultureInfo.InvariantCulture.CompareInfo.IndexOf(gVicd, gMois(x), CompareOptions.IgnoreCase Or CompareOptions.IgnoreNonSpace) >= 0 Then
                     lIntNumMois = x
                     Exit For
                 End If
@@ -366,6 +370,7 @@ Public Class FenDateSign
         ' The box takes SelectionStart however the calendar was closed, and this text does not go
         ' through ControlerDateSaisie.
         tbDate1.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        ffct.Dispose()
         tbDate2.Focus()
     End Sub
 
@@ -374,6 +379,7 @@ Public Class FenDateSign
         ffct.Location = ffct.PointToClient(tbDate2.PointToScreen(New Point(tbDate2.Size.Width - 2, -50)))
         ffct.ShowDialog()
         tbDate2.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        ffct.Dispose()
         tbDate3.Focus()
     End Sub
 
@@ -382,6 +388,7 @@ Public Class FenDateSign
         ffct.Location = ffct.PointToClient(tbDate3.PointToScreen(New Point(tbDate3.Size.Width - 2, -50)))
         ffct.ShowDialog()
         tbDate3.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        ffct.Dispose()
         tbDate4.Focus()
     End Sub
 
@@ -390,6 +397,7 @@ Public Class FenDateSign
         ffct.Location = ffct.PointToClient(tbDate4.PointToScreen(New Point(tbDate4.Size.Width - 2, -50)))
         ffct.ShowDialog()
         tbDate4.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        ffct.Dispose()
         tbDate5.Focus()
     End Sub
 
@@ -398,6 +406,7 @@ Public Class FenDateSign
         ffct.Location = ffct.PointToClient(tbDate5.PointToScreen(New Point(tbDate5.Size.Width - 2, -50)))
         ffct.ShowDialog()
         tbDate5.Text = ffct.MonthCalendar1.SelectionStart.ToString("dd/MM/yyyy")
+        ffct.Dispose()
     End Sub
 
     ''' <summary>
