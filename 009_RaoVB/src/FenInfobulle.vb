@@ -76,6 +76,7 @@ Public Class FenInfobulle
         lblText.Text = texte
 
         'Start du timer
+        TimerInfobulle.Stop()
         TimerInfobulle.Start()
 
         Me.Show()
