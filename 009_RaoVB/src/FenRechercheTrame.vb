@@ -69,6 +69,10 @@ Public Class FenRechercheTrame
         ' Cleared first so that a new search replaces the previous results instead of adding to
         ' them.
         pnlResultats.ClearListe()
+        If gArbor Is Nothing Then
+            pnlResultats.Rafficher()
+            Return
+        End If
         Dim partieafficher As Boolean = False
 
         Dim menu As Menu
@@ -143,7 +147,11 @@ Public Class FenRechercheTrame
                             For Each ReponseMenu As ReponseMenu In menu.Reponses
                                 reponses &= ReponseMenu.Libelle & vbNewLine
                             Next
-                            pnlResultats.AjouterMenuPartie(menu.Libelle, reponses, False, False, 0, 0, menu.Nom)
+                            If menu.Libelle.IndexOf("~") > 0 Then
+                                pnlResultats.AjouterMenuPartie(menu.Libelle.Substring(0, menu.Libelle.IndexOf("~")), reponses, False, False, 0, 0, menu.Nom)
+                            Else
+                                pnlResultats.AjouterMenuPartie(menu.Libelle, reponses, False, False, 0, 0, menu.Nom)
+                            End If
                         End If 'fin du filtre
 
                     Next
