@@ -28,6 +28,7 @@ Public Class FenRestRao
         Dim NumQuestion As Integer
         Dim Indice As Integer
         Dim tabPos(4) As String
+        Dim TableLue As Boolean = False
         Try
             ' Every node is painted by TrvRestRao_DrawNode, which parses the Tag, so each node
             ' added below needs all five fields.
@@ -41,6 +42,7 @@ Public Class FenRestRao
 
             'Reste rao 
             Indice = gpxRao.VBCClause.VbClauseNb - 1
+            TableLue = True
             tabPos(0) = 0
             tabPos(1) = 0
             tabPos(2) = 0
@@ -201,15 +203,25 @@ Public Class FenRestRao
             TrvRestRao.Nodes.Clear()
             TrvRestRao.Nodes.AddRange(NodeListRestRao)
 
-            Marshal.FreeCoTaskMem(gpxRao.VBCClause.VbClauseTab)
         Catch ex As Exception
 
+        Finally
+            If TableLue Then
+                ' Strings not yet read are freed along with the table.
+                Do Until i > Indice * IntPtr.Size
+                    Marshal.FreeCoTaskMem(Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, i))
+                    i += IntPtr.Size
+                Loop
+                Marshal.FreeCoTaskMem(gpxRao.VBCClause.VbClauseTab)
+            End If
         End Try
 
         ' Plus/minus buttons are hidden, so expanding everything is the only way children become
         ' visible.
         TrvRestRao.ExpandAll()
-        TrvRestRao.SelectedNode = TrvRestRao.Nodes(0)
+        If TrvRestRao.Nodes.Count > 0 Then
+            TrvRestRao.SelectedNode = TrvRestRao.Nodes(0)
+        End If
     End Sub
 
     Private Sub FenRestRao_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
@@ -235,14 +247,16 @@ Public Class FenRestRao
 
         Select Case NodeType
             Case 0
-                Dim fontPartie As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Bold, GraphicsUnit.Point, 0)
-                e.Graphics.FillRectangle(New SolidBrush(e.Node.BackColor), e.Bounds)
-                ' Drops the seven-character "PARTIE-" prefix. Only part headers paint their own
-                ' background.
-                e.Graphics.DrawString(e.Node.Text.Substring(7), fontPartie, New SolidBrush(e.Node.ForeColor), e.Bounds.Left, e.Bounds.Top)
+                Using fontPartie As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Bold, GraphicsUnit.Point, 0), fondBrush As New SolidBrush(e.Node.BackColor), texteBrush As New SolidBrush(e.Node.ForeColor)
+                    e.Graphics.FillRectangle(fondBrush, e.Bounds)
+                    ' Drops the seven-character "PARTIE-" prefix. Only part headers paint their own
+                    ' background.
+                    e.Graphics.DrawString(e.Node.Text.Substring(7), fontPartie, texteBrush, e.Bounds.Left, e.Bounds.Top)
+                End Using
             Case 1
-                Dim fontMenu As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Bold, GraphicsUnit.Point, 0)
-                e.Graphics.DrawString(e.Node.Text, fontMenu, New SolidBrush(e.Node.ForeColor), e.Bounds.Left + 20, e.Bounds.Top)
+                Using fontMenu As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Bold, GraphicsUnit.Point, 0), texteBrush As New SolidBrush(e.Node.ForeColor)
+                    e.Graphics.DrawString(e.Node.Text, fontMenu, texteBrush, e.Bounds.Left + 20, e.Bounds.Top)
+                End Using
             Case 2
                 pos = 0
                 ' Nodes of a menu numbered above zero are shifted 20 pixels further right.
@@ -253,7 +267,9 @@ Public Class FenRestRao
                 If NodeImage = 1 Then
                     e.Graphics.DrawImage(My.Resources.RaoPuceDroite, e.Bounds.Left + 10 + pos, e.Bounds.Top + 4)
                 End If
-                e.Graphics.DrawString(e.Node.Text, TrvRestRao.Font, New SolidBrush(e.Node.ForeColor), e.Bounds.Left + 20 + pos, e.Bounds.Top)
+                Using texteBrush As New SolidBrush(e.Node.ForeColor)
+                    e.Graphics.DrawString(e.Node.Text, TrvRestRao.Font, texteBrush, e.Bounds.Left + 20 + pos, e.Bounds.Top)
+                End Using
             Case 3
                 pos = 0
                 If NodeMenu > 0 Then
@@ -264,10 +280,13 @@ Public Class FenRestRao
                     e.Graphics.DrawImage(My.Resources.LoupeRao, e.Bounds.Left + 25 + pos, e.Bounds.Top)
                 End If
                 If NodeCursif = 1 Then
-                    Dim fontClause As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Italic, GraphicsUnit.Point, 0)
-                    e.Graphics.DrawString(e.Node.Text, fontClause, New SolidBrush(e.Node.ForeColor), e.Bounds.Left + 40 + pos, e.Bounds.Top)
+                    Using fontClause As New Font(TrvRestRao.Font.FontFamily, 9.75, FontStyle.Italic, GraphicsUnit.Point, 0), texteBrush As New SolidBrush(e.Node.ForeColor)
+                        e.Graphics.DrawString(e.Node.Text, fontClause, texteBrush, e.Bounds.Left + 40 + pos, e.Bounds.Top)
+                    End Using
                 Else
-                    e.Graphics.DrawString(e.Node.Text, TrvRestRao.Font, New SolidBrush(e.Node.ForeColor), e.Bounds.Left + 40 + pos, e.Bounds.Top)
+                    Using texteBrush As New SolidBrush(e.Node.ForeColor)
+                        e.Graphics.DrawString(e.Node.Text, TrvRestRao.Font, texteBrush, e.Bounds.Left + 40 + pos, e.Bounds.Top)
+                    End Using
                 End If
 
         End Select
@@ -301,7 +320,7 @@ Public Class FenRestRao
     End Sub
 
     Private Sub TrvRestRao_NodeMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TrvRestRao.NodeMouseClick
-        If e.Node.ToolTipText = "" Then Return
+        If Not e.Node.ToolTipText.StartsWith("CLAUSE-") Then Return
         If MyFenAffClause Is Nothing OrElse MyFenAffClause.IsDisposed Then
             MyFenAffClause = New FenAffClause
         End If
