@@ -95,6 +95,7 @@ Public Class FrDateSign
         If System.IO.File.Exists(gDtRepName) Then
             nfic = FreeFile()
             FileOpen(nfic, gDtRepName, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
+            Try
             While Not EOF(nfic)
                 i = LineInput(nfic)
                 ' Lines with neither tag are kept in file order in gTabDtRep from index 1. Index 0
@@ -125,7 +126,9 @@ Public Class FrDateSign
                     End If
                 End If
             End While
+            Finally
             FileClose(nfic)
+            End Try
         End If
 
         ' Characters 7 to 10 of Now's string form are the year only when the short date format is
@@ -150,7 +153,7 @@ Public Class FrDateSign
                 ' Scans from 31 down so that compound names such as "vingt-deux" (22) match before
                 ' "deux" (2) or "vingt" (20).
                 For x = 31 To 1 Step -1
-                    If InStr(UCase(gVicd), UCase(gJour(x))) > 0 Then
+                    If InStr(UCase(gVicd).Replace(UCase(gMois(9)), ""), UCase(gJour(x))) > 0 Then
                         MyNum = x
                         Exit For
                     End If
@@ -160,7 +163,7 @@ Public Class FrDateSign
             ' If no month name is found, MyNumDt stays 0 and is written as "00". The same holds
             ' for MyNum when no day is found.
             For x = 1 To 12 Step +1
-                If InStr(UCase(gVicd), UCase(gMois(x))) > 0 Then
+                If Globalization.CultureInfo.InvariantCulture.CompareInfo.IndexOf(gVicd, gMois(x), Globalization.CompareOptions.IgnoreCase Or Globalization.CompareOptions.IgnoreNonSpace) >= 0 Then
                     MyNumDt = x
                     Exit For
                 End If
@@ -190,10 +193,9 @@ Public Class FrDateSign
                 Case 4 : TbJour5.Text = MyJour : TbMois5.Text = MyMois : TbAnnee5.Text = MyAnnee
             End Select
 
-            ' This is reset inside the loop, so only the first row is filled with the focus move
-            ' suppressed.
-            gLoadForm = 0
         Next
+        ' This is reset after the loop, so every row is filled with the focus move suppressed.
+        gLoadForm = 0
 
     End Sub
 
@@ -233,8 +235,8 @@ Public Class FrDateSign
                 ' Same yyyymmdd encoding as at load, for example 2021*10000 + 3*100 + 5 =
                 ' 20210305.
                 gTabIntDtRepDate(0) = (MyCal.gDateSignSelect.Year * 10000) + (MyCal.gDateSignSelect.Month * 100) + (MyCal.gDateSignSelect.Day)
-                MyCal.Dispose()
             End If
+            MyCal.Dispose()
         End If
     End Sub
 
@@ -268,8 +270,8 @@ Public Class FrDateSign
                 TbJour2.Text = Format(MyCal.gDateSignSelect.Day, "00") : TbMois2.Text = Format(MyCal.gDateSignSelect.Month, "00") : TbAnnee2.Text = MyCal.gDateSignSelect.Year
                 gTabDtRepDate(1) = "<DTESIG2.1>" & Format(MyCal.gDateSignSelect.Day, "00") & "/" & Format(MyCal.gDateSignSelect.Month, "00") & "/" & MyCal.gDateSignSelect.Year & "</DTESIG2.1>"
                 gTabIntDtRepDate(1) = (MyCal.gDateSignSelect.Year * 10000) + (MyCal.gDateSignSelect.Month * 100) + (MyCal.gDateSignSelect.Day)
-                MyCal.Dispose()
             End If
+            MyCal.Dispose()
 
         End If
     End Sub
@@ -314,8 +316,8 @@ Public Class FrDateSign
                 TbJour3.Text = Format(MyCal.gDateSignSelect.Day, "00") : TbMois3.Text = Format(MyCal.gDateSignSelect.Month, "00") : TbAnnee3.Text = MyCal.gDateSignSelect.Year
                 gTabDtRepDate(2) = "<DTESIG3.1>" & Format(MyCal.gDateSignSelect.Day, "00") & "/" & Format(MyCal.gDateSignSelect.Month, "00") & "/" & MyCal.gDateSignSelect.Year & "</DTESIG3.1>"
                 gTabIntDtRepDate(2) = (MyCal.gDateSignSelect.Year * 10000) + (MyCal.gDateSignSelect.Month * 100) + (MyCal.gDateSignSelect.Day)
-                MyCal.Dispose()
             End If
+            MyCal.Dispose()
         End If
     End Sub
 
@@ -339,8 +341,8 @@ Public Class FrDateSign
                 TbJour4.Text = Format(MyCal.gDateSignSelect.Day, "00") : TbMois4.Text = Format(MyCal.gDateSignSelect.Month, "00") : TbAnnee4.Text = MyCal.gDateSignSelect.Year
                 gTabDtRepDate(3) = "<DTESIG4.1>" & Format(MyCal.gDateSignSelect.Day, "00") & "/" & Format(MyCal.gDateSignSelect.Month, "00") & "/" & MyCal.gDateSignSelect.Year & "</DTESIG4.1>"
                 gTabIntDtRepDate(3) = (MyCal.gDateSignSelect.Year * 10000) + (MyCal.gDateSignSelect.Month * 100) + (MyCal.gDateSignSelect.Day)
-                MyCal.Dispose()
             End If
+            MyCal.Dispose()
         End If
 
     End Sub
@@ -365,8 +367,8 @@ Public Class FrDateSign
                 TbJour5.Text = Format(MyCal.gDateSignSelect.Day, "00") : TbMois5.Text = Format(MyCal.gDateSignSelect.Month, "00") : TbAnnee5.Text = MyCal.gDateSignSelect.Year
                 gTabDtRepDate(4) = "<DTESIG5.1>" & Format(MyCal.gDateSignSelect.Day, "00") & "/" & Format(MyCal.gDateSignSelect.Month, "00") & "/" & MyCal.gDateSignSelect.Year & "</DTESIG5.1>"
                 gTabIntDtRepDate(4) = (MyCal.gDateSignSelect.Year * 10000) + (MyCal.gDateSignSelect.Month * 100) + (MyCal.gDateSignSelect.Day)
-                MyCal.Dispose()
             End If
+            MyCal.Dispose()
         End If
     End Sub
 
