@@ -257,6 +257,8 @@ Public Class LigneRao
             font = New System.Drawing.Font("VERDANA", 9, FontStyle.Regular)
 
             Dim taille_chaine As SizeF = graph.MeasureString(lblQuestion.Text, font)
+            font.Dispose()
+            graph.Dispose()
 
             If taille_chaine.ToSize().Width > Me.Width Then
                 cInfobulleNecessaire = E_InfobulleNecessaire.Oui
@@ -300,8 +302,10 @@ Public Class LigneRao
         Else
             Me.lblQuestion.ForeColor = ModNewRao.KCouleurQuestion
         End If
-        If Me.IsFlag Then
+        If Me.IsFlag AndAlso Not Me.IsAuto Then
             Me.lblReponse.ForeColor = ModNewRao.KCouleurReponseFlag
+        ElseIf Me.Import AndAlso Not Me.IsAuto Then
+            Me.lblReponse.ForeColor = ModNewRao.KCouleurReponseImport
         Else
             Me.lblReponse.ForeColor = ModNewRao.KCouleurReponse
         End If
