@@ -989,7 +989,7 @@ Public Class ListeRao : Inherits UserControl
         Dim lIdx As Integer
         If gRetBeforeClose = 6 Then
             If Not gwNewRao.OngletRaoVisu1.Visible Then
-                If IsMenuInTab(aNomMenu, aNumIdx, lIdx) Then
+                If IsMenuInTab(aNomMenu, aNumIdx, lIdx) AndAlso lIdx > 0 Then
                     ' The preceding entry is split at "-" into name and index, so "MENU-2" gives
                     ' "MENU" and "2". This needs lIdx >= 1 and a "-" in the entry.
                     Dim lNomIdx As String = gTabInsertNomClause(lIdx - 1)
@@ -1068,7 +1068,7 @@ Public Class ListeRao : Inherits UserControl
 
             If gpxRao.VBCIndex.VbNbIdx > 1 Then
                 Dim lIdx As Integer
-                If IsMenuInTab(lLigneIndexOpt.NomMenu.Replace("INDEXA0", "INDEXE").Replace("INDEXA", "INDEXE"), lLigneIndexOpt.NumIdx, lIdx) Then
+                If IsMenuInTab(lLigneIndexOpt.NomMenu.Replace("INDEXA0", "INDEXE").Replace("INDEXA", "INDEXE"), lLigneIndexOpt.NumIdx, lIdx) AndAlso lIdx > 0 Then
                     Dim lNomIdx As String = gTabInsertNomClause(lIdx - 1)
                     Dim lNomMenu As String = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(0)
                     Dim lNumIdx As String = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(1)
@@ -1122,15 +1122,22 @@ Public Class ListeRao : Inherits UserControl
             Dim lIndexACode As Integer = GetINDEXAFCode(gpxRao)
             Dim lIdx As Integer
             If IsMenuInTab(lLigneIndexOpt.NomMenu.Replace("INDEXA0", "INDEXE").Replace("INDEXA", "INDEXE"), 0, lIdx) Then
-                Dim lNomIdx As String = gTabInsertNomClause(lIdx + 1)
-                Dim lNomMenu As String = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(0)
-                Dim lNumIdx As String = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(1)
+                Dim lNomIdx As String = ""
+                Dim lNomMenu As String
+                Dim lNumIdx As String
+                If lIdx + 1 < gTabInsertNomClause.Length Then
+                    lNomIdx = gTabInsertNomClause(lIdx + 1)
+                    lNomMenu = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(0)
+                    lNumIdx = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(1)
+                End If
                 ListeRaoModif.SupprimerMenuIndexApresDe(lLigneIndexOpt.cPartieParent.NumPartie, lLigneIndexOpt.NomMenu, gpxRao.VBCIndex.VbIdxNum)
-                lNomIdx = gTabInsertNomClause(lIdx - 1)
-                lNomMenu = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(0)
-                lNumIdx = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(1)
-                gNewLastMenuRao = lNomMenu
-                gNewLastIndexRao = lNumIdx
+                If lIdx > 0 Then
+                    lNomIdx = gTabInsertNomClause(lIdx - 1)
+                    lNomMenu = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(0)
+                    lNumIdx = lNomIdx.Split(New String() {"-"}, StringSplitOptions.None)(1)
+                    gNewLastMenuRao = lNomMenu
+                    gNewLastIndexRao = lNumIdx
+                End If
             End If
 
             ResetFlgLastDtIndexaNumICode(gpxRao, lIndexACode)
@@ -1153,7 +1160,9 @@ Public Class ListeRao : Inherits UserControl
     End Sub
 
     Public Sub ClearAllChildControls(pParent As Control)
-        For Each lControle As Control In pParent.Controls
+        Dim lControles(pParent.Controls.Count - 1) As Control
+        pParent.Controls.CopyTo(lControles, 0)
+        For Each lControle As Control In lControles
             If TypeOf (lControle) Is ILigneRao Then
                 Dim lLigneRao As ILigneRao = lControle
                 lLigneRao.ClearControl()
