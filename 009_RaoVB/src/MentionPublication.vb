@@ -427,8 +427,8 @@ Public Class Ref_Renouv_Inscription_2009Type
     ''' The element name picks the class on reading, and the runtime class of Item picks the
     ''' element on writing.
     ''' </summary>
-    <XmlElement("reference-ref-type1", GetType(Ref1_Type)),
-     XmlElement("reference-ref-type2", GetType(Ref2_Type))>
+    <XmlElement("reference-ref-type1", GetType(Ref1_2009Type)),
+     XmlElement("reference-ref-type2", GetType(Ref2_2009Type))>
     Public Item As Object
 End Class
 
