@@ -144,23 +144,27 @@ Module Mod6emeSens
     ''' HideFen6emeSens sets cExitThread.
     ''' </summary>
     Private Sub ShowMeThread(pRect As Rectangle)
-        If gwFen6emeSens Is Nothing Then
-            gwFen6emeSens = New Fen6emeSens()
+        Dim lFen As Fen6emeSens = gwFen6emeSens
+        If lFen Is Nothing Then
+            lFen = New Fen6emeSens()
+            gwFen6emeSens = lFen
         End If
-        ModWindows.SetParent(gwFen6emeSens.Handle, gwNewRao.OngletRaoModif1.pnlQuestionRao.Handle)
+        ModWindows.SetParent(lFen.Handle, gwNewRao.OngletRaoModif1.pnlQuestionRao.Handle)
 
-        gwFen6emeSens.Show()
-        While cExitThread = False
+        lFen.Show()
+        While cExitThread = False AndAlso gwFen6emeSens Is lFen
             Windows.Forms.Application.DoEvents()
         End While
+        lFen.Close()
+        lFen.Dispose()
+        If gwFen6emeSens Is lFen Then
+            gwFen6emeSens = Nothing
+        End If
     End Sub
 
     Public Sub HideFen6emeSens()
-        If gwFen6emeSens IsNot Nothing Then
-            gwFen6emeSens.Hide()
-            gwFen6emeSens = Nothing
-            cExitThread = True
-        End If
+        cExitThread = True
+        gwFen6emeSens = Nothing
     End Sub
 
 End Module
