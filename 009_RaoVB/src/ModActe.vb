@@ -55,10 +55,12 @@ Partial Module ModActe
 
             DoLoopVisuActe()
 
-            ' The local copy is deleted only after DoLoopVisuActe returns. Any exception in
-            ' this block skips the deletion and is swallowed.
+            ' The local copy is deleted after DoLoopVisuActe returns. Any exception in this
+            ' block is traced and the deletion is attempted again.
             KillSecure(gActeName)
-        Catch
+        Catch ex As Exception
+            WriteTrace("ERREUR VisuActeUI : ", ex)
+            KillSecure(gActeName)
         End Try
         ' Word is closed without saving only when no other document is still open in it.
         If gMonWord.Documents.Count = 0 Then
@@ -116,7 +118,9 @@ Partial Module ModActe
             DoLoopVisuActe()
 
             KillSecure(gActeName)
-        Catch
+        Catch ex As Exception
+            WriteTrace("ERREUR VisuActe : ", ex)
+            KillSecure(gActeName)
         End Try
         If gMonWord.Documents.Count = 0 Then
             gMonWord.Quit(False)
@@ -209,7 +213,7 @@ Partial Module ModActe
                         If gRetBeforeClose = System.Windows.Forms.DialogResult.Yes Then
                             gCmdArgs(1) = "BLOCAGE"
                         ElseIf gRetBeforeClose = System.Windows.Forms.DialogResult.Cancel Then
-                            DeBlocageActe(aActeName)
+                            SDosFileDeleteFtp(vNomFic)
                             BlocageActe(aActeName)
                         End If
                     End If
@@ -416,9 +420,9 @@ Partial Module ModActe
 
                         If aInOut = 2 Then
                             Dim vIndexProc As Integer
-                            ' Newest records sit at index 0, so scanning from the end stamps
-                            ' the exit on the oldest record with the same Pid and file.
-                            For vIndexProc = Acces.Utilisateurs(vIndex).Proc.Length - 1 To 0 Step -1
+                            ' Newest records sit at index 0, so scanning from the start stamps
+                            ' the exit on the newest record with the same Pid and file.
+                            For vIndexProc = 0 To Acces.Utilisateurs(vIndex).Proc.Length - 1
                                 If Acces.Utilisateurs(vIndex).Proc(vIndexProc).Pid = vPid And Acces.Utilisateurs(vIndex).Proc(vIndexProc).File = aActeName Then
                                     Acces.Utilisateurs(vIndex).Proc(vIndexProc).Sortie = Format(Now, "dd/MM/yyyy HH:mm:ss")
                                     ' Any value other than -1 stops the add below from adding a
@@ -511,6 +515,7 @@ Partial Module ModActe
                 gIdAsp, _
                 False)
         Catch ex As Exception
+            WriteTrace("ERREUR WriteAcess : ", ex)
         End Try
 
     End Sub
