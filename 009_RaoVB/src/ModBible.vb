@@ -404,6 +404,8 @@ Friend Module ModBible
                 End If
             Catch e As Exception
                 ModTrace.WriteTrace("ERREUR Reintégration clause perso : " & e.Message & e.StackTrace)
+            Finally
+                pProcessBible.Dispose()
             End Try
         End If
     End Sub
@@ -440,7 +442,9 @@ Friend Module ModBible
             ReDim varval(-1)
 
             'New version 1.7.0
-            tmpLine = res.Substring(strPos, res.IndexOf(vbCrLf, strPos) - strPos)
+            Dim posFinLigne As Integer = res.IndexOf(vbCrLf, strPos)
+            If posFinLigne < 0 Then posFinLigne = res.Length
+            tmpLine = res.Substring(strPos, posFinLigne - strPos)
 
             posdroiteA = res.IndexOf(">#", strPos + 2)
             NomSousArbo = res.Substring(strPos + 2, posdroiteA - strPos - 2)
@@ -590,8 +594,9 @@ Friend Module ModBible
                     End If
                     posdroiteA = tmpStr.IndexOf("µ", x)
 
+                    tmpLine = tmpStr.Substring(x + 1, posdroiteA - x - 1)
                     tmpStr = tmpStr.Remove(x, posaccoA - x + NomSousArbo.Length + 3)
-                    tmpStr = tmpStr.Insert(x, tmpStr.Substring(x + 1, posdroiteA - x - 1) & accos)
+                    tmpStr = tmpStr.Insert(x, tmpLine & accos)
                     posaccoA = tmpStr.IndexOf(NomSousArbo & "_I%")
 
                 Loop
@@ -599,6 +604,7 @@ Friend Module ModBible
             ' The include line is replaced up to, but not including, its CRLF, and the search
             ' restarts from the top.
             posdroiteA = res.IndexOf(vbCrLf, strPos + 2)
+            If posdroiteA < 0 Then posdroiteA = res.Length
             res = res.Remove(strPos, posdroiteA - strPos)
             res = res.Insert(strPos, tmpStr)
             strPos = res.IndexOf("#<")
@@ -620,18 +626,20 @@ Friend Module ModBible
 
     ''' <summary>
     ''' Keeps the unexpanded outline as "_snoc.txt" and writes the expanded one under the original
-    ''' name. File.Move throws if the target exists, hence the delete first. Any error is swallowed,
-    ''' leaving the files as they were at that point.
+    ''' name. File.Move throws if the target exists, hence the delete first. An error is traced, and
+    ''' after the move the saved copy is put back under the original name.
     ''' </summary>
     Public Sub InsertSousArbor()
 
         Dim objFact As New Factorisation
+        Dim deplace As Boolean = False
         Try
             If System.IO.File.Exists(gArboFileName.Replace(".txt", "_snoc.txt")) Then
                 System.IO.File.Delete(gArboFileName.Replace(".txt", "_snoc.txt"))
             End If
 
             System.IO.File.Move(gArboFileName, gArboFileName.Replace(".txt", "_snoc.txt"))
+            deplace = True
 
             Dim ActoTxtLoc As String = GetFic(gArboFileName.Replace(".txt", "_snoc.txt"))
 
@@ -639,7 +647,8 @@ Friend Module ModBible
 
             SetFic(gArboFileName, ActoTxtLoc)
         Catch ex As Exception
-
+            ModTrace.WriteTrace("InsertSousArbor : " & ex.Message)
+            If deplace Then System.IO.File.Copy(gArboFileName.Replace(".txt", "_snoc.txt"), gArboFileName, True)
         End Try
 
     End Sub
