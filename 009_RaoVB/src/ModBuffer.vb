@@ -251,6 +251,8 @@ Module ModBuffer
                     If gNewLastMenuRao <> gNewCurentMenuRaoBuff Or gNewLastIndexRao <> gNewCurentIndexRaoBuff Then
                         BufferToDoc()
                         OuvrirBuffer()
+                        gBufferTabFont = blocTabFontTable
+                        gBufferListTable = blocListTable
                         gNewLastMenuRaoBuff = gNewLastMenuRao
                         gNewLastIndexRaoBuff = gNewLastIndexRao
                     End If
@@ -455,7 +457,7 @@ Module ModBuffer
             ' table.
             iIndEndTbl = aBlocRtf.IndexOf("{\*\listoverridetable")
             iIndEndTbl = FinSequenceRtf(aBlocRtf, iIndEndTbl)
-            aBlocRtf = aBlocRtf.Remove(iIndBegTbl, iIndEndTbl - iIndBegTbl)
+            aBlocRtf = aBlocRtf.Remove(iIndBegTbl, iIndEndTbl - iIndBegTbl + 1)
             aBlocRtf = aBlocRtf.Insert(iIndBegTbl, aListTable)
         End If
 
