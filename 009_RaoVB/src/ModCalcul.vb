@@ -61,6 +61,7 @@ Module ModCalcul
         fmtc.CharacterFormatting.Visible = False
         sect.TrailingFormat = fmtc
         sect.AppendTextParagraph()
+        Dim aNbParaInit As Integer = sect.Paragraphs.Count()
 
         fmt = rtf.Header.StyleSheet.BuiltInStyles.Normal.InstantiateFormat
         fmt.CharacterFormatting.Visible = True
@@ -601,7 +602,7 @@ Module ModCalcul
         Next m
 
         ' When nothing was written to the section, everything loaded is shown in a single table.
-        If Authentic.Utile.EnumerableEx.IsEmpty(sect.Paragraphs) Then
+        If sect.Paragraphs.Count() = aNbParaInit Then
             Call GetOneCadastreFrt(rtf, arVBATabMotClef1, arVBATabMotClef2, arVBATabMotClef3, aRacineVar, aCentaireVar, aFinVar)
         End If
 
