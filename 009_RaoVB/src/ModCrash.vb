@@ -29,9 +29,11 @@ Module ModCrash
         End If
 
         ' Takes the text between the first "_" and the next ".", so "AC_1234.doc" gives "1234".
-        ' With no "." after the "_", Substring throws here, outside the Try.
+        ' With no "." after the "_", the whole text after the "_" is taken.
         Dim sIjja As String = aDocName.Substring(aDocName.IndexOf("_") + 1)
-        sIjja = sIjja.Substring(0, sIjja.IndexOf("."))
+        If sIjja.IndexOf(".") >= 0 Then
+            sIjja = sIjja.Substring(0, sIjja.IndexOf("."))
+        End If
 
         sFileClientMod = "C:\Pelvimex\Authentic\Fichiers\Fparam" + sIjja + ".txt"
         If Not System.IO.File.Exists(sFileClientMod) Then
@@ -74,8 +76,8 @@ Module ModCrash
         If iStep = 1 Then
 
             gRaoTermo.ShowMe("Transfert en cours...")
-            ' Any exception here silently skips every remaining step. HideMe and DeInitGlo still
-            ' run afterwards.
+            ' Any exception here skips every remaining step; it is logged and reported. HideMe and
+            ' DeInitGlo still run afterwards.
             Try
 
                 gRaoTermo.ProgressBar1.Increment(10)
@@ -122,6 +124,7 @@ Module ModCrash
                         Dim viNumBte, viIndexBte As Integer
                         Dim vsName, vsValSTK As String
 
+                        Try
                         For viIndexBte = 0 To viNbVar - 1
                             Dim lsValVarAllBlocNames(0) As String
                             Dim lsValVarAllBlocRetours(0) As String
@@ -130,6 +133,7 @@ Module ModCrash
 
                             ' Entries are read 16 bytes apart, so entry 3 is read at offset 48.
                             pvVarBlo = Marshal.ReadIntPtr(pxTabVarVar, viIndexBte * viLongMaxMsg)
+                            Try
                             vsBte = Marshal.PtrToStringAnsi(pvVarBlo)
                             ' The first three characters must be numeric. Otherwise CInt throws
                             ' and the outer Catch ends the whole transfer.
@@ -151,6 +155,15 @@ Module ModCrash
                             End If
                             ' Both the strings and the table are released with FreeCoTaskMem, so
                             ' they must come from the COM task allocator.
+                            Finally
+                            If Not pvVarBlo.Equals(IntPtr.Zero) Then
+                                System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pvVarBlo)
+                            End If
+                            End Try
+                        Next
+                        Finally
+                        For viIndexBte = viIndexBte + 1 To viNbVar - 1
+                            pvVarBlo = Marshal.ReadIntPtr(pxTabVarVar, viIndexBte * viLongMaxMsg)
                             If Not pvVarBlo.Equals(IntPtr.Zero) Then
                                 System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pvVarBlo)
                             End If
@@ -158,6 +171,7 @@ Module ModCrash
                         If Not pxTabVarVar.Equals(IntPtr.Zero) Then
                             System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pxTabVarVar)
                         End If
+                        End Try
                     End If
                 Next
 
@@ -212,12 +226,14 @@ Module ModCrash
                 gRaoTermo.ProgressBar1.Increment(10)
 
             Catch ex As Exception
+                log.Error("MakeRaoTransfert", ex)
+                MsgBox("Le transfert sur le serveur a échoué." + vbCrLf + ex.Message, vbOKOnly + vbCritical, "Authen.tic")
             End Try
 
             gRaoTermo.HideMe()
-            Call DeInitGlo()
 
         End If
+        Call DeInitGlo()
 
     End Sub
 
