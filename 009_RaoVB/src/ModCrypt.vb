@@ -23,11 +23,13 @@ Module ModCrypt
 
         Try
 
-            Dim vbfs As New FileStream(aFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-            Dim vbBin As New BinaryReader(vbfs)
-            ' A length above Int32.MaxValue overflows CInt, and the function then returns "".
-            vbTabByte = vbBin.ReadBytes(CInt(vbfs.Length))
-            vbBin.Close() : vbfs.Close()
+            Using vbfs As New FileStream(aFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Using vbBin As New BinaryReader(vbfs)
+                    ' A length above Int32.MaxValue overflows CInt, and the function then returns "".
+                    vbTabByte = vbBin.ReadBytes(CInt(vbfs.Length))
+                    vbBin.Close() : vbfs.Close()
+                End Using
+            End Using
 
             vbTabCrypte = oMD5.ComputeHash(vbTabByte)
             oMD5.Clear()
