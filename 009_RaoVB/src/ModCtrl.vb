@@ -116,12 +116,13 @@ Module ModCtrl
             End If
         End If
 
-        ' This replaces the 1 set for a questionnaire change. That change then survives only
-        ' through gIsCtrlToDo and the message text.
-        giTypeBad = VBCIsSameInterBien(gpxGlo)
+        ' A non-zero inter-property type replaces the 1 set for a questionnaire change. A zero
+        ' result leaves giTypeBad as it is.
+        Dim liTypeInter As Integer = VBCIsSameInterBien(gpxGlo)
+        If (liTypeInter > 0) Then giTypeBad = liTypeInter
 
 
-        If (giTypeBad > 0) Then
+        If (liTypeInter > 0) Then
             gIsCtrlToDo = 1
 
             'type 1= personne physique 
@@ -136,7 +137,7 @@ Module ModCtrl
             '*************************************************************************************************************************************************************************************************
 
 
-            Select Case giTypeBad
+            Select Case liTypeInter
                 ' Types 1, 3, 5 and 7 are reported as clients, 2 and 6 as properties, and 4 as
                 ' file-based choices. Other values add no text.
                 Case 1, 3, 5, 7
@@ -339,7 +340,7 @@ Module ModCtrl
             ' entry with the same name is blanked.
             Do While Not (liDepIdx < 0)
                 gVBATabDepNomVar(liDepIdx) = ""
-                liDepIdx = Array.IndexOf(gVBATabDepNomVar, aVBATabNomVar(liIdx))
+                liDepIdx = Array.IndexOf(gVBATabDepNomVar, aVBATabNomVar(liIdx), liDepIdx + 1)
             Loop
         Next
 
