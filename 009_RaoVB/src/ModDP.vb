@@ -33,7 +33,7 @@ Module ModDP
         Dim asPathDs As String
         Dim asPathExe As String
 
-        Dim oApp As New System.Diagnostics.Process
+        Using oApp As New System.Diagnostics.Process
 
         ' Recup chemin conf DP
         ' ---------------------
@@ -69,6 +69,7 @@ Module ModDP
         oApp.StartInfo.Arguments = asPostDP
         ' Start returns at once. This routine does not wait for the tool to finish.
         oApp.Start()
+        End Using
 
     End Sub
 
@@ -418,10 +419,10 @@ Module ModDP
         For i = 0 To gTabInsertNomClause.Length - 1
             If gTabInsertNomClause(i).IndexOf("INTDP" & aNumDp) >= 0 Then
                 Try
-                    ' The macro receives the matching entry and the one after it. The entry is
-                    ' removed from the table only if the macro call does not throw. Errors are
-                    ' swallowed.
-                    gMonWord.Run("RaoSupprIntDp", gTabInsertNomClause(i), gTabInsertNomClause(i + 1))
+                    ' The macro receives the matching entry and the one after it, or an empty
+                    ' string when there is none. The entry is removed from the table only if the
+                    ' macro call does not throw. Errors are swallowed.
+                    gMonWord.Run("RaoSupprIntDp", gTabInsertNomClause(i), If(i + 1 < gTabInsertNomClause.Length, gTabInsertNomClause(i + 1), ""))
                     RemoveAddinInTab(gTabInsertNomClause(i))
                 Catch ex As Exception
 
