@@ -204,6 +204,7 @@ Module ModDS
             If iNbActes > 0 Then
                 log.Info("Export INT_xxx, new export=" & My.MySettings.Default.OptionNewExportINTSUC.ToString & " Aglae=" & gRaoAglaeProvider.Activated.ToString & " Arbor=" & gArboFileName)
                 For id = 0 To iNbActes - 1
+                  Try
                     log.Info("Export INT_" & aTabNumActe(id))
 
                     ' The clipboard path is taken only when the option is on, Aglae is activated
@@ -264,7 +265,7 @@ Module ModDS
                                     ' The first font table in the new clause is swapped for the
                                     ' document's own, so the \fN numbers in the copied text point
                                     ' to the same fonts. If the new clause has no "{\fonttbl",
-                                    ' Remove throws and the export stops at the Catch.
+                                    ' Remove throws and the export of this clause stops at the Catch.
                                     iCptIntDeb = strSauvDocWordRtf.IndexOf("{\fonttbl")
                                     iCptIntFin = FinSequenceRtf(strSauvDocWordRtf, iCptIntDeb)
                                     strFicTampon = strSauvDocWordRtf.Substring(iCptIntDeb, iCptIntFin - iCptIntDeb)
@@ -312,6 +313,10 @@ Module ModDS
                             End If
                         End If
                     End If 'If reponse <> 999 else
+                  Catch exInt As Exception
+                    log.Error("Export INT_" & aTabNumActe(id) & " : " & exInt.Message)
+                    WriteTrace(exInt.Message)
+                  End Try
                 Next
 
             End If
