@@ -130,9 +130,9 @@ Module ModDV
             ' below.
             If gTabInsertNomClause(vIdx).IndexOf("INTDV" & aNumDp) >= 0 Then
                 Try
-                    ' The entry after the match is the macro's second argument; RemoveAddinInTab
-                    ' runs only if the macro does not throw.
-                    gMonWord.Run("RaoSupprIntDp", gTabInsertNomClause(vIdx), gTabInsertNomClause(vIdx + 1))
+                    ' The entry after the match, or an empty string when there is none, is the
+                    ' macro's second argument; RemoveAddinInTab runs only if the macro does not throw.
+                    gMonWord.Run("RaoSupprIntDp", gTabInsertNomClause(vIdx), If(vIdx + 1 < gTabInsertNomClause.Length, gTabInsertNomClause(vIdx + 1), ""))
                     RemoveAddinInTab(gTabInsertNomClause(vIdx))
                 Catch ex As Exception
                 End Try
