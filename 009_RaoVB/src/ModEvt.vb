@@ -770,7 +770,7 @@ Partial Module ModEvt
             For i = 0 To j
                 ' maj du tableau de dépendances
                 If lTabNomVar(i)(0) = ":" Then
-                    Dim id As Integer = Array.IndexOf(Of String)(gVBATabDepNomVar, lTabNomVar(i))
+                    Dim id As Integer = If(gVBATabDepNomVar Is Nothing, -1, Array.IndexOf(Of String)(gVBATabDepNomVar, lTabNomVar(i)))
 
                     If id = -1 Then
                         If gVBATabDepNomVar Is Nothing Then

@@ -71,7 +71,7 @@ Partial Module ModSProd
                                 ' the list never holds duplicates.
                                 If lVTabDepNomVar(i)(0) = ":" Then
 
-                                    j = Array.IndexOf(gVBATabDepNomVar, lVTabDepNomVar(i))
+                                    j = If(gVBATabDepNomVar Is Nothing, -1, Array.IndexOf(gVBATabDepNomVar, lVTabDepNomVar(i)))
                                     If j = -1 Then
                                         If gVBATabDepNomVar Is Nothing Then
                                             j = 0
