@@ -53,9 +53,8 @@ Module ModExcel
                     Catch ex As Exception
                         ' A failed reactivation is not reported. Execution continues below and
                         ' opens the file in a new Excel instance.
-                        gMonWord = Nothing
-                        gMonWordManager?.Dispose()
-                        gMonWordManager = Nothing
+                        gExcelDoc = Nothing
+                        gMonExcel = Nothing
                     End Try
                 End If
             End If
@@ -94,16 +93,20 @@ Module ModExcel
             If IO.File.Exists(lExcelFile) Then
 
                 ' A non-empty gCmdArgs(1) opens the workbook read-only without updating links.
-                ' Open errors are swallowed here.
+                ' Open errors close Excel and are passed on to the outer handler.
                 If (gCmdArgs(1) <> "") Then
                     Try
                         gMonDocExcel = gMonExcel.Workbooks.Open(lExcelFile, False, True)
                     Catch ex As Exception
+                        gMonExcel.Quit()
+                        Throw
                     End Try
                 Else
                     Try
                         gMonDocExcel = gMonExcel.Workbooks.Open(lExcelFile)
                     Catch ex As Exception
+                        gMonExcel.Quit()
+                        Throw
                     End Try
                 End If
             Else
