@@ -43,6 +43,7 @@ Module ModFile
 
             FileClose(lgFile)
         Catch
+            FileClose(lgFile)
         End Try
     End Sub
     '-----------------------------------------------------------  FIN FichierToTabStr
@@ -157,6 +158,8 @@ Module ModFile
         monProcess.StartInfo.CreateNoWindow = True
         monProcess.Start()
         monProcess.WaitForExit()
+        Retour = monProcess.ExitCode
+        monProcess.Dispose()
 
         WriteTrace("  copy : " & SrcFile & " - " & DestFile & " - retour : " & Retour.ToString)
 
@@ -279,6 +282,7 @@ Module ModFile
 
         Catch ex As Exception
             ' on laisse renvoyer une chaine vide en cas d'impossibilité d'écriture
+            log.Error("AppendFic : échec d'écriture du fichier " & aRefAddr, ex)
         End Try
 
         Return lsStrFic
@@ -312,6 +316,7 @@ Module ModFile
 
         Catch ex As Exception
             ' on laisse renvoyer une chaine vide en cas d'impossibilité d'écriture
+            log.Error("SetFic : échec d'écriture du fichier " & aRefAddr, ex)
         End Try
 
         Return lsStrFic
