@@ -364,7 +364,9 @@ Module ModFtp
             lsFichier = AspFormatCheminContainers(lsFichier)
         End If
 
-        gAsp.GetFile(lsFichier, lsRepDest, CType(CInt(OptEdition), Asp.ModAsp.E_ASP_ZONE), gIdAsp, False)
+        If Not gAsp.GetFile(lsFichier, lsRepDest, CType(CInt(OptEdition), Asp.ModAsp.E_ASP_ZONE), gIdAsp, False) Then
+            cr = -1
+        End If
 
         Return cr
     End Function

@@ -159,6 +159,7 @@ Public Class PortailTests
         Assert.Equal(0, New Pilote().Lancer("FTPGETFILE|/racine|||" & Fichiers & "Plan.txt|/racine/Pelvimex/Dossiers/container1/dossier18/Plan.txt"))
 
         Assert.Equal("plan cadastral", File.ReadAllText(Fichiers & "Plan.txt"))
+        Assert.Equal(-1, New Pilote().Lancer("FTPGETFILE|/racine|||" & Fichiers & "Absent.txt|/racine/Pelvimex/Dossiers/container1/dossier18/Absent.txt"))
     End Sub
 
     <Fact>
