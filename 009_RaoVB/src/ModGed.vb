@@ -31,7 +31,7 @@ Module ModGed
           LitIni = lSource.Substring(lPos1 + 1, lPos2 - lPos1 - 1)
         Else
           lPos2 = lSource.IndexOf(vbCrLf, lPos1)
-          LitIni = lSource.Substring(lPos1, lPos2 - lPos1 - 1)
+          LitIni = lSource.Substring(lPos1, lPos2 - lPos1)
         End If
         Return LitIni
       End If
@@ -56,8 +56,9 @@ Module ModGed
     lStreamR.Close()
     lPos = lSource.IndexOf("[" & aSectionName & "]")
     If lPos >= 0 Then
-      lPos1 = lSource.IndexOf(aKeyName, lPos)
-      If lPos1 >= 0 Then
+      lPos1 = lSource.IndexOf(vbCrLf & aKeyName & "=", lPos)
+      Dim lPosFin As Integer = lSource.IndexOf(vbCrLf & "[", lPos)
+      If lPos1 >= 0 AndAlso (lPosFin < 0 OrElse lPos1 < lPosFin) Then
         lPos1 = lSource.IndexOf("=", lPos1)
         lPos2 = lSource.IndexOf(vbCrLf, lPos1)
         ' The value spans from after "=" to the next CRLF, so the line must end with CRLF.
@@ -165,6 +166,8 @@ Module ModGed
               lVCalc = lVarVNom1(1) & " " & lVarVNom1(3)
             Case "3"
               lVCalc = lVarVNom1(1) & " " & lVarVNom1(2) & " - " & lVarVNom1(3)
+            Case Else
+              lVCalc = ""
           End Select
 
           Interve = Interve & lVarVNom1(4) & " partie " & I - 5 & " " & lVCalc & " ; "
@@ -184,6 +187,8 @@ Module ModGed
           ' Property class is I - 14 (1 to 9). For example, I = 15 and J = 1 builds ":1B_40.1".
           lVarCNom1(0) = ":" & I - 14 & "B_40." & J
           lVarCNom1(1) = ":" & I - 14 & "B_2." & J
+
+          VBGetTabVarFromC(lVarCNom1, lVarCValC1, lVarVNom1, lVarVVal1, 0, 1)
 
           Interve = Interve & "Bien classe " & I - 14 & " - " & lVarVNom1(0) & " (" & lVarVNom1(1) & ") ;"
         Next
@@ -208,10 +213,10 @@ Module ModGed
     Dim Clerc As String
     Dim Notaire As String
     Dim Operateur As String
-    Dim Bureau As String
+    Dim Bureau As String = ""
     Dim Notaire2 As String
-    Dim NumRep As String
-    Dim RensComp As String
+    Dim NumRep As String = ""
+    Dim RensComp As String = ""
     Dim Interve As String
     Dim CRed As String
     Dim AppliEasy As String
@@ -267,11 +272,14 @@ Module ModGed
     Dim lStreamR As New StreamReader(lStream)
     Dim Ligne As String
 
-    While lStreamR.Peek >= 0
-      Ligne = lStreamR.ReadLine
-      SDosFileRecupFtp(Ligne)
-    End While
-    lStreamR.Close()
+    Try
+      While lStreamR.Peek >= 0
+        Ligne = lStreamR.ReadLine
+        SDosFileRecupFtp(Ligne)
+      End While
+    Finally
+      lStreamR.Close()
+    End Try
 
 
     Dim p As New Process()
