@@ -246,11 +246,12 @@ Module ModGlo
                 Dim lDateLocale = New FileInfo(fileName).LastWriteTime
                 Dim MD5LocalVersion = CrypterEnMd5(fileName)
                 Try
-                    Dim fs As Stream = File.Open(ldLocal & "\" & infosFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                    Dim sr As New StreamReader(fs)
-                    ldMtime = DateTime.ParseExact(sr.ReadLine(), "dd\/MM\/yyyy HH:mm:ss", Nothing)
-                    MD5VersionFtp = sr.ReadLine()
-                    sr.Close()
+                    Using fs As Stream = File.Open(ldLocal & "\" & infosFileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                        Dim sr As New StreamReader(fs)
+                        ldMtime = DateTime.ParseExact(sr.ReadLine(), "dd\/MM\/yyyy HH:mm:ss", Nothing)
+                        MD5VersionFtp = sr.ReadLine()
+                        sr.Close()
+                    End Using
                     ' Suppression du fichier infos en local
                     File.Delete(ldLocal & "\" & infosFileName)
                 Catch exp As Exception
@@ -955,11 +956,15 @@ Module ModGlo
             Dim lpType As IntPtr
             Dim lpFormat As IntPtr
 
-            ' Only the name slot of each entry is filled here. This string is released in the
-            ' read-back loop through the pointer found at offset 0.
+            ' Only the name slot of each entry gets a string here; the other three are set to
+            ' null. This string is released in the read-back loop through the pointer found at
+            ' offset 0.
             lpLongeur = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(aVBATabNomVar(lInd))                       'Allocation pour le nom de variable
 
             System.Runtime.InteropServices.Marshal.WriteIntPtr(lpTabTraVar, lInd * lSizeOfContact, lpLongeur)          'Copie du pointeur sur le tableau en C
+            System.Runtime.InteropServices.Marshal.WriteIntPtr(lpTabTraVar, lInd * lSizeOfContact + IntPtr.Size, IntPtr.Zero)
+            System.Runtime.InteropServices.Marshal.WriteIntPtr(lpTabTraVar, lInd * lSizeOfContact + 2 * IntPtr.Size, IntPtr.Zero)
+            System.Runtime.InteropServices.Marshal.WriteIntPtr(lpTabTraVar, lInd * lSizeOfContact + 3 * IntPtr.Size, IntPtr.Zero)
         Next
 
         VBTabVarChain.VbNbVar = lNbVar                      'Copie De la longueur en C
@@ -1006,7 +1011,7 @@ Module ModGlo
             aVBATabEtatVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpEtatVar)          'Recupération de la chaine ds le tblx fctx
             aVBATabValVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpValVar)          'Recupération de la chaine ds le tblx fctx
             ' With aInTxt = 0 each CRLF in a value becomes the RTF paragraph marker "\par ".
-            If aInTxt = 0 Then
+            If aInTxt = 0 AndAlso aVBATabValVar(lInd) IsNot Nothing Then
                 aVBATabValVar(lInd) = aVBATabValVar(lInd).Replace(vbCrLf, "\par ")
             End If
             aVBATabIdVar(lInd) = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(lpIdVar)          'Recupération de la chaine ds le tblx fctx
