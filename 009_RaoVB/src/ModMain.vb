@@ -521,14 +521,14 @@ Module ModMain
                     Exit Sub
                 End If
             End If
-            If wName.Substring(0, 3) = "SP_" And giTypeProd = 1 Then
+            If Left(wName, 3) = "SP_" And giTypeProd = 1 Then
                 If gWordEvt = 0 Then
                     gDocSaved = CType(Doc.Saved, Integer)
                     gCurrentDoc = Doc
                     gWordEvt = 2
                 End If
             End If
-            If wName.Substring(0, 3) = "AV_" And giTypeProd = 2 Then
+            If Left(wName, 3) = "AV_" And giTypeProd = 2 Then
                 If gWordEvt = 0 Then
                     gDocSaved = CType(Doc.Saved, Integer)
                     gCurrentDoc = Doc
@@ -537,13 +537,13 @@ Module ModMain
             End If
             ' Any other product document closing sets -1 rather than 2, and only when no branch
             ' above has already set the flag.
-            If wName.Substring(0, 3) = "AV_" Or wName.Substring(0, 3) = "SP_" _
-            Or wName.Substring(0, 3) = "RE_" Or wName.Substring(0, 3) = "DE_" _
-            Or wName.Substring(0, 4) = "PVI_" Or wName.Substring(0, 4) = "PV2_" _
-            Or wName.Substring(0, 4) = "PV3_" Or wName.Substring(0, 4) = "PV4_" _
-            Or wName.Substring(0, 4) = "INS_" Or wName.Substring(0, 6) = "S_INS_" _
-            Or wName.Substring(0, 4) = "REN_" _
-            Or wName.Substring(0, 4) = "RGA_" Or wName.Substring(0, 4) = "RGB_" Then
+            If Left(wName, 3) = "AV_" Or Left(wName, 3) = "SP_" _
+            Or Left(wName, 3) = "RE_" Or Left(wName, 3) = "DE_" _
+            Or Left(wName, 4) = "PVI_" Or Left(wName, 4) = "PV2_" _
+            Or Left(wName, 4) = "PV3_" Or Left(wName, 4) = "PV4_" _
+            Or Left(wName, 4) = "INS_" Or Left(wName, 6) = "S_INS_" _
+            Or Left(wName, 4) = "REN_" _
+            Or Left(wName, 4) = "RGA_" Or Left(wName, 4) = "RGB_" Then
                 If gWordEvt = 0 Then
                     gCurrentDoc = Doc
                     gWordEvt = -1
@@ -668,6 +668,7 @@ Module ModMain
 
         Dim wContactsCharges As List(Of Authentic.Notariat.Personnes.Contact) = wFichier.ChargerContact(gEntrepot)
 
+        Return wContactsCharges IsNot Nothing
     End Function
 
     'Procédure répertoriant l'ensemble des arguments passés à RaoVB.exe
@@ -767,18 +768,19 @@ Module ModMain
         Try
             ' The first line of NbMaxRao.txt is the largest allowed count, this process included.
             ' With 3 there and 3 copies running this one goes on; with 4 running it stops and
-            ' returns 0. A missing file, or a read or parse error swallowed below, means no limit.
+            ' returns 0. A missing file, or a read or parse error traced below, means no limit.
             If System.IO.File.Exists("C:\Pelvimex\Authentic\exe\NbMaxRao.txt") Then
-                Dim rs As New System.IO.StreamReader("C:\Pelvimex\Authentic\exe\NbMaxRao.txt")
-                Dim gMaxAppRun As Integer = CInt(rs.ReadLine)
-                rs.Close()
+                Dim gMaxAppRun As Integer
+                Using rs As New System.IO.StreamReader("C:\Pelvimex\Authentic\exe\NbMaxRao.txt")
+                    gMaxAppRun = CInt(rs.ReadLine)
+                End Using
                 If gNbAppRun > gMaxAppRun Then
                     MsgBoxTrace("Trop de documents Authen.tic ouverts." & vbCrLf & "Veuillez refermer des actes / Produits / Correspondances avant d'ouvrir de nouveaux documents.")
                     Return 0
                 End If
             End If
         Catch ex As Exception
-
+            ModTrace.WriteTrace("ECHEC lecture NbMaxRao.txt : " & ex.Message)
         End Try
         'F
 
