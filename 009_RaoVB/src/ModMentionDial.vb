@@ -139,7 +139,7 @@ Public Class ModMentionDial
 
     Private Sub CbVendeur_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CbVendeur.SelectedIndexChanged
         TbExo.Text = ""
-        If CbVendeur.SelectedIndex > 0 Then
+        If CbVendeur.SelectedIndex > 0 AndAlso gTabPVI IsNot Nothing Then
             TbExo.Text = gTabPVI(CbVendeur.SelectedIndex - 1)
         End If
     End Sub
