@@ -2475,9 +2475,7 @@ Module ModNewRao
 
                 lMenuNomClauseNo = 0
                 For i1 As Integer = 0 To lMenuNomClauseNb
-                    lMenuNomClauseVar = Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, lMenuNomClauseNo)
-                    lMenuNomClause = Marshal.PtrToStringAnsi(lMenuNomClauseVar)
-                    Marshal.FreeCoTaskMem(lMenuNomClauseVar)
+                    lMenuNomClause = lTabChoix(i1)
                     lMenuNomClauseIdx = lMenuOuNomClause & "-" & lNumIdx & "-" & lMenuNomClause
                     lMenuNomClauseNo = lMenuNomClauseNo + IntPtr.Size
 
