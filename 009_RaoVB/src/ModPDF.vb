@@ -20,6 +20,7 @@ Module ModPdf
         ' offset sums rely on. It is also the code page matching the /WinAnsiEncoding declared by
         ' the fonts.
         Dim w As New StreamWriter(f, Encoding.GetEncoding(1252))
+        Try
         Dim aTexte As String = aTexteReq
 
         Dim aNumLin As Integer = 1
@@ -100,8 +101,8 @@ Module ModPdf
         ' Drops the first marker. The text must contain at least one, otherwise IndexOf gives -1
         ' and Remove throws ArgumentOutOfRangeException.
         aTexteReq = aTexteReq.Remove(aTexteReq.IndexOf("<$P$>"), 5)
-        ' With exactly one page the whole text goes through FormatPdf unfiltered, and the loop
-        ' below reuses that result.
+        ' With exactly one page this result is replaced in the loop below, which formats the
+        ' whole text as the last page.
         If aNbPage = 1 Then
             aTexteI = FormatPdf(aTexteReq, -20)
         End If
@@ -140,7 +141,7 @@ Module ModPdf
             Dim aStrSoul As String = ""
             Dim aDecalTxtFond As Integer = 0
 
-            If aNbPage > 1 Then
+            If aNbPage >= 1 Then
                 aPosSeparator = aTexteReq.IndexOf("<$P$>")
                 If itab <> aNbPage Then
                     aTexte = aTexteReq.Substring(0, aPosSeparator)
@@ -176,9 +177,9 @@ Module ModPdf
             aPosAbsolue = aPosAbsolue + Len(aObjectPageI) - 11
             amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
 
-            'Length = 150
+            'Length = byte count of the stream data
             aObjectContentI = CStr(p2) & " 0 obj" & aDernCR &
-                       "   << /Length " & CStr(150) & " >>" & aDernCR &
+                       "   << /Length " & CStr(Len(aStrSoul & "     " & aTexteI & aDernCR & "   ET")) & " >>" & aDernCR &
                        "stream" & aDernCR &
                        aStrSoul &
                        "     " & aTexteI & aDernCR &
@@ -207,7 +208,7 @@ Module ModPdf
         ' used by FormatPdfStyle.
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /TrueType" & aDernCR &
                     "      /Name /F1" & aDernCR &
                     "      /BaseFont /" & aTypeFont & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -216,10 +217,12 @@ Module ModPdf
         w.WriteLine(aTailleI)
         w.WriteLine(aObjectFont)
 
+        aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
+        amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
         nNumFontsI += 1
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /TrueType" & aDernCR &
                     "      /Name /F2" & aDernCR &
                     "      /BaseFont /" & aTypeFont & ",Bold" & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -227,10 +230,12 @@ Module ModPdf
                     "endobj" & aDernCR & aDernCR
         w.WriteLine(aObjectFont)
 
+        aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
+        amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
         nNumFontsI += 1
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /TrueType" & aDernCR &
                     "      /Name /F3" & aDernCR &
                     "      /BaseFont /" & aTypeFont & ",Italic" & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -238,10 +243,12 @@ Module ModPdf
                     "endobj" & aDernCR & aDernCR
         w.WriteLine(aObjectFont)
 
+        aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
+        amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
         nNumFontsI += 1
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /TrueType" & aDernCR &
                     "      /Name /F4" & aDernCR &
                     "      /BaseFont /" & aTypeFont & ",BoldItalic" & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -251,7 +258,7 @@ Module ModPdf
         w.WriteLine(aObjectFont)
 
         '================================= ECRITURE EN FIN DE FICHIER PDF ===================================
-        Dim nbXRef As Integer = 6 + aNbPage * 2
+        Dim nbXRef As Integer = 9 + aNbPage * 2
         ' Object 0 is the free-list head with generation 65535, as the PDF format requires.
         aXRef = "xref" & aDernCR &
                     "0 " & CStr(nbXRef) & aDernCR &
@@ -261,7 +268,7 @@ Module ModPdf
 
         aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
         aTrailer = "trailer" & aDernCR &
-                    "   << /Size 8" & aDernCR &
+                    "   << /Size " & CStr(9 + aNbPage * 2) & aDernCR &
                     "      /Root 1 0 R" & aDernCR &
                     "   >>" & aDernCR &
                     "startxref" & aDernCR &
@@ -270,8 +277,10 @@ Module ModPdf
         w.WriteLine(aXRef)
         w.WriteLine(aTrailer)
 
-        w.Close()
-        f.Close()
+        Finally
+            w.Close()
+            f.Close()
+        End Try
 
     End Sub
 
@@ -284,6 +293,7 @@ Module ModPdf
         Dim aTexteReq As String = texte
         Dim f As New FileStream(aPdfName, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
         Dim w As New StreamWriter(f, Encoding.GetEncoding(1252))
+        Try
         Dim aTexte As String = aTexteReq
 
         Dim aNumLin As Integer = 1
@@ -365,7 +375,7 @@ Module ModPdf
         Dim nNumProcSeI, nNumFontsI As Integer
         Dim itab As Integer
         For itab = 1 To aNbPage
-            If aNbPage > 1 Then
+            If aNbPage >= 1 Then
                 aPosSeparator = aTexteReq.IndexOf("<$P$>")
                 If itab <> aNbPage Then
                     aTexte = aTexteReq.Substring(0, aPosSeparator)
@@ -395,10 +405,10 @@ Module ModPdf
             aPosAbsolue = aPosAbsolue + Len(aObjectPageI) - 11
             amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
 
-            'Length = 150
+            'Length = byte count of the stream data
             Dim aTaille As String = "12"
             aObjectContentI = CStr(p2) & " 0 obj" & aDernCR &
-                       "   << /Length " & CStr(150) & " >>" & aDernCR &
+                       "   << /Length " & CStr(Len("   BT" & aDernCR & "     /F1 " & aTaille & " Tf" & aDernCR & "     50 700 Td" & aDernCR & "     " & aTexteI & aDernCR & "   ET")) & " >>" & aDernCR &
                        "stream" & aDernCR &
                        "   BT" & aDernCR &
                        "     /F1 " & aTaille & " Tf" & aDernCR &
@@ -427,7 +437,7 @@ Module ModPdf
 
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /TrueType" & aDernCR &
                     "      /Name /F1" & aDernCR &
                     "      /BaseFont /" & aTypeFont & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -436,10 +446,12 @@ Module ModPdf
         w.WriteLine(aTailleI)
         w.WriteLine(aObjectFont)
 
+        aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
+        amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
         nNumFontsI += 1
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /Type1" & aDernCR &
                     "      /Name /F2" & aDernCR &
                     "      /BaseFont /Times-Bold" & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -447,10 +459,12 @@ Module ModPdf
                     "endobj" & aDernCR & aDernCR
         w.WriteLine(aObjectFont)
 
+        aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
+        amask = amask & aDernCR & StrIndex(aPosAbsolue) & " 00000 n" & aDernCR
         nNumFontsI += 1
         aObjectFont = CStr(nNumFontsI) & " 0 obj" & aDernCR &
                     "   << /Type /Font" & aDernCR &
-                    "      /Subtype /Type2" & aDernCR &
+                    "      /Subtype /Type1" & aDernCR &
                     "      /Name /F3" & aDernCR &
                     "      /BaseFont /Times-Italic" & aDernCR &
                     "      /Encoding /WinAnsiEncoding" & aDernCR &
@@ -459,7 +473,7 @@ Module ModPdf
         w.WriteLine(aObjectFont)
 
         '================================= ECRITURE EN FIN DE FICHIER PDF ===================================
-        Dim nbXRef As Integer = 6 + aNbPage * 2
+        Dim nbXRef As Integer = 8 + aNbPage * 2
         aXRef = "xref" & aDernCR &
                     "0 " & CStr(nbXRef) & aDernCR &
                     "0000000000 65535 f" & aDernCR &
@@ -468,7 +482,7 @@ Module ModPdf
 
         aPosAbsolue = aPosAbsolue + Len(aObjectFont) - 9
         aTrailer = "trailer" & aDernCR &
-                    "   << /Size 8" & aDernCR &
+                    "   << /Size " & CStr(8 + aNbPage * 2) & aDernCR &
                     "      /Root 1 0 R" & aDernCR &
                     "   >>" & aDernCR &
                     "startxref" & aDernCR &
@@ -477,8 +491,10 @@ Module ModPdf
         w.WriteLine(aXRef)
         w.WriteLine(aTrailer)
 
-        w.Close()
-        f.Close()
+        Finally
+            w.Close()
+            f.Close()
+        End Try
 
     End Sub
 
@@ -636,6 +652,7 @@ Module ModPdf
                 ' would cost the line its last character.
                 aTxtI = Mid(ligne, 1, pos - 2)
                 Dim aTxtIJust As String = aTxtI
+                aTxtI = aTxtI.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)")
 
                 Dim aDecalJust As Integer = 0
                 Dim aLargTot As Integer = 0
@@ -862,9 +879,9 @@ Module ModPdf
             pos = InStr(ligne, vbLf)
             If pos > 0 Then
                 cpt = cpt - 12
-                Return " ( " & Mid(ligne, 1, pos - 1) & " ) ' " & CStr(cpt + 11) & " Ts " & FormatPdf(Mid(ligne, pos + 1), cpt)
+                Return " ( " & Mid(ligne, 1, pos - 1).Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & " ) ' " & CStr(cpt + 11) & " Ts " & FormatPdf(Mid(ligne, pos + 1), cpt)
             Else
-                Return " ( " & ligne & " ) ' " & CStr(cpt) & " Ts "
+                Return " ( " & ligne.Replace("\", "\\").Replace("(", "\(").Replace(")", "\)") & " ) ' " & CStr(cpt) & " Ts "
             End If
         Else
             Return ""

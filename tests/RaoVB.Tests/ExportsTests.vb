@@ -169,6 +169,10 @@ Public Class ExportsTests
         Assert.StartsWith("%PDF", lPdf)
         Assert.Contains("Monsieur Jean DUPONT, celibataire, vendeur.", lPdf)
         Assert.Contains("Dont acte sur deux pages.", lPdf)
+        ' La table xref et le trailer comptent tous les objets, polices comprises, plus l'objet 0.
+        Dim lTaille As String = CStr(Text.RegularExpressions.Regex.Matches(lPdf, "\d+ 0 obj").Count + 1)
+        Assert.Contains("xref" & vbLf & "0 " & lTaille & vbLf, lPdf)
+        Assert.Contains("/Size " & lTaille & vbLf, lPdf)
     End Sub
 
     <Fact>
