@@ -355,7 +355,7 @@ Module ModRao
                     ' Signed deeds get no backup. Example: "Acte.doc" is saved as
                     ' "Acte_yyyyMMdd_HHmmss_NotSaved" in the Sauvegarde folder.
                     If ModCtrl.gIsActeSigne <> 1 Then
-                        gActe0Doc.SaveAs("C:\Pelvimex\Authentic\Sauvegarde\" + NomActeEnCours.Replace(".doc", "_" + DateTime.Now.ToString("yyyyMMdd_HHmmss") + "_NotSaved"))
+                        gActe0Doc.SaveAs("C:\Pelvimex\Authentic\Sauvegarde\" + Path.GetFileNameWithoutExtension(NomActeEnCours) + "_" + DateTime.Now.ToString("yyyyMMdd_HHmmss") + "_NotSaved")
                     End If
                     ' False closes without saving and without any prompt from Word.
                     gActe0Doc.Close(False)
