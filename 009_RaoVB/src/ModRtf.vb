@@ -294,7 +294,7 @@ Module ModRtf
                         aBlocRtf = aBlocRtf.Insert(iStart, aStrToReplace)
                         ' Searching resumes past the inserted text, so the replacement is never
                         ' matched again.
-                        iStart = iStart + aStrToReplace.Length
+                        iStart = iStart + aStrToReplace.Length - 1
                         Exit While
                     End If
                     ivar += 1
@@ -334,6 +334,7 @@ Module ModRtf
 
         ideb = BlocRtf.IndexOf("{\info")
         iExtra = ideb
+        If ideb < 0 Then ideb = 0
 
         ifin = BlocRtf.IndexOf("{\headerl", ideb)
         If ifin >= 0 Then
@@ -376,7 +377,7 @@ Module ModRtf
         Else
             ' Without the marker, the body starts at the first space after the \info group.
             iExtra = FinSequenceRtf(BlocRtf, iExtra)
-            ideb = BlocRtf.IndexOf(" ", iExtra)
+            ideb = BlocRtf.IndexOf(" ", Math.Max(iExtra, 0))
             ifin = BlocRtf.LastIndexOf("}")
             If ifin > 0 And ifin >= ideb Then
                 BlocRtf = BlocRtf.Substring(ideb, ifin - ideb)
