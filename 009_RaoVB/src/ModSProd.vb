@@ -95,13 +95,14 @@ Partial Friend Module ModSProd
             Try
                 ' ReadWrite sharing lets the file be opened even while another process still has
                 ' it open for writing.
-                Dim lFicInfos As Stream = File.Open("C:\Pelvimex\Authentic\Fichiers\" & Path.GetFileNameWithoutExtension(lNomDtrep) & "_infos.txt", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                Using lFicInfos As Stream = File.Open("C:\Pelvimex\Authentic\Fichiers\" & Path.GetFileNameWithoutExtension(lNomDtrep) & "_infos.txt", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 Dim lLecteurFicInfos As New StreamReader(lFicInfos)
 
                 'première ligne du fichier:   "dd/MM/yyyy HH:mm:ss"
                 lDateSauvegardeFTP = DateTime.ParseExact(lLecteurFicInfos.ReadLine(), "dd\/MM\/yyyy HH:mm:ss", Nothing)
 
                 lLecteurFicInfos.Close()
+                End Using
                 ' Removed after reading, so a later run whose download fails falls back to the
                 ' two-day default instead of this save date.
                 File.Delete("C:\Pelvimex\Authentic\Fichiers\" & Path.GetFileNameWithoutExtension(lNomDtrep) & "_infos.txt")
@@ -361,8 +362,8 @@ Partial Friend Module ModSProd
         ' already exited.
         If (lNotepadFini) Then
             lNotepad.CloseMainWindow()
-            lNotepad.Dispose()
         End If
+        lNotepad.Dispose()
         Threading.Thread.Sleep(1500)
         Return True
     End Function
@@ -436,22 +437,13 @@ Partial Friend Module ModSProd
             ' Each entry starts with "<name>" and ends at the first line containing "</"; lines in
             ' between are joined with CR. A Nothing array starts fresh, an existing one is
             ' appended to. Any exception stops reading silently, keeping the entries already read.
-            Dim EXCseq As New IO.FileStream(aFicProdName, FileMode.Open, _
+            Using EXCseq As New IO.FileStream(aFicProdName, FileMode.Open, _
                        FileAccess.Read)
             Dim EXCreader As New IO.StreamReader(EXCseq, System.Text.Encoding.UTF8)
 
             EXCreader.BaseStream.Seek(0, SeekOrigin.Begin)
 
             While EXCreader.Peek() > -1
-                If TabSProdNomVar Is Nothing Then
-                    ReDim Preserve TabSProdNomVar(0)
-                    ReDim Preserve TabSProdValVar(0)
-                Else
-                    ' Grows each table by one slot for the entry about to be read.
-                    ReDim Preserve TabSProdNomVar(TabSProdNomVar.Length)
-                    ReDim Preserve TabSProdValVar(TabSProdValVar.Length)
-                End If
-
                 lLig = ""
                 lFin = False
                 Do
@@ -478,10 +470,20 @@ Partial Friend Module ModSProd
                         End If
                     End If
                 End If
+                If TabSProdNomVar Is Nothing Then
+                    ReDim Preserve TabSProdNomVar(0)
+                    ReDim Preserve TabSProdValVar(0)
+                Else
+                    ' Grows each table by one slot for the entry just read.
+                    ReDim Preserve TabSProdNomVar(TabSProdNomVar.Length)
+                    ReDim Preserve TabSProdValVar(TabSProdValVar.Length)
+                End If
+
                 TabSProdNomVar(TabSProdNomVar.Length - 1) = lNomVar
                 TabSProdValVar(TabSProdValVar.Length - 1) = lValVar
             End While
             EXCreader.Close()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
