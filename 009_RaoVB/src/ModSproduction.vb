@@ -15,6 +15,7 @@ Partial Module ModSProd
     Catch ex As Exception
 
       ModTrace.WriteTrace("Echec AbortSProd" & ex.Message)
+      Exit Sub
     End Try
     ' All five arrays grow together, so index gNbDoc-1 refers to the same document in each.
     gNbDoc = gNbDoc + 1
@@ -36,7 +37,7 @@ Partial Module ModSProd
   ' Routine de chargement de la tabulation des commandes
   ' ====================================================
   Sub ChargeTabCmd(ByVal aFileName As String, ByRef aTabSType() As String, ByRef aTabSFonc() As String, ByRef aTabSProd() As String, ByRef aTabSModel() As String, ByRef aTabSActe() As String, ByRef aTabNomProd() As String, ByRef aTabIdContact() As String)
-    Dim MonFlux As FileStream
+    Dim MonFlux As FileStream = Nothing
     Dim MonRd As StreamReader
     Dim MonBuffer As String
     Dim DebBuf As Integer
@@ -70,7 +71,7 @@ Partial Module ModSProd
           ReDim Preserve aTabSModel(aTabSModel.Length)
           ReDim Preserve aTabSActe(aTabSActe.Length)
           ReDim Preserve aTabNomProd(aTabNomProd.Length)
-          ReDim Preserve aTabIdContact(aTabNomProd.Length)
+          ReDim Preserve aTabIdContact(aTabIdContact.Length)
         End If
         MonBuffer = MonRd.ReadLine()
         ' Recherche du type de commande
@@ -118,12 +119,14 @@ Partial Module ModSProd
       Loop
       MonRd.Close()
     Catch
+    Finally
+      If MonFlux IsNot Nothing Then MonFlux.Close()
     End Try
 
   End Sub
 
   Sub ChargeTabSProdClause(ByVal aFicProdName As String, ByRef aTabSProdClause() As String, ByRef aTabSProdIdx() As String)
-    Dim MonFlux As FileStream
+    Dim MonFlux As FileStream = Nothing
     Dim MonRd As StreamReader
     Dim MonBuffer As String
     Dim DebBuf As Integer
@@ -139,6 +142,7 @@ Partial Module ModSProd
         MonBuffer = MonRd.ReadLine()
         ' Recherche du premier .
         DebBuf = MonBuffer.IndexOf(".")
+        If DebBuf < 0 Then Continue Do
         ' On extrait l'index de la production
         MonSIdx = MonBuffer.Substring(DebBuf + 1)
         ' En cours on extrait le nom de la clause. Le critère de départ est le premier .
@@ -170,6 +174,8 @@ Partial Module ModSProd
       Loop
       MonRd.Close()
     Catch
+    Finally
+      If MonFlux IsNot Nothing Then MonFlux.Close()
     End Try
 
   End Sub
@@ -201,6 +207,10 @@ Partial Module ModSProd
         System.Windows.Forms.Application.DoEvents()
         System.Threading.Thread.Sleep(80)
       Loop
+      If gWordEvt = 0 Then
+        System.Windows.Forms.Application.DoEvents()
+        System.Threading.Thread.Sleep(80)
+      End If
       If gWordEvt = 2 Then
         gMonWord.Run("WordStopCancelPrint", gTabDoc(0).Name, System.Diagnostics.Process.GetCurrentProcess.Id)
         gMonWord.Run("WordStopCancelSave", gTabDoc(0).Name, System.Diagnostics.Process.GetCurrentProcess.Id)
