@@ -205,7 +205,7 @@ Module ModStringBuilder
 
         ' Removal happens only when the group start, the datafield and the closing pair appear in
         ' that order. Otherwise the buffer is returned unchanged.
-        If PosInsRsid < PosDebDFRtf And PosDebDFRtf < PosFinDFRtf Then
+        If PosInsRsid >= 0 And PosInsRsid < PosDebDFRtf And PosDebDFRtf < PosFinDFRtf Then
             ' The + 2 includes both closing braces. With PosInsRsid 10 and PosFinDFRtf 40, 32
             ' characters are removed, indices 10 to 41.
             aStrBuid = aStrBuid.Remove(PosInsRsid, PosFinDFRtf - PosInsRsid + 2)
