@@ -150,6 +150,10 @@ Module ModTrace
                     ' processes.
                     CloseTrace()
                 Catch
+                    Try
+                        If gFicTrace IsNot Nothing Then gFicTrace.Close()
+                    Catch
+                    End Try
                     Continue For
                 End Try
                 Exit For
