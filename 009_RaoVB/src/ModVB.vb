@@ -2683,12 +2683,13 @@ Module ModVB
 			posA = BlocRtf.LastIndexOf("{\field", i)
 
 			If sBlocRtfFile = "" Then
+				Dim idxDebChamp As Integer = i
 				If BlocRtf.Chars(posA - 1) = "}" Then
-					i = DebSequenceRtf(BlocRtf, posA - 1)
+					idxDebChamp = DebSequenceRtf(BlocRtf, posA - 1)
 				End If
 
 
-				sBlocRtfFile = BlocRtf.Substring(0, BlocRtf.LastIndexOf("\pard\plain", i))
+				sBlocRtfFile = BlocRtf.Substring(0, BlocRtf.LastIndexOf("\pard\plain", idxDebChamp))
 				posD = sBlocRtfFile.IndexOf("\{ENT:")
 				If posD > 0 Then
 					sBlocRtfFile = sBlocRtfFile.Substring(0, sBlocRtfFile.LastIndexOf("\pard\plain", posD)) ' mise en forme du début du menu
@@ -3026,6 +3027,10 @@ Module ModVB
 				End If
 
 			Next i
+			While j <= iLastClause * IntPtr.Size
+				System.Runtime.InteropServices.Marshal.FreeCoTaskMem(System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, j))
+				j += IntPtr.Size
+			End While
 			If iLastClause <> _curentMenuInTab Then
 				bMenuClause = 0
 			Else
@@ -3492,8 +3497,9 @@ Module ModVB
 	Public Function GetServeurAuthentic() As String
 		Try
 			' Returns Nothing on any failure.
-			Dim Stream As New StreamReader("C:\Pelvimex\Authentic\Fichiers\serveurAuthentic.cfg")
-			Return Stream.ReadToEnd
+			Using Stream As New StreamReader("C:\Pelvimex\Authentic\Fichiers\serveurAuthentic.cfg")
+				Return Stream.ReadToEnd
+			End Using
 		Catch ex As Exception
 		End Try
 	End Function
@@ -3582,6 +3588,7 @@ Module ModVB
 				If oRegitry.GetValue("sMonThousandSep") <> " " Then
 					oRegitry.SetValue("sMonThousandSep", " ")
 				End If
+				oRegitry.Close()
 				oRegitry = Microsoft.Win32.Registry.Users.OpenSubKey(".DEFAULT\Control Panel\International", True)
 				If oRegitry.GetValue("sDecimal") <> "," Then
 					oRegitry.SetValue("sDecimal", ",")
@@ -3592,6 +3599,7 @@ Module ModVB
 				If oRegitry.GetValue("sMonThousandSep") <> " " Then
 					oRegitry.SetValue("sMonThousandSep", " ")
 				End If
+				oRegitry.Close()
 
 			End If
 
