@@ -14,9 +14,12 @@ Module ModWindows
         getWindowList(ListOfWindows)
 
         For Each i As String In ListOfWindows
-            ' Any title that begins with the file name matches, e.g. "Acte.doc" matches the title
-            ' "Acte.doc - Word" but also "Acte 2.doc".
-            If (i.StartsWith(System.IO.Path.GetFileNameWithoutExtension(DocName))) Then
+            ' A title matches when it is the file name, with or without its extension, followed by
+            ' the end of the title, a window number or a separator, e.g. "Acte.doc" matches
+            ' "Acte.doc - Word", "Acte [Mode de compatibilité] - Word" and "Acte.doc:2" but not "Acte 2.doc".
+            Dim nomFichier As String = System.IO.Path.GetFileName(DocName)
+            Dim nomBase As String = System.IO.Path.GetFileNameWithoutExtension(DocName)
+            If (i = nomFichier OrElse i.StartsWith(nomFichier & " ") OrElse i.StartsWith(nomFichier & ":") OrElse i = nomBase OrElse i.StartsWith(nomBase & " - ") OrElse i.StartsWith(nomBase & " [") OrElse i.StartsWith(nomBase & ":")) Then
                 NewGetObject = GetObject(DocName)
                 Exit Function
             End If
@@ -24,7 +27,7 @@ Module ModWindows
 
         NewGetObject = Nothing
     End Function
-    Public Function getWindowList(ByRef wList As ArrayList, Optional ByVal errorMessage As String = "") As Boolean
+    Public Function getWindowList(ByRef wList As ArrayList, Optional ByRef errorMessage As String = "") As Boolean
         ' windowList is shared across calls and wList receives that same instance, so each later
         ' call clears and refills the list a caller already holds.
         windowList.Clear()
@@ -37,7 +40,7 @@ Module ModWindows
         Catch ex As Exception
             getWindowList = False
 
-            errorMessage = errMessage
+            errorMessage = ex.Message
             Exit Function
         End Try
         wList = windowList
@@ -74,10 +77,10 @@ Module ModWindows
     'L'utilisation de cette fonction devrait être remplacée par empêchement de l'affichage
     '  des lientils associés à la RD 2019, dans les système de RD plus ancien
     Public Function IsWindows10() As Boolean
-        ' True for version 6.2 and above within major version 6. Windows 10 reports 6.2 to
-        ' processes without a compatibility manifest, and reports major version 10 (giving False)
-        ' to those that have one.
-        If (Environment.OSVersion.Version.Major = 6 And Environment.OSVersion.Version.Minor >= 2) Then
+        ' True for major version 10 and above. Windows 10 reports 6.2 to processes without a
+        ' compatibility manifest, so the major version is also read from the registry.
+        Dim majeur As Object = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion", "CurrentMajorVersionNumber", Nothing)
+        If (Environment.OSVersion.Version.Major >= 10 OrElse (majeur IsNot Nothing AndAlso CInt(majeur) >= 10)) Then
             IsWindows10 = True
         Else
             IsWindows10 = False
@@ -91,6 +94,7 @@ Module ModWindows
         Dim valeurX, valeurY As Double
         valeurX = graphics.DpiX
         valeurY = graphics.DpiY
+        graphics.Dispose()
         ' The larger axis wins if horizontal and vertical dpi differ.
         valeur = Math.Max(valeurX, valeurY)
 
