@@ -19,7 +19,7 @@ Partial Module ModXml
     Public Function GetProdTexteRegularisationATTR2009(BlocRtf As String, DocName As String, ByRef Margl As String, ByRef Margr As String, ByRef Margt As String, ByRef Margb As String) As Texte_Regularisation_ATTR_Type
         Dim obj As New Texte_Regularisation_ATTR_Type
         Dim i, j As Integer
-        Dim typeparagraphe As String
+        Dim typeparagraphe As String = "corps"
         Dim st1 As String
         Dim sd1 As String
         Dim sss As String
@@ -92,7 +92,7 @@ Partial Module ModXml
         ' Each tag is "<$", a code letter at kkkkk + 2, an optional payload, then "$>". The text
         ' up to the next "<$" belongs to that tag.
         kkkkk = BlocRtf.IndexOf("<$")
-        ss = BlocRtf.IndexOf("$>", kkkkk)
+        If kkkkk >= 0 Then ss = BlocRtf.IndexOf("$>", kkkkk)
         nn = BlocRtf.IndexOf("<$", kkkkk + 1)
 
         Dim s1 As String
