@@ -80,7 +80,8 @@ Partial Module ModXml
         ' Indexdeb is the current "<$", Indexfin its "$>", and Indexfini the next "<$", which
         ' bounds the text after the tag. The code letter is the character right after "<$".
         Dim Indexdeb As Integer = BlocRtf.IndexOf("<$")
-        Dim Indexfin As Integer = BlocRtf.IndexOf("$>", Indexdeb)
+        Dim Indexfin As Integer = -1
+        If Indexdeb >= 0 Then Indexfin = BlocRtf.IndexOf("$>", Indexdeb)
         Dim Indexfini As Integer = BlocRtf.IndexOf("<$", Indexdeb + 1)
         Dim fontnameDERN As String
         Dim Tabcellnumbre1 As Integer
