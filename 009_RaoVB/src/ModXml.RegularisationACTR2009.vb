@@ -82,13 +82,14 @@ Partial Module ModXml
         Dim jx As Integer
         PosVi = 0
         While PosVi >= 0
-            ' The search starts at index 1 and keeps hits above 0. Each name is stored upper-cased
-            ' and starts after "<$D", so it keeps the "ZZZ:" part.
-            PosVi = BlocRtf.IndexOf("<$DZZZ:", PosVi + 1)
-            If PosVi > 0 Then
+            ' The search starts at index 0. Each name is stored upper-cased and starts after "<$D",
+            ' so it keeps the "ZZZ:" part.
+            PosVi = BlocRtf.IndexOf("<$DZZZ:", PosVi)
+            If PosVi >= 0 Then
                 jx = BlocRtf.IndexOf("$>", PosVi)
                 vart = BlocRtf.Substring(PosVi + 3, jx - PosVi - 3)
                 VarList.Add(vart.ToUpper)
+                PosVi = PosVi + 1
             End If
         End While
 
