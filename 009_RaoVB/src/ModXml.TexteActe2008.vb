@@ -139,8 +139,10 @@ Partial Module ModXml
     ' its closing "$>", and Possautpar the next tag. The text between this tag and the next
     ' belongs to this tag. A block without "<$" skips the loop.
     PosBalOuvrante2 = BlocRtf.IndexOf("<$")
-    actionlineonly = BlocRtf.IndexOf("$>", PosBalOuvrante2)
-    Possautpar = BlocRtf.IndexOf("<$", PosBalOuvrante2 + 1)
+    If PosBalOuvrante2 >= 0 Then
+      actionlineonly = BlocRtf.IndexOf("$>", PosBalOuvrante2)
+      Possautpar = BlocRtf.IndexOf("<$", PosBalOuvrante2 + 1)
+    End If
 
     ' Condition Tabstop = 1
     Dim PolicePrec As String
@@ -587,17 +589,17 @@ Partial Module ModXml
     End If
     If TexteActe.deuxiemepartie Is Nothing Then
       TexteActe.deuxiemepartie = New TexteActeDeuxiemepartie
-      TexteActe.deuxiemepartie.par = New Paragraphe(0) {}
+      TexteActe.deuxiemepartie.par = New Paragraphe(0) {New Paragraphe}
     End If
     ' si 2 dernieres lignes vides supprimer 1 
     ' attention premiere partie vide 
     If (TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Text = "") And TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Items Is Nothing Then
       ReDim Preserve TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 2)
     End If
-    If (TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text = "") And TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Items Is Nothing Then
+    If TexteActe.deuxiemepartie.certificatidentiteparties IsNot Nothing AndAlso (TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text = "") AndAlso TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Items Is Nothing Then
       ReDim Preserve TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 2)
     End If
-    If (TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text = "") And TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Items Is Nothing Then
+    If TexteActe.deuxiemepartie.par1 IsNot Nothing AndAlso (TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text = "") AndAlso TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Items Is Nothing Then
       ReDim Preserve TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 2)
     End If
 
@@ -623,6 +625,7 @@ Partial Module ModXml
       Array.Copy(aTabPar(0).Tabpar, 0, aNewpar, aNbPar, aTabPar(0).Tabpar.Length)
       CopyTabPar = aNewpar.Length
     Else
+      CopyTabPar = aNbPar
     End If
   End Function
 
