@@ -137,14 +137,14 @@ Partial Module ModXml
         Dim ListeClausesZZZ As New List(Of String)
         debutind = 0
         ' Collects ZZZ clause names before the main pass, upper-cased and keeping the "ZZZ:"
-        ' prefix, so "<$DZZZ:Abc$>" stores "ZZZ:ABC". The search starts at position 1, so a tag at
-        ' the very start is not collected.
+        ' prefix, so "<$DZZZ:Abc$>" stores "ZZZ:ABC". The search starts at position 0.
         Do Until debutind < 0
-            debutind = BlocRtf.IndexOf("<$DZZZ:", debutind + 1)
-            If debutind > 0 Then
+            debutind = BlocRtf.IndexOf("<$DZZZ:", debutind)
+            If debutind >= 0 Then
                 finind = BlocRtf.IndexOf("$>", debutind)
                 Name = BlocRtf.Substring(debutind + 3, finind - debutind - 3)
                 ListeClausesZZZ.Add(Name.ToUpper())
+                debutind = debutind + 1
             End If
         Loop
 
@@ -866,7 +866,7 @@ Partial Module ModXml
 
             ' A trailing paragraph with no text and no items is dropped, and a single such
             ' paragraph leaves an empty array.
-            If (TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Text = "") And TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Items Is Nothing Then
+            If TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1) IsNot Nothing AndAlso String.IsNullOrEmpty(TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Text) AndAlso TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 1).Items Is Nothing Then
                 ReDim Preserve TexteActe.deuxiemepartie.par(TexteActe.deuxiemepartie.par.Length - 2)
             End If
             ' For livre foncier, the certificate and par1 are only made to exist. Otherwise their
@@ -881,10 +881,10 @@ Partial Module ModXml
                 End If
 
             Else
-                If (TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text = "") And TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Items Is Nothing Then
+                If TexteActe.deuxiemepartie.certificatidentiteparties IsNot Nothing AndAlso TexteActe.deuxiemepartie.certificatidentiteparties.Length > 0 AndAlso String.IsNullOrEmpty(TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Text) AndAlso TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 1).Items Is Nothing Then
                     ReDim Preserve TexteActe.deuxiemepartie.certificatidentiteparties(TexteActe.deuxiemepartie.certificatidentiteparties.Length - 2)
                 End If
-                If (TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text Is Nothing OrElse TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text = "") And TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Items Is Nothing Then
+                If TexteActe.deuxiemepartie.par1 IsNot Nothing AndAlso TexteActe.deuxiemepartie.par1.Length > 0 AndAlso String.IsNullOrEmpty(TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Text) AndAlso TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 1).Items Is Nothing Then
                     ReDim Preserve TexteActe.deuxiemepartie.par1(TexteActe.deuxiemepartie.par1.Length - 2)
                 End If
             End If
