@@ -504,11 +504,11 @@ Partial Module ModXml
         If MonTexteInscription2009.partienormalisee.creancegarantie Is Nothing Then mStrErr &= """Créance garantie"" non trouvée." & vbCrLf
         If mStrErr <> "" Then MsgBoxTrace(mStrErr)
 
-        ' Assumes certifications holds at least one paragraph. A trailing paragraph with neither
-        ' text nor items is dropped.
-        If (MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 1).Text Is Nothing OrElse _
+        ' When certifications is assigned, assumes it holds at least one paragraph. A trailing
+        ' paragraph with neither text nor items is dropped.
+        If MonTexteInscription2009.partienormalisee.certifications IsNot Nothing AndAlso (MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 1).Text Is Nothing OrElse _
              MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 1).Text = "") _
-            And MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 1).Items Is Nothing Then
+            AndAlso MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 1).Items Is Nothing Then
             ReDim Preserve MonTexteInscription2009.partienormalisee.certifications(MonTexteInscription2009.partienormalisee.certifications.Length - 2)
         End If
         Return MonTexteInscription2009
