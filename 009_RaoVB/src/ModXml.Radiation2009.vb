@@ -107,13 +107,14 @@ Partial Module ModXml
         Dim colBlocsValeurFixeTrouves As New System.Collections.Generic.List(Of String)
         Pos1 = 0
         While Pos1 >= 0
-            Pos1 = BlocRtf.IndexOf("<$DZZZ:", Pos1 + 1)
-            If Pos1 > 0 Then
+            Pos1 = BlocRtf.IndexOf("<$DZZZ:", Pos1)
+            If Pos1 >= 0 Then
                 Pos2 = BlocRtf.IndexOf("$>", Pos1)
                 ' Keeps the name after "<$D" in upper case, to compare with the upper-cased
-                ' NomQualifie. The search starts at index 1 and stops when IndexOf returns -1.
+                ' NomQualifie. The search starts at index 0 and stops when IndexOf returns -1.
                 NomBloc = BlocRtf.Substring(Pos1 + 3, Pos2 - Pos1 - 3)
                 colBlocsValeurFixeTrouves.Add(NomBloc.ToUpper())
+                Pos1 = Pos1 + 1
             End If
         End While
         '---------------------------------------------------
@@ -141,8 +142,10 @@ Partial Module ModXml
         BlocRtf = BlocRtf.Replace(ChrW(10), "<$E$>")
 
         Pos1 = BlocRtf.IndexOf("<$")
-        Pos2 = BlocRtf.IndexOf("$>", Pos1)
-        Pos0 = BlocRtf.IndexOf("<$", Pos1 + 1)
+        If Pos1 >= 0 Then
+            Pos2 = BlocRtf.IndexOf("$>", Pos1)
+            Pos0 = BlocRtf.IndexOf("<$", Pos1 + 1)
+        End If
 
         While Pos1 >= 0
 
