@@ -88,15 +88,15 @@ ByVal BlocRtf As String _
         Dim listereference As New System.Collections.Generic.List(Of String)
         ' Collects every "<$DZZZ:...$>" tag as the text after "<$D", upper-cased. Example:
         ' "<$DZZZ:abc$>" stores "ZZZ:ABC". This list is later compared with section names.
-        k = 0
-        Do Until k < 0
+        k = -1
+        Do
             k = BlocRtf.IndexOf("<$DZZZ:", k + 1)
-            If k > 0 Then
+            If k >= 0 Then
                 m = BlocRtf.IndexOf("$>", k)
                 referencepartiesupplementaire = BlocRtf.Substring(k + 3, m - k - 3)
                 listereference.Add(referencepartiesupplementaire.ToUpper)
             End If
-        Loop
+        Loop Until k < 0
 
         numpage = 1
         precisenumerooverture = 0
