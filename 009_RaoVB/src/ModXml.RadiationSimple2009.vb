@@ -118,14 +118,14 @@ Partial Module ModXml
         'on crée un tableau des clauses d'espèces.
         PositionEnCours = 0
         ' Collects every "<$DZZZ:...$>" keyword in upper case, still carrying its "ZZZ:" prefix.
-        ' The search starts at index 1, so a tag at index 0 is not collected. A tag without a
-        ' closing "$>" makes Substring throw.
+        ' The search starts at index 0. A tag without a closing "$>" makes Substring throw.
         While PositionEnCours >= 0
-            PositionEnCours = BlocRtf.IndexOf("<$DZZZ:", PositionEnCours + 1)
-            If PositionEnCours > 0 Then
+            PositionEnCours = BlocRtf.IndexOf("<$DZZZ:", PositionEnCours)
+            If PositionEnCours >= 0 Then
                 pf = BlocRtf.IndexOf("$>", PositionEnCours)
                 MotClause = BlocRtf.Substring(PositionEnCours + 3, pf - PositionEnCours - 3)
                 clausesespece.Add(MotClause.ToUpper)
+                PositionEnCours = PositionEnCours + 1
             End If
         End While
         PartieEnCours = 1

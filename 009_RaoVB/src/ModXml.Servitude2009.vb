@@ -99,16 +99,16 @@ Partial Module ModXml
 
         elmtnum1 = 0
         ' Finds every DZZZ marker before any text is parsed, so the section lookup below can rule
-        ' out clauses that are named directly. The search starts at index 1, so a marker at index
-        ' 0 is not collected.
+        ' out clauses that are named directly. The search starts at index 0.
         Do While elmtnum1 >= 0
-            elmtnum1 = BlocRtf.IndexOf("<$DZZZ:", elmtnum1 + 1)
-            If elmtnum1 > 0 Then
+            elmtnum1 = BlocRtf.IndexOf("<$DZZZ:", elmtnum1)
+            If elmtnum1 >= 0 Then
                 elmtnum2 = BlocRtf.IndexOf("$>", elmtnum1)
                 ' Stores the name without the leading "<$D" and in upper case, to match the
                 ' upper-cased qualified names.
                 nv_motcleRecupere = BlocRtf.Substring(elmtnum1 + 3, elmtnum2 - elmtnum1 - 3)
                 ArrNomVariable.Add(nv_motcleRecupere.ToUpper)
+                elmtnum1 = elmtnum1 + 1
             End If
         Loop
 
@@ -130,7 +130,7 @@ Partial Module ModXml
         ' Each line break becomes an E marker, handled as a br paragraph further down.
         BlocRtf = BlocRtf.Replace(vbLf, "<$E$>")
         elmtnum1 = BlocRtf.IndexOf("<$")
-        elmtnum2 = BlocRtf.IndexOf("$>", elmtnum1)
+        If elmtnum1 >= 0 Then elmtnum2 = BlocRtf.IndexOf("$>", elmtnum1)
         elmtnum3 = BlocRtf.IndexOf("<$", elmtnum1 + 1)
 
         Dim errtoken As String
