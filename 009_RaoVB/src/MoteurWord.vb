@@ -90,6 +90,8 @@ Partial Public Class MoteurWord
     ''' </summary>
     Public Function Demarrer() As Boolean
         log.Info("MoteurWord - Demarrer")
+        ' Once the event loop runs, the document is the user's: a later error leaves Word open.
+        Dim lBoucleDemarree As Boolean = False
 
         Try
             log.Info("MoteurWord - Creation Word")
@@ -152,6 +154,7 @@ Partial Public Class MoteurWord
             AddHandler gMonWordManager.BeforeCloseDocument, AddressOf MoteurCloseDoc
             'Boucle d'évènement
             log.Info("MoteurWord - Boucle d'évènements")
+            lBoucleDemarree = True
             BoucleEvenement()
 
             log.Info("MoteurWord - Nettoyage")
@@ -162,6 +165,19 @@ Partial Public Class MoteurWord
 
         Catch ex As Exception
             log.Error("Erreur au démarrage du moteur Word.", ex)
+            gFenThermo.HideMe()
+            If wordApp IsNot Nothing AndAlso Not lBoucleDemarree Then
+                Try
+                    wordApp.Quit(False)
+                Catch
+                End Try
+                Try
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(wordApp)
+                Catch
+                End Try
+                wordApp = Nothing
+                wordDoc = Nothing
+            End If
             Return False
 
         End Try
