@@ -39,19 +39,19 @@ Public Class MsgRao
         ' The answer goes in gRetBeforeClose, which the Show functions read after ShowDialog
         ' returns.
         gRetBeforeClose = DialogResult.Yes
-        WriteTrace(TextMsg.Replace(vbCr, "").Replace(vbCr + vbLf, "") & " => Oui")
+        WriteTrace(TextMsg.Replace(vbCr + vbLf, "").Replace(vbCr, "") & " => Oui")
         Me.Close()
     End Sub
 
     Private Sub BtNon_Click(sender As Object, e As EventArgs) Handles BtNon.Click
         gRetBeforeClose = DialogResult.No
-        WriteTrace(TextMsg.Replace(vbCr, "").Replace(vbCr + vbLf, "") & " => Non")
+        WriteTrace(TextMsg.Replace(vbCr + vbLf, "").Replace(vbCr, "") & " => Non")
         Me.Close()
     End Sub
 
     Private Sub BtAnnuler_Click(sender As Object, e As EventArgs) Handles BtAnnuler.Click
         gRetBeforeClose = DialogResult.Cancel
-        WriteTrace(TextMsg.Replace(vbCr, "").Replace(vbCr + vbLf, "") & " => Annuler")
+        WriteTrace(TextMsg.Replace(vbCr + vbLf, "").Replace(vbCr, "") & " => Annuler")
         Me.Close()
     End Sub
 
@@ -114,6 +114,7 @@ Public Class MsgRao
         var.TextMsg = pMsg
         var.AsBtAnnul = 0
         var.AsBtNon = 1
+        gRetBeforeClose = DialogResult.No
         var.ShowDialog()
         var.Dispose()
         ' DialogResult.Yes is 6, so any other stored answer, No included, gives False.
@@ -129,6 +130,7 @@ Public Class MsgRao
         var.TextMsg = pMsg
         var.AsBtAnnul = 1
         var.AsBtNon = 1
+        gRetBeforeClose = DialogResult.Cancel
         var.ShowDialog()
         var.Dispose()
         ' DialogResult and MsgBoxResult share the values for Yes, No and Cancel, so the stored
