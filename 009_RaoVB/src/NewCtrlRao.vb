@@ -138,7 +138,9 @@ Public Class NewCtrlRao
                     End If
                     e.ItemHeight = CInt(ih) + 5 ' marge blanche au-dessus et en-dessous
                     e.ItemWidth = lwidth
+                    fb.Dispose()
                 End If
+                fa.Dispose()
             End If
         End If
     End Sub
@@ -159,7 +161,9 @@ Public Class NewCtrlRao
                 ' Forced to the measuring width so drawing covers the same area the height was
                 ' computed for.
                 rect.Width = lWidth
-                aGraph.FillRectangle(New SolidBrush(Me.BackColor), rect)
+                Using lBackBrush As New SolidBrush(Me.BackColor)
+                    aGraph.FillRectangle(lBackBrush, rect)
+                End Using
                 lline = StringEx.Split(Me.Items.Item(aIndex).ToString(), vbTab, StringSplitOptions.None)
                 ' The icon sits in the left KMARGETEXTE pixels that the text is shifted past.
                 If Mid(lline(0), 1, 1) = "O" Then
@@ -181,13 +185,15 @@ Public Class NewCtrlRao
                     If Not m_ItemToShow = -1 And aIndex = m_ItemToShow Then
                         ' Drops the flag character, so the first field must hold at least one
                         ' character.
-                        aGraph.DrawString(lline(0).Substring(1), fa1, New SolidBrush(Color.Red), rect)
+                        aGraph.DrawString(lline(0).Substring(1), fa1, Brushes.Red, rect)
                     Else
-                        aGraph.DrawString(lline(0).Substring(1), fa1, New SolidBrush(Color.Black), rect)
+                        aGraph.DrawString(lline(0).Substring(1), fa1, Brushes.Black, rect)
                     End If
                 End If
             End If
         End If
+        fa.Dispose()
+        fb.Dispose()
     End Sub
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
         ' When the control is sited, as in the designer, nothing is drawn.
@@ -216,7 +222,9 @@ Public Class NewCtrlRao
             End Try
             ' Repaints the current selection without underline before the base handler changes the
             ' selection.
-            OwnerDrawItem(Me.CreateGraphics, lo, False, -1)
+            Dim g As Graphics = Me.CreateGraphics()
+            OwnerDrawItem(g, lo, False, -1)
+            g.Dispose()
 
         End If
         MyBase.OnMouseDown(e)
@@ -238,7 +246,9 @@ Public Class NewCtrlRao
         If Me.SelectedIndices.Count > 0 Then
             lIdx = Me.SelectedIndices.Item(0)
             ' Redraws the selection underlined after the base handler has updated it.
-            OwnerDrawItem(Me.CreateGraphics, lIdx, True, Me.SelectedIndices.Item(0))
+            Dim g As Graphics = Me.CreateGraphics()
+            OwnerDrawItem(g, lIdx, True, Me.SelectedIndices.Item(0))
+            g.Dispose()
         End If
     End Sub
 
@@ -260,10 +270,12 @@ Public Class NewCtrlRao
                 nSel = Me.SelectedIndices.Item(0)
             End If
             ' Clears the underline on the previously hovered item.
+            Dim g As Graphics = Me.CreateGraphics()
             If Not (m_LastItem = -1) Then
-                OwnerDrawItem(Me.CreateGraphics, m_LastItem, False, nSel)
+                OwnerDrawItem(g, m_LastItem, False, nSel)
             End If
-            OwnerDrawItem(Me.CreateGraphics, lo, True, nSel)
+            OwnerDrawItem(g, lo, True, nSel)
+            g.Dispose()
             m_LastItem = lo
         End If
 
@@ -302,21 +314,21 @@ Public Class NewCtrlRao
 
         Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
             MyBase.OnKeyPress(e)
-            If Val(e.KeyChar) = Keys.Enter Then
+            If AscW(e.KeyChar) = Keys.Enter Then
                 If Me.Text.Trim() = "" Then
                     errshown = True
                     brementer = True
                     MessageBox.Show("Cannot enter NULL string as item!", _
                                     "Fatal error!", MessageBoxButtons.OK, _
                                     MessageBoxIcon.Error)
+                Else
+                    ' commit editing on Enter
+                    errshown = False
+                    mllb.Items.Item(index) = Me.Text
+                    Me.Hide()
                 End If
-            Else
-                ' commit editing on change of value
-                errshown = False
-                mllb.Items.Item(index) = Me.Text
-                Me.Hide()
             End If
-            If Val(e.KeyChar) = Keys.Escape Then
+            If AscW(e.KeyChar) = Keys.Escape Then
                 ' cancel editing : put back the original text
                 Me.Text = mllb.Items.Item(index).ToString() ' original content cached here
                 Me.Hide()
@@ -400,9 +412,10 @@ Public Class NewRaoLabel
         ' Runs vertically from the darker green at the top to the lighter green at the bottom.
         Dim lBruxV As New Drawing2D.LinearGradientBrush(rect, Color.FromArgb(56, 84, 0), Color.FromArgb(94, 141, 0), Drawing2D.LinearGradientMode.Vertical)
         pe.Graphics.FillRectangle(lBruxV, rect)
+        lBruxV.Dispose()
         rect.Location = New Point(15, 4)
         rect.Width = rect.Width - MargeDroite
-        pe.Graphics.DrawString(m_Text, lFaTitre, New SolidBrush(Color.White), rect)
+        pe.Graphics.DrawString(m_Text, lFaTitre, Brushes.White, rect)
         lFaTitre.Dispose()
     End Sub
 
