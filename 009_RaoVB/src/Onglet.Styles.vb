@@ -69,6 +69,7 @@ Public Class OngletStyles
             If wf.ShowDialog() = Windows.Forms.DialogResult.Yes Then
                 Charger()
             End If
+            wf.Dispose()
         End If
     End Sub
 
@@ -121,11 +122,15 @@ Public Class OngletStyles
 
     Private Sub TrStyle_DrawNode(sender As Object, e As DrawTreeNodeEventArgs) Handles TrStyle.DrawNode
         If (e.Node.Tag = 1) Then
-            e.Graphics.FillRectangle(New SolidBrush(Color.FromArgb(0, 120, 215)), e.Bounds)
-            e.Graphics.DrawString(e.Node.Text, TrStyle.Font, New SolidBrush(TrStyle.BackColor), e.Bounds.Left, e.Bounds.Top)
+            Using fond As New SolidBrush(Color.FromArgb(0, 120, 215)), texte As New SolidBrush(TrStyle.BackColor)
+                e.Graphics.FillRectangle(fond, e.Bounds)
+                e.Graphics.DrawString(e.Node.Text, TrStyle.Font, texte, e.Bounds.Left, e.Bounds.Top)
+            End Using
         Else
-            e.Graphics.FillRectangle(New SolidBrush(TrStyle.BackColor), e.Bounds)
-            e.Graphics.DrawString(e.Node.Text, TrStyle.Font, New SolidBrush(TrStyle.ForeColor), e.Bounds.Left, e.Bounds.Top)
+            Using fond As New SolidBrush(TrStyle.BackColor), texte As New SolidBrush(TrStyle.ForeColor)
+                e.Graphics.FillRectangle(fond, e.Bounds)
+                e.Graphics.DrawString(e.Node.Text, TrStyle.Font, texte, e.Bounds.Left, e.Bounds.Top)
+            End Using
         End If
     End Sub
 
