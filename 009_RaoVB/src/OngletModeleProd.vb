@@ -78,7 +78,7 @@ Public Class OngletModeleProd
                 If tbCheminModelePerso.Text.StartsWith("\\") Then
                     Dim fic As FileInfo = New FileInfo(tbCheminModelePerso.Text)
                     fi = New FileInfo("C:\Pelvimex\Authentic\Fichiers\" & FileNameEx.GetFileName(fic).Name)
-                    FileEx.CopyTo(fic, fi, False)
+                    FileEx.CopyTo(fic, fi, True)
                 Else
                     fi = New FileInfo(tbCheminModelePerso.Text)
                 End If
@@ -156,7 +156,7 @@ Public Class OngletModeleProd
         Dim nomPrd As String = OngletProd.NomDoc
 
         ' WordStopCancelSave and WordStartCancelSave bracket the close and reopen. Both get the
-        ' product name and this process id. An exception between the two skips the start call.
+        ' product name and this process id. The start call runs even when the reopen fails.
         gMonWord.Run(MacroName:="WordStopCancelSave", varg1:=nomPrd, varg2:=Process.GetCurrentProcess.Id)
 
         ' Unsaved changes to the current document are discarded.
@@ -164,10 +164,16 @@ Public Class OngletModeleProd
 
         ' Overwrites the working copy named after the product; the template file itself is left
         ' unchanged.
-        fiModele.CopyTo(My.MySettings.Default.RepertoireTravail + nomPrd, True)
-        OngletProd.MonDoc = gMonWord.Documents.Open(My.MySettings.Default.RepertoireTravail + nomPrd, ConfirmConversions:=False, ReadOnly:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, AddToRecentFiles:=True)
-
-        gMonWord.Run("WordStartCancelSave", nomPrd, Process.GetCurrentProcess.Id)
+        Try
+            fiModele.CopyTo(My.MySettings.Default.RepertoireTravail + nomPrd, True)
+            OngletProd.MonDoc = gMonWord.Documents.Open(My.MySettings.Default.RepertoireTravail + nomPrd, ConfirmConversions:=False, ReadOnly:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, AddToRecentFiles:=True)
+        Catch
+            ' The working copy is reopened as it stands so the product keeps an open document.
+            OngletProd.MonDoc = gMonWord.Documents.Open(My.MySettings.Default.RepertoireTravail + nomPrd, ConfirmConversions:=False, ReadOnly:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, AddToRecentFiles:=True)
+            Throw
+        Finally
+            gMonWord.Run("WordStartCancelSave", nomPrd, Process.GetCurrentProcess.Id)
+        End Try
 
         RemplacerVariables(nomPrd)
     End Sub
