@@ -157,11 +157,13 @@ Public Class OngletProd
 
         ' Saving must finish here, because Close(False) below discards unsaved changes.
         If cSauvegarder Then
+            Dim cProdEnSurbrillance As LigneProduit = laraoprod.ProduitSelection
 
             For Each lp As LigneProduit In cListeProdCochesTempo
                 laraoprod.SelectionnerProduit(lp)
                 If cSauvegarder Then ModSProd.SaveSProd(lp.NomDoc, 0)
             Next
+            laraoprod.SelectionnerProduit(cProdEnSurbrillance)
         End If
 
         ' This loops over the copied list, so removing items from ListeProduits inside the loop
