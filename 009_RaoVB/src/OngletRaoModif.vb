@@ -959,7 +959,7 @@ Public Class OngletRaoModif
 
             If cbFlagRao.Checked And Not IsMenuFlag(gNomMenu, gNumIdx) Then
                 AjouterFlagRao(gNomMenu, gNumIdx)
-            Else
+            ElseIf Not cbFlagRao.Checked Then
                 SupprimerFlagRao(gNomMenu, gNumIdx)
             End If
 
