@@ -87,8 +87,8 @@ Public Class RaoAglaeProvider
                                     If Me.DocManager.TryGetVariable("AglaeActive", aglaeVar) Then
                                         If aglaeVar.Value = "true" Then
                                             m_Activated = True
-                                            Me.ModAglae.AglaeIsActive = True
-                                            Dim act = Me.ModAglae.AglaeIsActive
+                                            If Me.ModAglae IsNot Nothing Then Me.ModAglae.AglaeIsActive = True
+                                            Dim act = Me.ModAglae?.AglaeIsActive
                                         Else
                                             m_Activated = False
                                         End If
@@ -100,8 +100,8 @@ Public Class RaoAglaeProvider
                                         If gIsNewActe = True Then
                                             Me.AddVarAglaeActiveInDoc("true")
                                             m_Activated = True
-                                            Me.ModAglae.AglaeIsActive = True
-                                            Dim act = Me.ModAglae.AglaeIsActive
+                                            If Me.ModAglae IsNot Nothing Then Me.ModAglae.AglaeIsActive = True
+                                            Dim act = Me.ModAglae?.AglaeIsActive
                                         Else
                                             m_Activated = False
                                             Me.AddVarAglaeActiveInDoc("false")
@@ -133,8 +133,8 @@ Public Class RaoAglaeProvider
                     If Me.DocManager IsNot Nothing Then
                         If m_Activated = True Then
                             Me.AddVarAglaeActiveInDoc("true")
-                            Me.ModAglae.AglaeIsActive = True
-                            Dim act = Me.ModAglae.AglaeIsActive
+                            If Me.ModAglae IsNot Nothing Then Me.ModAglae.AglaeIsActive = True
+                            Dim act = Me.ModAglae?.AglaeIsActive
                         Else
                             Me.AddVarAglaeActiveInDoc("false")
                         End If
@@ -374,6 +374,7 @@ Public Class RaoAglaeProvider
                 VBCGenCadastre(ret, gpxGlo, Val(variableGeneree.Variable.Nom(1)), variableGeneree.Index.Valeur)
                 varVal = Marshal.PtrToStringAnsi(ret)
                 Marshal.FreeCoTaskMem(ret)
+                docSection.AppendText(varVal)
             Else
                 Dim varIn(0 To 0) As String
                 Dim rootIn(0 To 0) As String
