@@ -132,6 +132,8 @@ Public Class WaitDlg
                     gNumImage = 0
             End Select
 
+            lGraph.Dispose()
+
             Me.PictureBox1.Update()
             Me.PictureBox1.Refresh()
 
