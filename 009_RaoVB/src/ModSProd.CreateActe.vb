@@ -153,8 +153,17 @@ Partial Friend Module ModSProd
                     ' obtained here stops the run.
                     Try
                         ' check if document currently open, and use it
-                        lDocActe = CType(GetObject(lSPath), Word.Document)
-                    Catch ex_fichier_act_non_ouvert As Exception
+                        Using lFsActe As FileStream = File.Open(lSPath, FileMode.Open, FileAccess.Read, FileShare.None)
+                        End Using
+                        ' The file could be opened exclusively, so no Word instance holds it.
+                        lDocActe = Nothing
+                    Catch ex_fichier_act_ouvert As IOException
+                        Try
+                            lDocActe = CType(GetObject(lSPath), Word.Document)
+                        Catch ex_fichier_act_non_ouvert As Exception
+                            lDocActe = Nothing
+                        End Try
+                    Catch ex_fichier_act_inaccessible As Exception
                         lDocActe = Nothing
                     End Try
                     'Récupérer l'instance de Word sur lequel l'acte est ouvert si existe.
