@@ -51,6 +51,12 @@ Partial Module ModXml
             StrFile = StrFile.Replace(ControlChars.CrLf, ";")
         Catch ex As Exception
             ModTrace.WriteTrace("ECHEC Lecture ListeclausesParticulieres.txt : " & ex.Message)
+            gTabClausesParticulieresMULTIDISPOSITION = New ArrayList()
+            gTabClausesParticulieresDOMELU = New ArrayList()
+            gTabClausesParticulieresPVI = New ArrayList()
+            gTabClausesParticulieresTFCTC = New ArrayList()
+            gTabClausesParticulieresTCTNRC = New ArrayList()
+            Exit Sub
 
         Finally
             If StreamReader IsNot Nothing Then StreamReader.Close()
