@@ -175,7 +175,7 @@ Public Class FenDateSign
                 ' Scanning from 31 down finds compound names before the shorter words they
                 ' contain, so "vingt-deux" gives 22 rather than 20 or 2.
                 For x = 31 To 1 Step -1
-                    If InStr(UCase(gVicd).Replace("SEPTEMBRE", ""), UCase(gJour(x))) > 0 Then
+                    If InStr(UCase(gVicd).Replace(UCase(gMois(9)), ""), UCase(gJour(x))) > 0 Then
                         lIntNumJour = x
                         Exit For
                     End If
