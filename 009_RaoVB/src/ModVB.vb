@@ -400,7 +400,7 @@ Module ModVB
 							End If
 						End If
 					End If
-					' j is a byte offset into the native pointer table, 4 bytes per clause.
+					' j is a byte offset into the native pointer table, one pointer (IntPtr.Size bytes) per clause.
 					pTabClause = System.Runtime.InteropServices.Marshal.ReadIntPtr(gpxRao.VBCClause.VbClauseTab, j)
 					NomClauseAnnexe = System.Runtime.InteropServices.Marshal.PtrToStringAnsi(pTabClause)
 					System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pTabClause)
