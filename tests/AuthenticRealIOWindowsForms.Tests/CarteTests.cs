@@ -26,6 +26,13 @@ namespace AuthenticRealIOWindowsForms.Tests
                 Assert.Equal(InfosCarte.E_PROFILE.NOTAIRE, infos.Profile);
                 Assert.Equal("3990012345", infos.Crpcen);
 
+                // Read without its image, the card asks the service for it when its signature is read.
+                byte[] image = Lecteur.Donnee("GRAPHSIG");
+                lecteur.Effacer("GRAPHSIG");
+                ICarteAPuce sansImage = service.Current;
+                lecteur.Poser("GRAPHSIG", image);
+                Assert.Equal(new Size(180, 60), sansImage.Signature.Size);
+
                 lecteur.CarteDe("clerc");
                 Assert.True(service.Current.IsClerc);
 

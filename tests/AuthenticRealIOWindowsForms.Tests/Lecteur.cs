@@ -33,6 +33,7 @@ namespace AuthenticRealIOWindowsForms.Tests
         public void RetirerCarte() => Directory.Delete(Carte, true);
         public void Saisir(string pin) => File.WriteAllText(Path.Combine(Dossier, "code-saisi.txt"), pin);
         public void Effacer(string label) => File.Delete(Path.Combine(Carte, label));
+        public void Poser(string label, byte[] donnee) => File.WriteAllBytes(Path.Combine(Carte, label), donnee);
 
         /// <summary>Puts in the card of another holder (Cartes/nom.der and nom.dn.txt).</summary>
         public void CarteDe(string nom)

@@ -2,7 +2,7 @@ namespace Authentic.Real.IO.Authentification.CarteAPuce.ServiceReal2009
 {
     public partial class CarteAPuce : ICarteAPuce
     {
-        private System.Drawing.Image _signature;
+        internal System.Drawing.Image _signature;
 
         /// <summary>
         /// Built from a completed GETSIGNATURE run; sign may be null when the helper wrote no image
@@ -37,10 +37,8 @@ namespace Authentic.Real.IO.Authentification.CarteAPuce.ServiceReal2009
                 // A null image is requested from the service on each read until one is obtained.
                 if ( _signature == null )
                 {
-                    System.Drawing.Image img = null;
-                    // img is passed by value, so the callee cannot hand an image back through it;
-                    // _signature only changes if img is assigned here.
-                    if ( ServiceReal2009.TryGetSignature( this, img ) )
+                    System.Drawing.Image img;
+                    if ( ServiceReal2009.TryGetSignature( this, out img ) )
                         _signature = img;
                 }
                 return _signature;

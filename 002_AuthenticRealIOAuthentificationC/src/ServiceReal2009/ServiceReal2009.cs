@@ -180,7 +180,16 @@ namespace Authentic.Real.IO.Authentification.CarteAPuce.ServiceReal2009
             }
         }
 
-        internal bool TryGetSignature( CarteAPuce carte, Image img ) { return false; }
+        /// <summary>
+        /// Reads the card again, as Current does, and gives its signature image when it is still
+        /// the same card.
+        /// </summary>
+        internal bool TryGetSignature( CarteAPuce carte, out Image img )
+        {
+            var lue = Current as CarteAPuce;
+            img = lue != null && lue.Dn == carte.Dn ? lue._signature : null;
+            return img != null;
+        }
 
         public bool CarteDetectee
         {
