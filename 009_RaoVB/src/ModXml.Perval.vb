@@ -283,7 +283,7 @@ Partial Module ModXml
                     tsAxImp2(11) = lieu & "_31." & CStr(j)
                     tsAxImp2(12) = lieu & "_29." & CStr(j)
                     tsAxImp2(13) = lieu & "_5." & CStr(j)
-                    tsAxImp2(14) = CStr(i + 1) & "B_900." & CStr(j)
+                    tsAxImp2(14) = lieu & "_900." & CStr(j)
                     tsAxImp2(15) = lieu & "_110." & CStr(j)
                     tsAxImp2(16) = lieu & "_64." & CStr(j)
                     tsAxImp2(17) = lieu & "_68." & CStr(j)
@@ -297,8 +297,8 @@ Partial Module ModXml
                     u = u + 1
                     ReDim Preserve _acte.immeuble(u)
                     ' "O" at index 1 (key _54) makes a lotissement whatever the type code;
-                    ' otherwise index 0 (key _1) picks the type, and any other code leaves
-                    ' immeuble(u) as Nothing, so the assignments below throw.
+                    ' otherwise index 0 (key _1) picks the type, and an entry with any other
+                    ' code is left out of the export.
                     Select Case tsValB(1)
                         Case "O"
                             _acte.immeuble(u) = New immeubleLotissement
@@ -340,6 +340,10 @@ Partial Module ModXml
                                     tsImmCopro.syndic.nom = tsValB(16)
                                     tsImmCopro.syndic.adresse = GetXmlAdresse(tsValB(17), tsValB(18), tsValB(19), tsValB(20), tsValB(21), tsValB(22))
                                     tsImmCopro.reglement = tsValB(23)
+                                Case Else
+                                    u = u - 1
+                                    ReDim Preserve _acte.immeuble(u)
+                                    Continue For
                             End Select
                     End Select
                     _acte.immeuble(u).nom = tsValB(2)

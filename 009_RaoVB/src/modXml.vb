@@ -233,7 +233,7 @@ Partial Module ModXml
         x.etatcivil.nom = VBATabIntervValVar(3)
         x.etatcivil.prenomusuel = VBATabIntervValVar(4)
         x.etatcivil.dtnaissance = BonneDate(VBATabIntervValVar(6))
-        x.etatcivil.communenaissance = VBATabIntervValVar(9)
+        x.etatcivil.communenaissance = VBATabIntervValVar(7)
         x.etatcivil.nationalite = VBATabIntervValVar(8)
         ' ReDim gives TabPren.Length + 1 slots. Slot 0 holds the usual first name as number 1, and
         ' TabPren(i) follows as number i + 2. Two extra first names give three entries numbered 1,

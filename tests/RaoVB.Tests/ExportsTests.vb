@@ -83,6 +83,10 @@ Public Class ExportsTests
         ' Les valeurs de l'exemple : un vendeur, un couple d'acquéreurs, un immeuble de deux parcelles.
         PoserActe("VID", Nothing)
         File.Delete(Fichiers & "Acte+.xml")
+        ' Le vendeur est né à Villeurbanne ; un second bien, un garage sans nature, n'entre pas dans l'export.
+        File.AppendAllText(Path.Combine(Dossier, "Clients.txt"), "<1H_9.1>Villeurbanne</1H_9.1>" & vbCrLf, Latin1)
+        File.AppendAllText(Path.Combine(Dossier, "Immeubles.txt"), "<1B_2.2>Garage</1B_2.2>" & vbCrLf & "<1B_39.2>0</1B_39.2>" & vbCrLf, Latin1)
+        File.WriteAllText(Path.Combine(Sous9, "VarActe_1919.txt"), File.ReadAllText(Path.Combine(Sous9, "VarActe_1919.txt"), Latin1).Replace("<V_21.1>1</V_21.1>", "<V_21.1>2</V_21.1>"), Latin1)
 
         Assert.Equal(0, New Pilote().Lancer("ACTEPERVALXML"))
 
@@ -91,7 +95,8 @@ Public Class ExportsTests
         Assert.Equal({"vendeur", "acquéreur"}, lActe.partie.Select(Function(p) p.qualite.ToString()))
         Assert.Contains("DUPONT", File.ReadAllText(Fichiers & "Acte+.xml", Latin1))
         Assert.Contains("MARTIN", File.ReadAllText(Fichiers & "Acte+.xml", Latin1))
-        Assert.Equal("Les Lilas", lActe.immeuble(0).nom)
+        Assert.Equal("Villeurbanne", DirectCast(lActe.partie(0).clefapp(0).Items(0), RaoVB.clientppType).etatcivil.communenaissance)
+        Assert.Equal("Les Lilas", Assert.Single(lActe.immeuble).nom)
         Assert.Equal({"AB 123", "AB 124"}, lActe.immeuble(0).volume(0).cadastre.Select(Function(c) c.section & " " & c.numero))
     End Sub
 
