@@ -60,14 +60,14 @@ Partial Module ModSProd
                         Loop
                     End If
                 Next
-                ' The template file itself is overwritten with the filled RTF, so Documents.Add
-                ' opens the filled text and later calls start from it.
-                sw = File.Open("C:\Pelvimex\Authentic\Fichiers\" & aSModel, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
+                ' The filled RTF goes to the product's own file, so Documents.Add opens the
+                ' filled text and the template stays as it is for the next product.
+                sw = File.Open("C:\Pelvimex\Authentic\Fichiers\" & aSProd & ".rtf", FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
                 vSWriter = New StreamWriter(sw)
                 vSWriter.Write(vS)
                 vSWriter.Close()
                 gRaoTermo.HideMe()
-                CurDoc = gMonWord.Documents.Add("C:\Pelvimex\Authentic\Fichiers\" & aSModel, False, Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, True)
+                CurDoc = gMonWord.Documents.Add("C:\Pelvimex\Authentic\Fichiers\" & aSProd & ".rtf", False, Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, True)
                 Try
                     gMonWord.ActiveWindow.View.Type = Microsoft.Office.Interop.Word.WdViewType.wdPrintView
                 Catch ex As Exception

@@ -232,6 +232,21 @@ Public Class ProduitsTests
     End Sub
 
     <Fact>
+    Public Sub DeuxFormulairesDuMemeModeleGardentChacunSesValeurs()
+        Dim lChamp = Function(n As String) "{\field{\*\fldinst {FORMTEXT {\*\formfield{\*\ffname " & n & "}}}}{\fldrslt {\f0 XXXX}}}"
+        Avsp("<SP_1>F|CREE|Form.rtf||Formulaire|</SP_1>", "<SP_2>F|CREE|Form.rtf||Formulaire|</SP_2>")
+        Modele("Form.rtf", "FORMULAIRE\par Nom : " & lChamp("NOM") & "\par Prix : " & lChamp("PRIX") & "\par}")
+        File.WriteAllText(Path.Combine(mSous3, "SP_1"), "<NOM>DUPONT</NOM>" & vbCrLf & "<PRIX>120 000</PRIX>" & vbCrLf, Latin1)
+        File.WriteAllText(Path.Combine(mSous3, "SP_2"), "<NOM>MARTIN</NOM>" & vbCrLf & "<PRIX></PRIX>" & vbCrLf, Latin1)
+
+        Assert.Equal(2, MsgRao(QuandProduitsPrets(New Pilote(), 2, AddressOf ToutFermer), New List(Of String)).Lancer("SPROD||"))
+
+        Assert.Contains("120 000", SurLeServeur("SP_1.doc"))
+        Assert.Contains("MARTIN", SurLeServeur("SP_2.doc"))
+        Assert.DoesNotContain("120 000", SurLeServeur("SP_2.doc"))
+    End Sub
+
+    <Fact>
     Public Sub UnModeleAbsentDuServeurFinitDansLeMessageDuCode()
         Avsp("<SP_1>R|CREE|Absent.doc||Attestation|</SP_1>")
         File.Delete(Path.Combine(mModeles, "Absent.doc"))
