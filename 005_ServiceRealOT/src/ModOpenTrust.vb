@@ -630,15 +630,16 @@ Public Module ModOpenTrust
         errCode = otCertSetSignatureProfile(hRequest, profileName)
         If errCode <> OtError.OT_E_OK Then
             ShowErr(errCode, "")
-            Return errCode
+            Return False
         End If
 
         errCode = otCertListCertificates(hRequest, pcertificates)
         If errCode <> OtError.OT_E_OK Then
+            otCertFreeRequest(hRequest)
             VBTestCarte = False
             Exit Function
         End If
-        errCode = otXmlFreeRequest(hRequest)
+        errCode = otCertFreeRequest(hRequest)
 
         ' A first handle of -1 (OT_HANDLE_NULL) in the returned list is taken to mean there is no
         ' certificate.
