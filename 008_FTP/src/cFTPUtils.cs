@@ -382,6 +382,7 @@ namespace FTP
 
             if (Error == "")
             {
+                ftpResponse.Close();
                 ftpRequest = (FtpWebRequest)WebRequest.Create(sRemotePath);
                 ftpRequest.Proxy = null;
                 ftpRequest.Method = WebRequestMethods.Ftp.ListDirectoryDetails;
