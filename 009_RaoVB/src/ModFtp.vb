@@ -364,7 +364,7 @@ Module ModFtp
             lsFichier = AspFormatCheminContainers(lsFichier)
         End If
 
-        If Not gAsp.GetFile(lsFichier, lsRepDest, CType(CInt(OptEdition), Asp.ModAsp.E_ASP_ZONE), gIdAsp, False) Then
+        If Not EstDansRepertoire(lsRepDest, "C:\Pelvimex\Authentic\Fichiers\") OrElse Not gAsp.GetFile(lsFichier, lsRepDest, CType(CInt(OptEdition), Asp.ModAsp.E_ASP_ZONE), gIdAsp, False) Then
             cr = -1
         End If
 
