@@ -319,8 +319,10 @@ Module ModGed
     Dim lStreamR As New StreamWriter(lStream)
     lStreamR.WriteLine("$(#REDACT)\ACTE")
     lStreamR.WriteLine("0=")
-    Dim CDIeRedact As String
-    Dim CDRaoRedact As String
+    Dim CDIeRedact As String = ""
+    Dim CDRaoRedact As String = ""
+    Dim lAutre As String = ""
+    GedGetParam(CDIeRedact, CDRaoRedact, lAutre, lAutre, lAutre, lAutre, lAutre, lAutre, lAutre, lAutre, lAutre, lAutre)
     lStreamR.WriteLine("1001=" & CDIeRedact)
     lStreamR.WriteLine("1002=" & CDRaoRedact)
     lStreamR.Close()
