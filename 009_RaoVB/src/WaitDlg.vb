@@ -93,7 +93,7 @@ Public Class WaitDlg
             lTurn = 1
         End If
 
-        If lTurn = 1 Then
+        If lTurn = 1 AndAlso Me.gWait_0 IsNot Nothing Then
 
             Dim lGraph As Graphics
             If Me.Visible = False Then
