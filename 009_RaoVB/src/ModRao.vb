@@ -340,11 +340,13 @@ Module ModRao
                     gMonWord.Run("WordStopCancelSave", gActe0Doc.Name, Process.GetCurrentProcess.Id)
                     ModHiddenWin.CloseHiddenWindow()
 
+                    ' The deed is only marked as saved: written, the discarded changes would come
+                    ' back at the next opening, which keeps a local deed newer than the server's.
                     If gActeIsReadOnly = 0 Then
                         Try
-                            gActe0Doc.Save()
+                            gActe0Doc.Saved = True
                         Catch ex As Exception
-                            WriteTrace("Echec gActe0Doc.Save()" & ex.Message)
+                            WriteTrace("Echec gActe0Doc.Saved" & ex.Message)
                         End Try
                     End If
 

@@ -300,7 +300,10 @@ Public Class RedactionTests
         Next
         Dim lMessages As New List(Of String)
         Dim lGestes As New Gestes()
-        lGestes.Apres(AddressOf RedactionEnAttente, Sub() RaoVB.ModMain.gActe0Doc.Close())
+        lGestes.Apres(AddressOf RedactionEnAttente, Sub()
+                                                        RaoVB.ModMain.gActe0Doc.Content.InsertAfter("PARAGRAPHE ABANDONNE")
+                                                        RaoVB.ModMain.gActe0Doc.Close()
+                                                    End Sub)
         Dim lPilote = New Pilote().Quand(Of RaoVB.FenNewRao)(Sub(f) lGestes.Demarrer()) _
                                   .Quand(Of RaoVB.MsgRao)(Sub(f)
                                                               lMessages.Add(f.TextMsg)
@@ -309,6 +312,9 @@ Public Class RedactionTests
         MsgRao(lPilote, lMessages)
 
         Assert.Equal(0, lPilote.Lancer("RAOMICEN|"))
+        ' L'acte du poste, que la prochaine ouverture garde s'il est plus récent, reste sans la modification abandonnée.
+        Assert.DoesNotContain("PARAGRAPHE ABANDONNE", File.ReadAllText(Local & "Fichiers\AC_1234.doc", Latin1))
+        Assert.Contains("PARAGRAPHE ABANDONNE", File.ReadAllText(Directory.GetFiles(Local & "Sauvegarde\")(0), Latin1))
 
         Assert.Equal({"Désirez-vous enregistrer les modifications" & vbCrLf & "apportées au document ?",
                       "Attention vous allez quitter l'application sans sauvegarder votre travail." & vbCrLf & "Confirmez-vous cette action ?"}, lMessages)
